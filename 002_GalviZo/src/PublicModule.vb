@@ -1,0 +1,11 @@
+Module PublicModule
+
+    ''' <summary>
+    ''' Public fields, so any code can reassign these names.
+    ''' </summary>
+    Public AP_Name As String = "Backup"
+
+
+    Public RegKey_Name As String = "BackupSetting"
+
+End Module

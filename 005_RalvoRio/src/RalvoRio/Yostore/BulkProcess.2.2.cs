@@ -1,0 +1,594 @@
+namespace RalvoRio.Yostore
+{
+    using RalvoRio;
+    using Obsaza.Utility;
+    using Microsoft.Win32;
+    using System;
+    using System.Diagnostics;
+    using System.IO;
+    using System.Net;
+    using System.Net.Cache;
+    using System.Runtime.CompilerServices;
+    using System.Threading;
+    using System.Windows.Forms;
+    using System.Xml;
+    using System.Xml.XPath;
+
+    internal partial class BulkProcess
+    {
+        public long downloadFileFromWeb(string remoteFilename, string localFilename, string originalFilename, long offset)
+        {
+            DateTime now;
+            DateTime now2;
+            long num = offset;
+            Stream responseStream = null;
+            FileStream stream2 = null;
+            WebResponse response = null;
+
+
+            try
+            {
+                HttpWebRequest request = (HttpWebRequest) WebRequest.Create(remoteFilename);
+                if (this.lastActionCommand.Contains("/webrelay/directdownload"))
+                {
+                    request.Headers.Add(HttpRequestHeader.Cookie, "Cookie=OMNISTORE_VER=1_0;a=" + this.lastActionCommand + 
+                        ";t=" + this.lastActionTime + ";d=" + this.lastActionDelta + ";l=" + this.lastActionLength + ";c=0;v=" + this.versionString + 
+                        ";BRIVETIX_MANU=" + this.stringManufacturer + ";BRIVETIX_PROD=" + this.stringProductName + 
+                        ";OS_VER=" + Convert.ToString(Environment.OSVersion.Version.Major) + " " + Convert.ToString(Environment.OSVersion.Version.Minor) + ";sid=" + this.sequenceID);
+                }
+                else
+                {
+                    request.Headers.Add(HttpRequestHeader.Cookie, 
+                        "Cookie=OMNISTORE_VER=1_0;c=0;v=" + this.versionString + ";BRIVETIX_MANU=" + this.stringManufacturer + ";BRIVETIX_PROD=" + this.stringProductName +
+                    ";OS_VER=" + Convert.ToString(Environment.OSVersion.Version.Major) + " " + Convert.ToString(Environment.OSVersion.Version.Minor) + ";sid=" + this.sequenceID);
+                }
+                request.Timeout = -1;
+                int num2 = 0;
+                string str2 = "";
+                string str3 = "";
+                string str4 = "";
+                string str5 = "";
+                string str6 = "";
+                string str7 = "";
+                RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\OBSAZA\OmniStore\YoStore");
+                try
+                {
+                    num2 = Convert.ToInt32((string) key.GetValue("UploadSpeedInKbps"));
+                    str2 = (string) key.GetValue("UseProxy");
+                    str3 = (string) key.GetValue("ProxyUID");
+                    str4 = (string) key.GetValue("ProxyPassword");
+                    str5 = (string) key.GetValue("ProxyUrl");
+                    str6 = (string) key.GetValue("ProxyPort");
+                }
+                catch (Exception)
+                {
+                    num2 = 0;
+                    str2 = "N";
+                    str3 = "";
+                    str4 = "";
+                    str5 = "";
+                    str6 = "";
+                }
+                if (str2 == "Y")
+                {
+                    ServicePointManager.Expect100Continue = false;
+                    string uriString = "http://" + str5 + ":" + str6 + "/";
+                    WebProxy webProxy = new WebProxy(uriString);
+                    if (str3.Length > 0)
+                    {
+                        NetworkCredential credential = new NetworkCredential(str3, str4);
+                        if (str7.Length > 0)
+                        {
+                            credential.Domain = str7;
+                        }
+                        webProxy.Credentials = credential;
+                    }
+                    request.Proxy = webProxy;
+                }
+                else if (str2 == "A")
+                {
+                    int num3 = 0;
+                    string str9 = "";
+                    RegistryKey key2 = Registry.CurrentUser.CreateSubKey(@"Software\Microsoft\Windows\CurrentVersion\Internet Settings\");
+                    try
+                    {
+                        num3 = (int) key2.GetValue("ProxyEnable");
+                        str9 = (string) key2.GetValue("ProxyServer");
+                        string[] strArray = str9.Split(new char[] { ';' });
+                        for (int i = 0; i < strArray.Length; i++)
+                        {
+                            if (strArray[i].IndexOf("http=") >= 0)
+                            {
+                                str9 = strArray[i].Substring(strArray[i].IndexOf("http=") + 5);
+                            }
+                        }
+                    }
+                    catch (Exception)
+                    {
+                        num3 = 0;
+                        str9 = "";
+                    }
+                    if (num3 == 1)
+                    {
+                        ServicePointManager.Expect100Continue = false;
+                        WebProxy proxy2 = new WebProxy(str9);
+                        proxy2.Credentials = CredentialCache.DefaultNetworkCredentials;
+                        request.Proxy = proxy2;
+                    }
+                    else
+                    {
+                        request.Proxy = null;
+                    }
+                }
+                else
+                {
+                    request.Proxy = null;
+                }
+                request.UserAgent = @"Mozilla 5.0";
+                now = DateTime.Now;
+                if (request != null)
+                {
+                    response = request.GetResponse();
+                    long contentLength = response.ContentLength;
+                    if (response != null)
+                    {
+                        responseStream = response.GetResponseStream();
+                        if (offset == 0L)
+                        {
+                            stream2 = File.Create(localFilename);
+                        }
+                        else
+                        {
+                            stream2 = new FileStream(localFilename, FileMode.Append);
+                        }
+                        byte[] buffer = new byte[0x400];
+                        int num7;
+                        do
+                        {
+                            if ((this.getBackupEnable() == "0") || (this.getDisableSync() == "1"))
+                            {
+                                if (response != null)
+                                {
+                                    response.Close();
+                                }
+                                if (responseStream != null)
+                                {
+                                    responseStream.Close();
+                                }
+                                if (stream2 != null)
+                                {
+                                    stream2.Close();
+                                }
+                                return -999L;
+                            }
+                            num7 = responseStream.Read(buffer, 0, buffer.Length);
+                            stream2.Write(buffer, 0, num7);
+                            num += num7;
+                            key.SetValue("SystemTrayStatus", DateTime.Now.Year + "/" + DateTime.Now.Month + "/" + DateTime.Now.Day + " " + DateTime.Now.Hour + ":" + DateTime.Now.Minute + ":" + DateTime.Now.Second);
+                            int num8 = 0;
+                            if (contentLength > 0L)
+                            {
+                                num8 = Convert.ToInt32((long) ((num * 100L) / contentLength));
+                            }
+                            string path = Path.GetFileName(originalFilename);
+                            if (path.Length > 30)
+                            {
+                                path = path.Substring(0, 30) + "...";
+                            }
+                            this.setToolTip(path + " " + Convert.ToString(num8) + "%");
+                            if (originalFilename.ToLower().StartsWith(this.mainSyncFolderPath.ToLower()))
+                            {
+                                this.updateOnProcessingFileValue("OnProcessingMySyncFolderFile", "ProcessedSize", num.ToString());
+                            }
+                        }
+                        while (num7 > 0);
+                    }
+                    this.setToolTip("");
+                    now2 = DateTime.Now;
+                    this.lastActionTime = Convert.ToInt64((now2 - this.unix_start_time).TotalSeconds);
+                    this.lastActionDelta = (long) (now2 - now).TotalMilliseconds;
+                    this.lastActionCommand = remoteFilename;
+                    this.lastActionLength = num;
+                }
+                if (response != null)
+                {
+                    response.Close();
+                }
+                if (responseStream != null)
+                {
+                    responseStream.Close();
+                }
+                if (stream2 != null)
+                {
+                    stream2.Close();
+                }
+                key.Close();
+                key = null;
+                return num;
+            }
+            catch (WebException exception4)
+            {
+                this.debugLog("ERROR", "downloadFileFromWeb web error, message = " + exception4.Message + ", stack trace = " + exception4.StackTrace);
+                if (response != null)
+                {
+                    response.Close();
+                }
+                if (responseStream != null)
+                {
+                    responseStream.Close();
+                }
+                if (stream2 != null)
+                {
+                    stream2.Close();
+                }
+                return -888L;
+            }
+            catch (Exception exception5)
+            {
+                this.debugLog("ERROR", "downloadFileFromWeb error, message = " + exception5.Message + ", stack trace = " + exception5.StackTrace);
+                if (response != null)
+                {
+                    response.Close();
+                }
+                if (responseStream != null)
+                {
+                    responseStream.Close();
+                }
+                if (stream2 != null)
+                {
+                    stream2.Close();
+                }
+                return -999L;
+            }
+        }
+
+        private string getDownloadTransID(string filePath, string hashValue)
+        {
+            try
+            {
+                string str = "";
+                filePath = filePath.Replace(@"\", "_");
+                if (filePath.Length > 200)
+                {
+                    filePath = filePath.Substring(0, 200);
+                }
+                RegistryKey key = Registry.CurrentUser.OpenSubKey(@"Software\OBSAZA\OmniStore\YoStore\" + this.userID + "\\DownloadTransaction\\" + filePath + hashValue);
+                if (key == null)
+                {
+                    return "";
+                }
+                str = (string) key.GetValue("TransID");
+                if (str == null)
+                {
+                    return "";
+                }
+                key.Close();
+                key = null;
+                return str;
+            }
+            catch
+            {
+                return "";
+            }
+        }
+
+        private void setLastDownloadFile(string value)
+        {
+            try
+            {
+                RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\OBSAZA\OmniStore\YoStore\" + this.userID + @"\BackupSetting\");
+                key.SetValue("LastDownloadFile", value);
+                key.Close();
+                key = null;
+                return;
+            }
+            catch
+            {
+            }
+        }
+
+        private void setDownloadTransID(string filePath, string hashValue, string transactionID)
+        {
+
+            try
+            {
+                filePath = filePath.Replace(@"\", "_");
+                if (filePath.Length > 200)
+                {
+                    filePath = filePath.Substring(0, 200);
+                }
+
+                RegistryKey key;
+                if (transactionID == "")
+                {
+                    key = Registry.CurrentUser.CreateSubKey(@"Software\OBSAZA\OmniStore\YoStore\" + this.userID + @"\DownloadTransaction");
+                    key.DeleteSubKeyTree(filePath + hashValue);
+                    return;
+                }
+                key = Registry.CurrentUser.CreateSubKey(@"Software\OBSAZA\OmniStore\YoStore\" + this.userID + @"\DownloadTransaction\" + filePath + hashValue);
+                key.SetValue("TransID", transactionID);
+                if ((string)key.GetValue("Time") == null)
+                {
+                    key.SetValue("Time", DateTime.Now);
+                }
+                key.Close();
+                key = null;
+                return;
+            }
+            catch
+            {
+            }
+        }
+
+        public string downloadFile(string downloadPath, string stringID, uint modified_time, bool do_not_sync, string parentID, 
+            string machineName, long fileSize, string strAttr, string server_created_time)
+        {
+            if (this.tokenString == "")
+            {
+                return "";
+            }
+            if (this.etagString == "")
+            {
+                this.etagString = "system.new";
+            }
+
+            string hashValue = server_created_time + Convert.ToString(fileSize);
+            string str2 = this.getDownloadTransID(downloadPath, hashValue);
+            string str3 = "";
+            long offset = 0L;
+            FileInfo info;
+            if (str2 == "")
+            {
+                str2 = Guid.NewGuid().ToString();
+                this.setDownloadTransID(downloadPath, hashValue, str2);
+            }
+            else if (!File.Exists(this.downloadTempPath + @"\" + str2))
+            {
+                this.setDownloadTransID(downloadPath, hashValue, "");
+                str2 = Guid.NewGuid().ToString();
+                this.setDownloadTransID(downloadPath, hashValue, str2);
+            }
+            else
+            {
+                info = new FileInfo(this.downloadTempPath + @"\" + str2);
+                offset = info.Length;
+                str3 = "&of=" + Convert.ToString(info.Length);
+                info = null;
+            }
+            if (do_not_sync)
+            {
+                this.setMirrorValue("FILE_NOTSYNC", downloadPath, "DO_NOT_SYNC_THIS_FILE");
+            }
+            this.updateOnProcessingFileValue("OnProcessingDownloadFile", "FilePath", downloadPath);
+            if (downloadPath.ToLower().StartsWith(this.mainSyncFolderPath.ToLower()))
+            {
+                this.updateOnProcessingFileValue("OnProcessingMySyncFolderFile", "Direction", "DOWNLOAD");
+                this.updateOnProcessingFileValue("OnProcessingMySyncFolderFile", "FilePath", downloadPath);
+                this.updateOnProcessingFileValue("OnProcessingMySyncFolderFile", "ProcessedSize", "");
+                this.updateOnProcessingFileValue("OnProcessingMySyncFolderFile", "FileSize", fileSize.ToString());
+            }
+            try
+            {
+                bool flag = false;
+                int num2 = 0;
+                while (!flag)
+                {
+                    long num3 = 0L;
+                    num3 = this.downloadFileFromWeb(this.webRelayURL + "/webrelay/directdownload/" + this.tokenString + "/?fi=" + stringID + str3, this.downloadTempPath + @"\" + str2, downloadPath, offset);
+                    if (num3 != -999L)
+                    {
+                        flag = true;
+                    }
+                    else
+                    {
+                        num2++;
+                        if ((this.getBackupEnable() == "0") || (this.getDisableSync() == "1"))
+                        {
+                            return "";
+                        }
+                        if (num2 > 20)
+                        {
+                            for (int i = 0; i < 100; i++)
+                            {
+                                this.debugLog("Error", "downloading error, retry:" + i.ToString());
+                                if ((this.getBackupEnable() == "0") || (this.getDisableSync() == "1"))
+                                {
+                                    break;
+                                }
+                                Thread.Sleep(0xbb8);
+                            }
+                        }
+                        else
+                        {
+                            Thread.Sleep(0xbb8);
+                        }
+                    }
+                }
+                num2 = 0;
+                this.updateOnProcessingFileValue("OnProcessingDownloadFile", "FilePath", "");
+                if (downloadPath.ToLower().StartsWith(this.mainSyncFolderPath.ToLower()))
+                {
+                    this.updateOnProcessingFileValue("OnProcessingMySyncFolderFile", "Direction", "");
+                    this.updateOnProcessingFileValue("OnProcessingMySyncFolderFile", "FilePath", "");
+                    this.updateOnProcessingFileValue("OnProcessingMySyncFolderFile", "ProcessedSize", "");
+                    this.updateOnProcessingFileValue("OnProcessingMySyncFolderFile", "FileSize", "");
+                }
+                if (!flag)
+                {
+                    this.resetMySyncFolderChangeSeq();
+                    return "";
+                }
+                info = new FileInfo(this.downloadTempPath + @"\" + str2);
+                long num8 = 0L;
+                int num5 = (int)(DateTime.Now - DateTime.Now).TotalSeconds;
+                num8 = ((modified_time - num5) * 0x989680L) + this.unix_start_time.Ticks;
+                DateTime time2 = new DateTime(num8);
+                if (modified_time != 0)
+                {
+                    info.CreationTimeUtc = time2;
+                    info.LastAccessTimeUtc = time2;
+                    info.LastWriteTimeUtc = time2;
+                }
+                info = null;
+                this.debugLog("INFO", "download file ok!:" + downloadPath);
+                this.setDownloadTransID(downloadPath, hashValue, "");
+                if (downloadPath.ToLower().StartsWith(this.mainSyncFolderPath.ToLower()))
+                {
+                    this.updateRecentSyncFileList(Path.GetFileName(downloadPath) + "|" + DateTime.Now + "|" + machineName + "|" + SimpleBase64.Encode(downloadPath));
+                    this.scanMainSyncDownloadFileCount++;
+                }
+                else
+                {
+                    for (int j = 0; j < this.specialFolderListCount; j++)
+                    {
+                        if (downloadPath.ToLower().StartsWith(this.specialFolderLocalPathList[j].ToLower()) && ((((this.specialFolderDisplayList[j] == "CHROME_BOOKMARK") || (this.specialFolderDisplayList[j] == "FF3_BOOKMARK")) || (this.specialFolderDisplayList[j] == "IE_FAVORITES"))))
+                        {
+                            this.updateRecentSyncBookmarkList(this.specialFolderDisplayList[j] + "|" + DateTime.Now + "|" + machineName);
+                            break;
+                        }
+                    }
+                }
+                this.setLastDownloadFile(downloadPath + Convert.ToString(modified_time));
+                File.Copy(this.downloadTempPath + @"\" + str2, downloadPath, true);
+                File.Delete(this.downloadTempPath + @"\" + str2);
+                if (strAttr.IndexOf("hidden") != -1)
+                {
+                    File.SetAttributes(downloadPath, FileAttributes.Hidden);
+                }
+                if (strAttr.IndexOf("readonly") != -1)
+                {
+                    File.SetAttributes(downloadPath, FileAttributes.ReadOnly);
+                }
+                if (strAttr == "NETWORK_ERROR")
+                {
+                    this.debugLog("Error", "getFileAttr() in downloadFile(): Network Error.");
+                }
+                this.setMirrorValue("FILE_ID", downloadPath, stringID);
+                this.setMirrorValue("FILE_DEVICE", downloadPath, machineName);
+                this.setMirrorValue("FILE_LASTPROCESSINGTIME", downloadPath, Convert.ToString(DateTime.Now));
+                this.debugLog("INFO", "prepare to change presentation");
+                this.changePresentation(downloadPath, "1", false);
+                if (modified_time != 0)
+                {
+                    this.setMirrorValue("FILE_MODIFIEDTIME", downloadPath, Convert.ToString(modified_time));
+                }
+                else
+                {
+                    FileInfo info2 = new FileInfo(downloadPath);
+                    this.setMirrorValue("FILE_MODIFIEDTIME", downloadPath, Convert.ToString(Convert.ToUInt64((info2.LastWriteTimeUtc - this.unix_start_time).TotalSeconds)));
+                    info2 = null;
+                }
+                this.debugLog("INFO", "change local mirror info ok!");
+                this.addHistory("download:" + downloadPath, "OK", false);
+                return "";
+            }
+            catch (Exception)
+            {
+                this.debugLog("ERROR", "downloadFile: Unexpected Error.");
+                this.dropTriggerProcess = false;
+                return "";
+            }
+        }
+
+        private bool CheckPCFolder()
+        {
+            this.debugLog("INFO", "CheckPCFolder(). PCFolderID = " + this.PCFolderID + " BackupFolderName = " + this.BackupFolderName);
+            string data = @"<propfind><token>" + this.tokenString + @"</token><scrip>" + this.etagString + @"</scrip><userid>" + this.userID + @"</userid><parent>-3</parent><find>" + SimpleBase64.Encode(this.BackupFolderName) + @"</find><type>system.folder</type></propfind>";
+            string rawData = this.postData(this.infoRelayURL + "/find/propfind/", data, true);
+            if (rawData.IndexOf(@"<status>2</status>") != -1)
+            {
+                this.debugLog("Error", "getCurrentFolderID: Invalid username / password.");
+                this.setToken("");
+                return true;
+            }
+            if (rawData.IndexOf(@"<status>999</status>") != -1)
+            {
+                this.debugLog("Error", "Unknow status on network. Will be handled again in next loop.");
+                return true;
+            }
+            if (rawData.IndexOf(@"<status>0</status>") == -1)
+            {
+                this.debugLog("Error", "getCurrentFolderID: Unexcepted result.");
+                return true;
+            }
+            string str2 = "";
+            XmlDocument document = new XmlDocument();
+            document.XmlResolver = null;
+            XmlNodeList list;
+            try
+            {
+                document.LoadXml(rawData);
+                list = document.SelectNodes("propfind");
+                this.etagString = list.Item(0).SelectNodes("scrip").Item(0).InnerText;
+                str2 = list.Item(0).SelectNodes("type").Item(0).InnerText;
+            }
+            catch
+            {
+                this.debugLog("Error", "getCurrentFolderID: Invalid XML.");
+                return true;
+            }
+            if (str2 == "system.folder")
+            {
+                this.PCFolderID = list.Item(0).SelectNodes("id").Item(0).InnerText;
+                return true;
+            }
+            return false;
+        }
+
+        private void PCFolderNotExist()
+        {
+            if (this.PCFolderID == "-10000")
+            {
+                this.debugLog("INFO", "PCFolder not initialized.");
+            }
+            else
+            {
+                try
+                {
+                    RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\OBSAZA\OmniStore\YoStore\", RegistryKeyPermissionCheck.ReadWriteSubTree);
+                    key.SetValue("PC218", "1");
+                    try
+                    {
+                        key.DeleteSubKey("sync");
+                    }
+                    catch
+                    {
+                        this.debugLog("ERROR", "Delete Subkey Failed.");
+                    }
+                    try
+                    {
+                        key.DeleteSubKeyTree("Stat");
+                    }
+                    catch
+                    {
+                        this.debugLog("ERROR", "Delete SubKeyTree Failed.");
+                    }
+                    key.Close();
+                    key = null;
+                    key = Registry.CurrentUser.CreateSubKey(@"Software\OBSAZA\OmniStore\YoStore\" + this.userID + @"\BackupSetting");
+                    key.SetValue("PCFolderID", "NOT_EXIST");
+                    key.SetValue("DBNeedReload", "1");
+                    this.PCFolderID = "-10000";
+                    this.lasterror = "NOT_EXIST";
+                    key.Close();
+                    key = null;
+                }
+                catch
+                {
+                    this.debugLog("ERROR", "Unexpetced registry error. 218 returned from server.");
+                }
+                try
+                {
+                    foreach (string str in Directory.GetFiles(this.trunkFolderPath, "*.*"))
+                    {
+                        File.Delete(str);
+                    }
+                }
+                catch
+                {
+                    this.debugLog("ERROR", "Fail to remove UNIQUE files. 218 returned from server.");
+                }
+            }
+        }
+    }
+}
