@@ -108,11 +108,11 @@ namespace MonoCalendar.ListView {
 			TextBox box = editBox;
 			editBox = null;
 			Controls.Remove(box);
-			box.Dispose();
 			if (commit && selected != null) {
 				selected.Text = box.Text;
 				if (OnAfterLabelEdit != null) OnAfterLabelEdit(selected);
 			}
+			box.Dispose();
 			Invalidate();
 		}
 
