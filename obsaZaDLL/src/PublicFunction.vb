@@ -95,13 +95,22 @@ Public Class PublicFunction
         If uid <> "" Then WriteValue("\" & uid & "\" & subKey, name, value)
     End Sub
 
+    ''' <summary>The user's key YoStore\&lt;uid&gt;\subKey, Nothing with no user or no key.</summary>
+    Private Function OpenUserKey(ByVal subKey As String, Optional ByVal writable As Boolean = False) As RegistryKey
+        Dim uid As String = GetUID
+        If uid = "" Then Return Nothing
+        Try
+            Return Registry.CurrentUser.OpenSubKey(YoStoreKey & "\" & uid & "\" & subKey, writable)
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
     Private Function UserValueNames(ByVal subKey As String) As String()
         Try
-            If GetUID <> "" Then
-                Using rk As RegistryKey = Registry.CurrentUser.OpenSubKey(YoStoreKey & "\" & GetUID & "\" & subKey)
-                    If rk IsNot Nothing Then Return rk.GetValueNames()
-                End Using
-            End If
+            Using rk As RegistryKey = OpenUserKey(subKey)
+                If rk IsNot Nothing Then Return rk.GetValueNames()
+            End Using
         Catch ex As Exception
         End Try
         Return New String() {}
@@ -109,7 +118,7 @@ Public Class PublicFunction
 
     Private Sub DeleteUserValue(ByVal subKey As String, ByVal name As String)
         Try
-            Using rk As RegistryKey = Registry.CurrentUser.OpenSubKey(YoStoreKey & "\" & GetUID & "\" & subKey, True)
+            Using rk As RegistryKey = OpenUserKey(subKey, True)
                 If rk IsNot Nothing Then rk.DeleteValue(name, False)
             End Using
         Catch ex As Exception
@@ -1031,9 +1040,16 @@ Public Class PublicFunction
     ''' <summary>The engine's list of recently synced items, "name|date|device" each, newest first.</summary>
     Private Function RecentList(ByVal subKey As String) As String()
         Dim list As New List(Of String)
-        For Each name As String In UserValueNames(subKey)
-            list.Add(ReadUserValue(subKey, name))
-        Next
+        Try
+            Using rk As RegistryKey = OpenUserKey(subKey)
+                If rk IsNot Nothing Then
+                    For Each name As String In rk.GetValueNames()
+                        list.Add(CStr(rk.GetValue(name)))
+                    Next
+                End If
+            End Using
+        Catch ex As Exception
+        End Try
         Return list.ToArray()
     End Function
 
