@@ -193,6 +193,13 @@ Public Class PublicFunction
         End Get
     End Property
 
+    ''' <summary>How the credentials are stored: "Encrypt:" and two layers, the outer one keyed by the PC id.</summary>
+    Friend Function EncodeStored(ByVal plain As String) As String
+        With New CRijndael
+            Return "Encrypt:" & .StringEncrypt(.StringEncrypt(plain, ""), GetPC_ID())
+        End With
+    End Function
+
     Private Function DecodeStored(ByVal value As String) As String
         If value.Length <= "Encrypt:".Length Then Return ""
         With New CRijndael
@@ -342,11 +349,18 @@ Public Class PublicFunction
         End Get
     End Property
 
+    ''' <summary>The storage service's address, the setting the engine reads too.</summary>
+    Friend ReadOnly Property ServicePortalURL() As String
+        Get
+            Dim url As String = ReadValue("", "servicePortalURL")
+            Return If(url = "", DefaultPortalURL, url)
+        End Get
+    End Property
+
     ''' <summary>True when the storage service at servicePortalURL answers at all.</summary>
     Public Function IsConnectionToWWW() As Boolean
-        Dim url As String = ReadValue("", "servicePortalURL")
         Try
-            Dim req As Net.HttpWebRequest = Net.WebRequest.Create(If(url = "", DefaultPortalURL, url))
+            Dim req As Net.HttpWebRequest = Net.WebRequest.Create(ServicePortalURL)
             req.Method = "HEAD"
             req.Timeout = 5000
             req.GetResponse().Close()
@@ -360,13 +374,18 @@ Public Class PublicFunction
 
     ''' <summary>The web sign-in token: user id, MD5 of the lower-case password and the time, encrypted.</summary>
     Public Function GetWebAuthenString() As String
+        Return New CRijndael().StringEncrypt(GetUID & vbLf & PasswordHash(DecodeStored(userPassword)) & vbLf & Now.Ticks, "")
+    End Function
+
+    ''' <summary>How the service knows a password: the MD5 hex of its lower-case text.</summary>
+    Friend Shared Function PasswordHash(ByVal password As String) As String
         Dim md5 As String = ""
         Using h As Security.Cryptography.MD5 = Security.Cryptography.MD5.Create()
-            For Each b As Byte In h.ComputeHash(System.Text.Encoding.UTF8.GetBytes(DecodeStored(userPassword).ToLower()))
+            For Each b As Byte In h.ComputeHash(System.Text.Encoding.UTF8.GetBytes(password.ToLower()))
                 md5 &= b.ToString("x2")
             Next
         End Using
-        Return New CRijndael().StringEncrypt(GetUID & vbLf & md5 & vbLf & Now.Ticks, "")
+        Return md5
     End Function
 
     Public Function UrlEncodeWebAuthenString() As String
@@ -384,11 +403,12 @@ Public Class PublicFunction
     End Function
 
     ''' <summary>
-    ''' Asks the user to verify the e-mail address of userId before signing in again. True means
-    ''' "sign in again now", False that the user gave up.
+    ''' Asks the user to verify the e-mail address of userId before signing in again; the service
+    ''' can send the verification mail again. True means "sign in again now", False that the user
+    ''' gave up.
     ''' </summary>
-    Public Function ShowReSendEmailDialog(ByVal userId As String, ByVal sapi As Object) As Boolean
-        Using dlg As New ReSendEmailDialog(Me, userId)
+    Public Function ShowReSendEmailDialog(ByVal userId As String, ByVal sapi As ServerAPI) As Boolean
+        Using dlg As New ReSendEmailDialog(Me, userId, sapi)
             Return dlg.ShowDialog() = DialogResult.OK
         End Using
     End Function

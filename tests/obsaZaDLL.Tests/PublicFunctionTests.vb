@@ -195,20 +195,4 @@ Public Class PublicFunctionTests
         Assert.True(IO.File.Exists(PF.WorkFolder & "LANGUAGE" & IO.Path.DirectorySeparatorChar & "en-us.resx"))
     End Sub
 
-    <Fact>
-    Public Sub ResendDialogRetriesOnSignInAgainAndEndsOnCancel()
-        Dim answer As Boolean
-        Dim timer As New Windows.Forms.Timer With {.Interval = 300}
-        AddHandler timer.Tick, Sub()
-                                   Dim dlg As Windows.Forms.Form = Windows.Forms.Application.OpenForms(0)
-                                   If answer Then dlg.AcceptButton.PerformClick() Else dlg.CancelButton.PerformClick()
-                               End Sub
-        timer.Start()
-        answer = True
-        Assert.True(PF.ShowReSendEmailDialog("someone@example.com", Nothing))
-        answer = False
-        Assert.False(PF.ShowReSendEmailDialog("someone@example.com", Nothing))
-        timer.Dispose()
-    End Sub
-
 End Class

@@ -1,0 +1,273 @@
+// Stand-in for the storage service the programs sign in to, for this machine only: a small
+// HttpListener server on http://127.0.0.1:<port>/ answering the service's XML-over-POST calls.
+// Each request body is an XML element named after the operation; the answer is an element of
+// the same name whose first child is <status> ("0" = OK). Passwords travel as the MD5 hex of the
+// lower-case password, names in <find> as Base64 of UTF-8.
+//
+// State lives in the data folder given on the command line:
+//   accounts/<id>.txt   name=value lines: password, verified, code, otp, package, capacity (MB),
+//                       expire, maxbackuppc. Set otp= to make sign-in ask for that one-time code.
+//   accounts/<id>.ids   "<folder or file id><TAB><path under storage/<id>>" for every id handed out
+//   tokens/<token>      the user id the token was given to
+//   storage/<id>/sync   the MySyncFolder root (id -5), storage/<id>/backup the backup root (-3, 0)
+// A registration creates an unverified account and prints the verification mail as a link that
+// verifies the account when opened. The auto-account check always refuses (returnstate 2).
+//
+// Usage: StorageService.exe <data folder> [--port N] [--account id:password]...
+// Seeded accounts are verified. On start it points this user's servicePortalURL at itself.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Security.Cryptography;
+using System.Text;
+using System.Text.RegularExpressions;
+using System.Xml.Linq;
+using Microsoft.Win32;
+
+namespace StorageService
+{
+    static class Program
+    {
+        static string Data;
+        static string BaseURL;
+
+        static int Main(string[] args)
+        {
+            if (args.Length == 0)
+            {
+                Console.Error.WriteLine("usage: StorageService.exe <data folder> [--port N] [--account id:password]...");
+                return 2;
+            }
+            Data = Path.GetFullPath(args[0]);
+            int port = 8080;
+            for (int i = 1; i + 1 < args.Length; i += 2)
+            {
+                if (args[i] == "--port") port = int.Parse(args[i + 1]);
+                else if (args[i] == "--account")
+                {
+                    string[] idPwd = args[i + 1].Split(new[] { ':' }, 2);
+                    if (LoadAccount(idPwd[0]) == null) CreateAccount(idPwd[0], Hash(idPwd[1]), true);
+                }
+            }
+            BaseURL = "http://127.0.0.1:" + port;
+            var listener = new HttpListener();
+            listener.Prefixes.Add(BaseURL + "/");
+            listener.Start();
+            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\OBSAZA\OmniStore\YoStore"))
+                key.SetValue("servicePortalURL", BaseURL);
+            Console.WriteLine("Storage service stand-in listening on " + BaseURL + "/, data in " + Data);
+            while (true) Serve(listener.GetContext());
+        }
+
+        static void Serve(HttpListenerContext context)
+        {
+            string path = context.Request.Url.AbsolutePath;
+            string reply;
+            try
+            {
+                if (path == "/member/verify/")
+                    reply = Verify(context.Request.QueryString["id"], context.Request.QueryString["code"]);
+                else
+                {
+                    string body = new StreamReader(context.Request.InputStream, Encoding.UTF8).ReadToEnd();
+                    XElement answer = body == "" ? null : Handle(path, XElement.Parse(body));
+                    reply = answer == null ? null : answer.ToString(SaveOptions.DisableFormatting);
+                }
+            }
+            catch (Exception ex)
+            {
+                Console.Error.WriteLine(path + ": " + ex.Message);
+                reply = null;
+            }
+            if (reply == null) context.Response.StatusCode = 404;
+            else
+            {
+                byte[] bytes = Encoding.UTF8.GetBytes(reply);
+                context.Response.ContentLength64 = bytes.Length;
+                context.Response.OutputStream.Write(bytes, 0, bytes.Length);
+            }
+            context.Response.Close();
+        }
+
+        static XElement Answer(XElement request, string status, params object[] content)
+        {
+            return new XElement(request.Name, new XElement("status", status), content);
+        }
+
+        static XElement Handle(string path, XElement r)
+        {
+            string id = ((string)r.Element("userid") ?? "").Trim().ToLowerInvariant();
+            switch (path)
+            {
+                case "/member/requesttoken/":
+                    {
+                        Dictionary<string, string> account = LoadAccount(id);
+                        if (account == null || account["password"] != (string)r.Element("password")) return Answer(r, "2");
+                        if (account["verified"] != "1") return Answer(r, "252");
+                        if (account["otp"] != "" && account["otp"] != (string)r.Element("otp")) return Answer(r, "504");
+                        string token = Guid.NewGuid().ToString("N");
+                        Directory.CreateDirectory(Path.Combine(Data, "tokens"));
+                        File.WriteAllText(Path.Combine(Data, "tokens", token), id);
+                        return Answer(r, "0", new XElement("token", token),
+                            new XElement("servicegateway", BaseURL), new XElement("inforelay", BaseURL),
+                            new XElement("filerelay", BaseURL), new XElement("webrelay", BaseURL),
+                            new XElement("scrip", "system.new"), new XElement("maxbackuppc", account["maxbackuppc"]));
+                    }
+                case "/member/releasetoken/":
+                    if (TokenUser(r) != null) File.Delete(Path.Combine(Data, "tokens", (string)r.Element("token")));
+                    return Answer(r, "0");
+                case "/member/register/":
+                    if (id == "" || (string)r.Element("password") == "") return Answer(r, "211");
+                    if (!Regex.IsMatch(id, @"^[^@\s]+@[^@\s]+\.[^@\s]+$")) return Answer(r, "213");
+                    if (LoadAccount(id) != null) return Answer(r, "234");
+                    CreateAccount(id, (string)r.Element("password"), false);
+                    return Answer(r, "0");
+                case "/member/resendmail/":
+                    {
+                        Dictionary<string, string> account = LoadAccount(id);
+                        if (account == null || account["verified"] == "1") return Answer(r, "2");
+                        SendVerificationMail(id, account["code"]);
+                        return Answer(r, "0");
+                    }
+                case "/member/selfactivation/":
+                    return Answer(r, "0", new XElement("returnstate", "2"));
+                case "/member/getinfo/":
+                    {
+                        string user = TokenUser(r);
+                        if (user == null) return Answer(r, "2");
+                        Dictionary<string, string> account = LoadAccount(user);
+                        long used = new DirectoryInfo(Storage(user)).EnumerateFiles("*", SearchOption.AllDirectories).Sum(f => f.Length);
+                        return Answer(r, "0", new XElement("usedcapacity", used / (1024 * 1024)),
+                            new XElement("package", new XElement("display", account["package"]),
+                                new XElement("capacity", account["capacity"]), new XElement("expire", account["expire"])));
+                    }
+                case "/find/propfind/":
+                    {
+                        string user = TokenUser(r);
+                        if (user == null) return Answer(r, "2");
+                        string parent = EntryPath(user, (string)r.Element("parent"));
+                        if (parent == null) return Answer(r, "218");
+                        string name = Encoding.UTF8.GetString(Convert.FromBase64String((string)r.Element("find")));
+                        string full = Path.Combine(Storage(user), parent, name);
+                        string type = (string)r.Element("type") ?? "";
+                        bool isFolder = Directory.Exists(full);
+                        if (name.IndexOfAny(new[] { '/', '\\' }) >= 0 || !(isFolder || File.Exists(full))
+                            || type != "" && type != (isFolder ? "system.folder" : "system.file"))
+                            return Answer(r, "219");
+                        return Answer(r, "0", new XElement("scrip", "system.new"),
+                            new XElement("type", isFolder ? "system.folder" : "system.file"),
+                            new XElement("id", EntryId(user, Path.Combine(parent, name))));
+                    }
+                case "/folder/sumfoldersize/":
+                    {
+                        string user = TokenUser(r);
+                        if (user == null) return Answer(r, "2");
+                        string folder = EntryPath(user, (string)r.Element("folderid"));
+                        if (folder == null || !Directory.Exists(Path.Combine(Storage(user), folder))) return Answer(r, "218");
+                        long size = new DirectoryInfo(Path.Combine(Storage(user), folder))
+                            .EnumerateFiles("*", SearchOption.AllDirectories).Sum(f => f.Length);
+                        return Answer(r, "0", new XElement("size", size));
+                    }
+            }
+            return null;
+        }
+
+        static string Verify(string id, string code)
+        {
+            Dictionary<string, string> account = LoadAccount((id ?? "").ToLowerInvariant());
+            if (account == null || account["code"] != code) return "This verification link is not valid.";
+            account["verified"] = "1";
+            SaveAccount(id.ToLowerInvariant(), account);
+            return "The address " + id + " is verified. You can sign in now.";
+        }
+
+        static void SendVerificationMail(string id, string code)
+        {
+            Console.WriteLine("Mail to " + id + ": open " + BaseURL + "/member/verify/?id=" + Uri.EscapeDataString(id)
+                + "&code=" + code + " to verify the address.");
+        }
+
+        static string Hash(string password)
+        {
+            using (MD5 md5 = MD5.Create())
+                return string.Concat(md5.ComputeHash(Encoding.UTF8.GetBytes(password.ToLowerInvariant())).Select(b => b.ToString("x2")));
+        }
+
+        static string AccountFile(string id, string extension)
+        {
+            return Path.Combine(Data, "accounts", id + extension);
+        }
+
+        static string Storage(string id)
+        {
+            return Path.Combine(Data, "storage", id);
+        }
+
+        static Dictionary<string, string> LoadAccount(string id)
+        {
+            if (id == "" || id.IndexOfAny(Path.GetInvalidFileNameChars()) >= 0 || !File.Exists(AccountFile(id, ".txt"))) return null;
+            return File.ReadAllLines(AccountFile(id, ".txt")).Select(l => l.Split(new[] { '=' }, 2))
+                .Where(kv => kv.Length == 2).ToDictionary(kv => kv[0], kv => kv[1]);
+        }
+
+        static void SaveAccount(string id, Dictionary<string, string> account)
+        {
+            Directory.CreateDirectory(Path.Combine(Data, "accounts"));
+            File.WriteAllLines(AccountFile(id, ".txt"), account.Select(kv => kv.Key + "=" + kv.Value));
+        }
+
+        static void CreateAccount(string id, string passwordHash, bool verified)
+        {
+            id = id.ToLowerInvariant();
+            var account = new Dictionary<string, string>
+            {
+                { "password", passwordHash }, { "verified", verified ? "1" : "0" }, { "code", Guid.NewGuid().ToString("N") },
+                { "otp", "" }, { "package", "Free" }, { "capacity", "5120" },
+                { "expire", DateTime.Today.AddYears(1).ToString("yyyy/MM/dd") }, { "maxbackuppc", "1" }
+            };
+            SaveAccount(id, account);
+            Directory.CreateDirectory(Path.Combine(Storage(id), "sync", "MySyncFolder"));
+            Directory.CreateDirectory(Path.Combine(Storage(id), "backup"));
+            if (!verified) SendVerificationMail(id, account["code"]);
+        }
+
+        // The user the request's token was given to, null for an unknown token or another user.
+        static string TokenUser(XElement r)
+        {
+            string token = (string)r.Element("token") ?? "";
+            string file = Path.Combine(Data, "tokens", token);
+            if (!Regex.IsMatch(token, "^[0-9a-f]{32}$") || !File.Exists(file)) return null;
+            string user = File.ReadAllText(file);
+            return user == ((string)r.Element("userid") ?? user).ToLowerInvariant() ? user : null;
+        }
+
+        static readonly Dictionary<string, string> Roots = new Dictionary<string, string> { { "-5", "sync" }, { "-3", "backup" }, { "0", "backup" } };
+
+        static Dictionary<string, string> Entries(string user)
+        {
+            var entries = new Dictionary<string, string>(Roots);
+            if (File.Exists(AccountFile(user, ".ids")))
+                foreach (string[] line in File.ReadAllLines(AccountFile(user, ".ids")).Select(l => l.Split('\t')))
+                    entries[line[0]] = line[1];
+            return entries;
+        }
+
+        static string EntryPath(string user, string id)
+        {
+            string path;
+            return Entries(user).TryGetValue(id ?? "", out path) ? path : null;
+        }
+
+        static string EntryId(string user, string path)
+        {
+            Dictionary<string, string> entries = Entries(user);
+            string id = entries.Where(e => e.Value == path && !Roots.ContainsKey(e.Key)).Select(e => e.Key).FirstOrDefault();
+            if (id != null) return id;
+            id = (entries.Count - Roots.Count + 1).ToString();
+            File.AppendAllText(AccountFile(user, ".ids"), id + "\t" + path + "\n");
+            return id;
+        }
+    }
+}
