@@ -138,8 +138,7 @@ namespace StorageService
                         string user = TokenUser(r);
                         if (user == null) return Answer(r, "2");
                         Dictionary<string, string> account = LoadAccount(user);
-                        long used = new DirectoryInfo(Storage(user)).EnumerateFiles("*", SearchOption.AllDirectories).Sum(f => f.Length);
-                        return Answer(r, "0", new XElement("usedcapacity", used / (1024 * 1024)),
+                        return Answer(r, "0", new XElement("usedcapacity", FolderSize(Storage(user)) / (1024 * 1024)),
                             new XElement("package", new XElement("display", account["package"]),
                                 new XElement("capacity", account["capacity"]), new XElement("expire", account["expire"])));
                     }
@@ -152,12 +151,10 @@ namespace StorageService
                         string name = Encoding.UTF8.GetString(Convert.FromBase64String((string)r.Element("find")));
                         string full = Path.Combine(Storage(user), parent, name);
                         string type = (string)r.Element("type") ?? "";
-                        bool isFolder = Directory.Exists(full);
-                        if (name.IndexOfAny(new[] { '/', '\\' }) >= 0 || !(isFolder || File.Exists(full))
-                            || type != "" && type != (isFolder ? "system.folder" : "system.file"))
+                        string found = Directory.Exists(full) ? "system.folder" : File.Exists(full) ? "system.file" : null;
+                        if (name.IndexOfAny(new[] { '/', '\\' }) >= 0 || found == null || type != "" && type != found)
                             return Answer(r, "219");
-                        return Answer(r, "0", new XElement("scrip", "system.new"),
-                            new XElement("type", isFolder ? "system.folder" : "system.file"),
+                        return Answer(r, "0", new XElement("scrip", "system.new"), new XElement("type", found),
                             new XElement("id", EntryId(user, Path.Combine(parent, name))));
                     }
                 case "/folder/sumfoldersize/":
@@ -166,9 +163,7 @@ namespace StorageService
                         if (user == null) return Answer(r, "2");
                         string folder = EntryPath(user, (string)r.Element("folderid"));
                         if (folder == null || !Directory.Exists(Path.Combine(Storage(user), folder))) return Answer(r, "218");
-                        long size = new DirectoryInfo(Path.Combine(Storage(user), folder))
-                            .EnumerateFiles("*", SearchOption.AllDirectories).Sum(f => f.Length);
-                        return Answer(r, "0", new XElement("size", size));
+                        return Answer(r, "0", new XElement("size", FolderSize(Path.Combine(Storage(user), folder))));
                     }
             }
             return null;
@@ -203,6 +198,11 @@ namespace StorageService
         static string Storage(string id)
         {
             return Path.Combine(Data, "storage", id);
+        }
+
+        static long FolderSize(string folder)
+        {
+            return new DirectoryInfo(folder).EnumerateFiles("*", SearchOption.AllDirectories).Sum(f => f.Length);
         }
 
         static Dictionary<string, string> LoadAccount(string id)
