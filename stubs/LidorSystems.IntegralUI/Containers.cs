@@ -2,8 +2,6 @@
 // strip of pictures down its left side, and its pages. A click on a tab selects its page; only the
 // selected page is shown, and every page fills the area right of the strip.
 using System;
-using System.Collections;
-using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
@@ -134,15 +132,9 @@ namespace LidorSystems.IntegralUI.Containers
         }
     }
 
-    public class TabPageCollection : IEnumerable<TabPage>
+    public class TabPageCollection : OwnedCollection<TabControl, TabPage>
     {
-        private readonly TabControl owner;
-        private readonly List<TabPage> pages = new List<TabPage>();
-
-        internal TabPageCollection(TabControl owner) { this.owner = owner; }
-
-        public int Count => pages.Count;
-        public TabPage this[int index] => pages[index];
+        internal TabPageCollection(TabControl owner) : base(owner) { }
 
         public void AddRange(object[] items)
         {
@@ -151,18 +143,16 @@ namespace LidorSystems.IntegralUI.Containers
 
         public void Add(TabPage page)
         {
-            if (pages.Contains(page)) return;
-            pages.Add(page);
-            page.Owner = owner;
-            if (!owner.Controls.Contains(page)) owner.Controls.Add(page);
-            page.Bounds = owner.PageBounds;
-            page.Visible = page == owner.SelectedPage;
-            owner.Invalidate();
+            if (List.Contains(page)) return;
+            List.Add(page);
+            page.Owner = Owner;
+            if (!Owner.Controls.Contains(page)) Owner.Controls.Add(page);
+            page.Bounds = Owner.PageBounds;
+            page.Visible = page == Owner.SelectedPage;
+            Owner.Invalidate();
         }
 
-        public int IndexOf(TabPage page) => pages.IndexOf(page);
-        public IEnumerator<TabPage> GetEnumerator() => pages.GetEnumerator();
-        IEnumerator IEnumerable.GetEnumerator() => pages.GetEnumerator();
+        public int IndexOf(TabPage page) => List.IndexOf(page);
     }
 
     public class TabPage : Panel

@@ -8,8 +8,6 @@
 // The list box draws its items with check boxes; a click on a box ticks it, a click elsewhere
 // selects the item, and every change of an item's Checked raises AfterCheck.
 using System;
-using System.Collections;
-using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
@@ -332,28 +330,19 @@ namespace LidorSystems.IntegralUI.Lists
         }
     }
 
-    public class ListViewColumnCollection : IEnumerable<ListViewColumn>
+    public class ListViewColumnCollection : OwnedCollection<ListView, ListViewColumn>
     {
-        private readonly ListView owner;
-        private readonly List<ListViewColumn> columns = new List<ListViewColumn>();
-
-        internal ListViewColumnCollection(ListView owner) { this.owner = owner; }
-
-        public int Count => columns.Count;
-        public ListViewColumn this[int index] => columns[index];
+        internal ListViewColumnCollection(ListView owner) : base(owner) { }
 
         public void AddRange(object[] items)
         {
             foreach (ListViewColumn column in items)
             {
-                column.Owner = owner;
-                columns.Add(column);
+                column.Owner = Owner;
+                List.Add(column);
             }
-            owner.UpdateCurrentView();
+            Owner.UpdateCurrentView();
         }
-
-        public IEnumerator<ListViewColumn> GetEnumerator() => columns.GetEnumerator();
-        IEnumerator IEnumerable.GetEnumerator() => columns.GetEnumerator();
     }
 
     public class ListViewItem
@@ -368,37 +357,28 @@ namespace LidorSystems.IntegralUI.Lists
         public void Remove() { Owner?.Items.Remove(this); }
     }
 
-    public class ListViewItemCollection : IEnumerable<ListViewItem>
+    public class ListViewItemCollection : OwnedCollection<ListView, ListViewItem>
     {
-        private readonly ListView owner;
-        private readonly List<ListViewItem> items = new List<ListViewItem>();
-
-        internal ListViewItemCollection(ListView owner) { this.owner = owner; }
-
-        public int Count => items.Count;
-        public ListViewItem this[int index] => items[index];
+        internal ListViewItemCollection(ListView owner) : base(owner) { }
 
         public void Add(ListViewItem item)
         {
-            item.Owner = owner;
-            items.Add(item);
-            owner.UpdateCurrentView();
+            item.Owner = Owner;
+            List.Add(item);
+            Owner.UpdateCurrentView();
         }
 
         public void Remove(ListViewItem item)
         {
-            if (!items.Remove(item)) return;
+            if (!List.Remove(item)) return;
             item.Owner = null;
-            owner.Removed(item);
+            Owner.Removed(item);
         }
 
         public void Clear()
         {
-            foreach (ListViewItem item in items.ToArray()) Remove(item);
+            foreach (ListViewItem item in List.ToArray()) Remove(item);
         }
-
-        public IEnumerator<ListViewItem> GetEnumerator() => items.GetEnumerator();
-        IEnumerator IEnumerable.GetEnumerator() => items.GetEnumerator();
     }
 
     public class ListViewSubItem
@@ -433,25 +413,16 @@ namespace LidorSystems.IntegralUI.Lists
         }
     }
 
-    public class ListViewSubItemCollection : IEnumerable<ListViewSubItem>
+    public class ListViewSubItemCollection : OwnedCollection<ListViewItem, ListViewSubItem>
     {
-        private readonly ListViewItem item;
-        private readonly List<ListViewSubItem> subItems = new List<ListViewSubItem>();
-
-        internal ListViewSubItemCollection(ListViewItem item) { this.item = item; }
-
-        public int Count => subItems.Count;
-        public ListViewSubItem this[int index] => subItems[index];
+        internal ListViewSubItemCollection(ListViewItem item) : base(item) { }
 
         public void Add(ListViewSubItem subItem)
         {
-            subItem.Item = item;
-            subItems.Add(subItem);
-            item.Owner?.UpdateCurrentView();
+            subItem.Item = Owner;
+            List.Add(subItem);
+            Owner.Owner?.UpdateCurrentView();
         }
-
-        public IEnumerator<ListViewSubItem> GetEnumerator() => subItems.GetEnumerator();
-        IEnumerator IEnumerable.GetEnumerator() => subItems.GetEnumerator();
     }
 
     public class ListBox : ListControl
@@ -579,25 +550,19 @@ namespace LidorSystems.IntegralUI.Lists
         }
     }
 
-    public class ListBoxItemCollection : IEnumerable<ListBoxItem>
+    public class ListBoxItemCollection : OwnedCollection<ListBox, ListBoxItem>
     {
-        private readonly ListBox owner;
-        private readonly List<ListBoxItem> items = new List<ListBoxItem>();
-
-        internal ListBoxItemCollection(ListBox owner) { this.owner = owner; }
-
-        public int Count => items.Count;
-        public ListBoxItem this[int index] => items[index];
+        internal ListBoxItemCollection(ListBox owner) : base(owner) { }
 
         // Returns the index of the added item.
         public int Add(ListBoxItem item)
         {
             bool selected = item.Selected;
-            item.Owner = owner;
-            items.Add(item);
-            if (selected) owner.SelectedItem = item;
-            owner.UpdateCurrentView();
-            return items.Count - 1;
+            item.Owner = Owner;
+            List.Add(item);
+            if (selected) Owner.SelectedItem = item;
+            Owner.UpdateCurrentView();
+            return List.Count - 1;
         }
 
         public void AddRange(object[] items)
@@ -607,13 +572,10 @@ namespace LidorSystems.IntegralUI.Lists
 
         public void Clear()
         {
-            foreach (ListBoxItem item in items) item.Owner = null;
-            items.Clear();
-            owner.SelectedItem = null;
+            foreach (ListBoxItem item in List) item.Owner = null;
+            List.Clear();
+            Owner.SelectedItem = null;
         }
-
-        public IEnumerator<ListBoxItem> GetEnumerator() => items.GetEnumerator();
-        IEnumerator IEnumerable.GetEnumerator() => items.GetEnumerator();
     }
 
     // The checked items of a list box; Clear unchecks them all.

@@ -5,6 +5,8 @@
 // holds the event arguments, the enums and the style objects: plain value holders that the
 // controls read when they paint. A control's style objects are never null.
 using System;
+using System.Collections;
+using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
@@ -24,6 +26,21 @@ namespace LidorSystems.IntegralUI
     }
 
     public enum FadingSpeed { Medium, High, Faster }
+
+    // What the collections of the controls share: the parts in order and the control (or item)
+    // that holds them.
+    public abstract class OwnedCollection<TOwner, T> : IEnumerable<T>
+    {
+        protected readonly TOwner Owner;
+        protected readonly List<T> List = new List<T>();
+
+        internal OwnedCollection(TOwner owner) { Owner = owner; }
+
+        public int Count => List.Count;
+        public T this[int index] => List[index];
+        public IEnumerator<T> GetEnumerator() => List.GetEnumerator();
+        IEnumerator IEnumerable.GetEnumerator() => List.GetEnumerator();
+    }
 }
 
 namespace LidorSystems.IntegralUI.Style
