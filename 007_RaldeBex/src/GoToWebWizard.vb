@@ -783,6 +783,13 @@ Public Class GoToWebWizard
     Private Sub TextBox_OTP_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox_OTP.TextChanged
         CheckLoginForm()
     End Sub
+    Private Sub Form2_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        ' The offset from the cursor to the window's corner, kept while the window is dragged.
+        m_o = New Point(Me.Location.X - MousePosition.X, Me.Location.Y - MousePosition.Y)
+    End Sub
+    Private Sub PictureBox_Title_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        Form2_MouseDown(sender, e)
+    End Sub
     Private Sub Form2_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         Try
             If e.Button = Windows.Forms.MouseButtons.Left Then

@@ -1,0 +1,197 @@
+Imports RaldeBex
+
+''' <summary>GoToWeb: its loader and wizard against the stand-in storage service.</summary>
+Public Class GoToWebTests
+    Implements IClassFixture(Of StorageServiceFixture), IDisposable
+
+    Private Const YoStore As String = StorageServiceFixture.YoStore
+    Private Const Seeded As String = StorageServiceFixture.Seeded
+    Private ReadOnly Service As StorageServiceFixture
+    Private ReadOnly PF As PublicFunction
+
+    Public Sub New(ByVal service As StorageServiceFixture)
+        Me.Service = service
+        service.ClearSettings()
+        PF = PublicFunction.GetPF(200809170900)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Registry.CurrentUser.DeleteSubKeyTree(YoStore, False)
+    End Sub
+
+    ''' <summary>The wizard as GoToWebLoader makes it on a first run.</summary>
+    Private Function NewWizard() As GoToWebWizard
+        PF.NowWorkingAP_ForResx = "GoToWeb"
+        PF.CreateUserRegSetting("GoToWebSetting")
+        Return New GoToWebWizard With {.PF = PF, .SAPI = ServerAPI.GetServerAPI(PF)}
+    End Function
+
+    Private Shared Sub SignIn(ByVal f As Form, ByVal id As String, ByVal pwd As String)
+        WindowDriver.Find(f, "TextBox_Username").Text = id
+        WindowDriver.Find(f, "TextBox_Password").Text = pwd
+        WindowDriver.Click(f, "PictureBox_Next")
+    End Sub
+
+    Private Shared Sub Register(ByVal f As Form, ByVal id As String, ByVal pwd As String, ByVal confirm As String)
+        CType(WindowDriver.Find(f, "RadioButton_GetNewAccount"), RadioButton).Checked = True
+        WindowDriver.Find(f, "TextBox_Username").Text = id
+        WindowDriver.Find(f, "TextBox_Password").Text = pwd
+        WindowDriver.Find(f, "TextBox_EmailConfirm").Text = confirm
+        CType(WindowDriver.Find(f, "CheckBox_TermsOfUse"), CheckBox).Checked = True
+        WindowDriver.Click(f, "PictureBox_Next")
+    End Sub
+
+    ''' <summary>
+    ''' Runs GoToWeb as its shortcut does and returns the user named in the address it opens, ""
+    ''' when it opens none. Mono 6.8 hands no address to a browser, but its process trace names the
+    ''' one it was asked to open. The wizard would keep the program open, so a run must end.
+    ''' </summary>
+    Private Shared Function RunGoToWeb() As String
+        ' Mono writes registry changes to disk a few seconds late unless they are flushed.
+        For Each key As String In {YoStore, YoStore & "\GoToWebSetting"}
+            Using rk As RegistryKey = Registry.CurrentUser.CreateSubKey(key)
+                rk.Flush()
+            End Using
+        Next
+        Dim psi As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "RaldeBex.exe") & """") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        psi.EnvironmentVariables("MONO_LOG_LEVEL") = "debug"
+        psi.EnvironmentVariables("MONO_LOG_MASK") = "io-layer-process"
+        Using p As Process = Process.Start(psi)
+            Dim out As Threading.Tasks.Task(Of String) = p.StandardOutput.ReadToEndAsync()
+            p.StandardError.ReadToEndAsync()
+            If Not p.WaitForExit(30000) Then p.Kill() : Assert.Fail("GoToWeb stayed open")
+            Dim prefix As String = "Couldn't find executable " & PublicFunction.GetPF(200809170900).GetWording("URL_BriveriaWebStroage", True)
+            Dim line As String = out.Result.Split(vbLf).FirstOrDefault(Function(l) l.Contains(prefix))
+            If line Is Nothing Then Return ""
+            Dim auth As String = Web.HttpUtility.UrlDecode(line.Substring(line.IndexOf(prefix) + prefix.Length).Trim())
+            Return New CRijndael().StringDecrypt(auth, "").Split(vbLf)(0)
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub FirstRunSignsInAndSetsTheFirstRunFlag()
+        Dim seen As New List(Of String)
+        Dim result As DialogResult
+        Using ui As New WindowDriver(
+            Sub(f) WindowDriver.Click(f, "PictureBox_Next"),
+            Sub(f) SignIn(f, Seeded, "wrong password"),
+            Sub(f) seen.Add(WindowDriver.Answer(f)),
+            Sub(f) SignIn(f, Seeded, "password1"))
+            result = NewWizard().ShowDialog()
+            ui.AssertDone()
+        End Using
+        Assert.Equal(DialogResult.OK, result)
+        Assert.Equal({PF.GetWording("FormLogin_Label_Loginfail", True)}, seen)
+        Assert.True(PF.CheckFunctionWizardHadRun("GoToWebSetting", "GoToWeb"))
+        Assert.Equal(Seeded, PF.GetUID)
+    End Sub
+
+    <Fact>
+    Public Sub SignInAnswersEachRefusalAsTheLoginCodeSays()
+        Dim unverified As String = "unverified." & Guid.NewGuid().ToString("N").Substring(0, 8) & "@example.com"
+        Assert.True(ServerAPI.GetServerAPI(PF).NewRegister(unverified, "password1", "Test"))
+        Dim account As String = IO.Path.Combine(Service.Data, "accounts", Seeded & ".txt")
+        Dim seen As New List(Of String)
+        Dim otpAsked As Boolean
+        Dim result As DialogResult
+        Try
+            Using ui As New WindowDriver(
+                Sub(f) WindowDriver.Click(f, "PictureBox_Next"),
+                Sub(f) SignIn(f, unverified, "password1"),
+                Sub(dialog) dialog.CancelButton.PerformClick(),
+                Sub(f)
+                    StorageServiceFixture.SetPortal("http://127.0.0.1:1")
+                    SignIn(f, Seeded, "password1")
+                End Sub,
+                Sub(f)
+                    seen.Add(WindowDriver.Answer(f))
+                    StorageServiceFixture.SetPortal(Service.URL)
+                    IO.File.WriteAllText(account, IO.File.ReadAllText(account).Replace("otp=" & vbLf, "otp=123456" & vbLf))
+                End Sub,
+                Sub(f) SignIn(f, Seeded, "password1"),
+                Sub(f)
+                    otpAsked = WindowDriver.Find(f, "TextBox_OTP").Visible
+                    WindowDriver.Find(f, "TextBox_OTP").Text = "000000"
+                    WindowDriver.Click(f, "PictureBox_Next")
+                End Sub,
+                Sub(f) seen.Add(WindowDriver.Answer(f)),
+                Sub(f)
+                    WindowDriver.Find(f, "TextBox_OTP").Text = "123456"
+                    WindowDriver.Click(f, "PictureBox_Next")
+                End Sub)
+                result = NewWizard().ShowDialog()
+                ui.AssertDone()
+            End Using
+        Finally
+            IO.File.WriteAllText(account, IO.File.ReadAllText(account).Replace("otp=123456", "otp="))
+        End Try
+        Assert.True(otpAsked)
+        Assert.Equal({PF.GetWording("Msg_NotConnection", True), PF.GetWording("otp.authfail", True)}, seen)
+        Assert.Equal(DialogResult.OK, result)
+        Assert.Equal(Seeded, PF.GetUID)
+    End Sub
+
+    <Fact>
+    Public Sub RegisteringChecksTheFieldsThenTheServiceAndTheVerificationMail()
+        Dim id As String = "new." & Guid.NewGuid().ToString("N").Substring(0, 8) & "@example.com"
+        Dim seen As New List(Of String)
+        Dim result As DialogResult
+        Using ui As New WindowDriver(
+            Sub(f) WindowDriver.Click(f, "PictureBox_Next"),
+            Sub(f) Register(f, "a@example.com", "short", "other"),
+            Sub(f) seen.Add(WindowDriver.Answer(f)),
+            Sub(f) Register(f, Seeded, "password1", "password1"),
+            Sub(f) seen.Add(WindowDriver.Answer(f)),
+            Sub(f) Register(f, id, "password1", "password1"),
+            Sub(dialog)
+                Service.OpenVerificationMail(id)
+                dialog.AcceptButton.PerformClick()
+            End Sub)
+            result = NewWizard().ShowDialog()
+            ui.AssertDone()
+        End Using
+        Assert.Equal({PF.GetWording("FormSetAccountInfo_emailMsg", True) & vbCrLf & PF.GetWording("FormSetAccountInfo_Label_Help7", True) & vbCrLf & PF.GetWording("FormSetAccountInfo_pwdMsg", True),
+                      PF.GetWording("dialog_common_ID_repeat", True)}, seen)
+        Assert.Equal(DialogResult.OK, result)
+        Assert.Equal(id, PF.GetUID)
+        Assert.True(PF.CheckFunctionWizardHadRun("GoToWebSetting", "GoToWeb"))
+    End Sub
+
+    <Fact>
+    Public Sub LaterRunsOpenTheWebStorageAtOnce()
+        Dim SAPI As ServerAPI = ServerAPI.GetServerAPI(PF)
+        SAPI.NowUserID = Seeded
+        SAPI.NowUserPassword = "password1"
+        Assert.Equal("0", SAPI.API_RequestToken_New("", True))
+        PF.SetFunctionWizardHadRun("GoToWebSetting", "GoToWeb", "")
+        Assert.Equal(Seeded, RunGoToWeb())
+
+        ' A stored user without a password ends the program before the wizard.
+        Registry.CurrentUser.DeleteSubKeyTree(YoStore & "\GoToWebSetting")
+        Registry.CurrentUser.OpenSubKey(YoStore, True).DeleteValue("USERPASSWORD")
+        Assert.Equal("", RunGoToWeb())
+    End Sub
+
+    <Fact>
+    Public Sub TheWizardIsDraggedByItsTitleOrItsBackground()
+        Dim moved As New List(Of Point)
+        Using ui As New WindowDriver(
+            Sub(f)
+                For Each grip As Control In {WindowDriver.Find(f, "PictureBox_Title"), f}
+                    f.Location = New Point(100, 100)
+                    Cursor.Position = New Point(150, 110)
+                    WindowDriver.Raise(grip, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 50, 10, 0))
+                    Cursor.Position = New Point(250, 170)
+                    WindowDriver.Raise(grip, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 150, 70, 0))
+                    moved.Add(f.Location)
+                Next
+                f.Close()
+            End Sub)
+            NewWizard().ShowDialog()
+            ui.AssertDone()
+        End Using
+        Assert.Equal({New Point(200, 160), New Point(200, 160)}, moved)
+    End Sub
+
+End Class

@@ -1,0 +1,76 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+
+''' <summary>
+''' Works a program's windows as its user would, from a timer on the test's thread: each tick hands
+''' the newest visible window to the next step, so steps also answer the message boxes and dialogs
+''' a step opens.
+''' </summary>
+Public Class WindowDriver
+    Implements IDisposable
+
+    Private ReadOnly Steps As New Queue(Of Action(Of Form))
+    Private WithEvents Ticker As New Timer With {.Interval = 250}
+    Private ReadOnly Deadline As Date = Now.AddSeconds(90)
+    Private Pending As Boolean
+    ''' <summary>What went wrong in a step; the driver then closes every window so the test ends.</summary>
+    Public Failure As Exception
+
+    Public Sub New(ByVal ParamArray steps As Action(Of Form)())
+        For Each s As Action(Of Form) In steps
+            Me.Steps.Enqueue(s)
+        Next
+        Ticker.Start()
+    End Sub
+
+    Private Sub Ticker_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Ticker.Tick
+        If Application.OpenForms.Count = 0 Then Return
+        Dim top As Form = Application.OpenForms(Application.OpenForms.Count - 1)
+        If Failure IsNot Nothing OrElse Now > Deadline Then
+            If Failure Is Nothing Then Failure = New TimeoutException(top.Text & " still open")
+            top.Close()
+        ElseIf Steps.Count > 0 AndAlso top.Visible AndAlso Not Pending Then
+            ' The step runs after this tick, so the ticks go on while it waits for a window it opened.
+            Dim s As Action(Of Form) = Steps.Dequeue()
+            Pending = True
+            top.BeginInvoke(New Action(Sub()
+                                           Pending = False
+                                           Try
+                                               s(top)
+                                           Catch ex As Exception
+                                               Failure = ex
+                                           End Try
+                                       End Sub))
+        End If
+    End Sub
+
+    ''' <summary>Fails the test unless every step ran without an error.</summary>
+    Public Sub AssertDone()
+        If Failure IsNot Nothing Then Throw New Exception("a step failed", Failure)
+        Assert.Equal(0, Steps.Count)
+    End Sub
+
+    ''' <summary>Closes a message box with its button and returns its text.</summary>
+    Public Shared Function Answer(ByVal box As Form) As String
+        Answer = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)
+        box.Close()
+    End Function
+
+    Public Shared Function Find(ByVal f As Form, ByVal name As String) As Control
+        Return f.Controls.Find(name, True)(0)
+    End Function
+
+    ''' <summary>A click on the named control, as the mouse makes it.</summary>
+    Public Shared Sub Click(ByVal f As Form, ByVal name As String)
+        Raise(Find(f, name), "OnClick", EventArgs.Empty)
+    End Sub
+
+    ''' <summary>Raises one of the control's events through its protected On... method.</summary>
+    Public Shared Sub Raise(ByVal c As Control, ByVal onMethod As String, ByVal e As EventArgs)
+        GetType(Control).GetMethod(onMethod, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {e})
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Ticker.Dispose()
+    End Sub
+End Class
