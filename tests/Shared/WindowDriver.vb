@@ -14,7 +14,7 @@ Public Class WindowDriver
     Private ReadOnly Deadline As Date = Now.AddSeconds(90)
     Private Pending As Boolean
     ''' <summary>What went wrong in a step; the driver then closes every window so the test ends.</summary>
-    Public Failure As Exception
+    Private Failure As Exception
 
     Public Sub New(ByVal ParamArray steps As Action(Of Form)())
         For Each s As Action(Of Form) In steps
