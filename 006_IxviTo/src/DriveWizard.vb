@@ -1026,6 +1026,13 @@ Public Class DriveWizard
         End Try
 
     End Sub
+    Private Sub Form2_MouseDown(sender As System.Object, e As System.Windows.Forms.MouseEventArgs)
+        ' The offset from the cursor to the window's corner, kept while the window is dragged.
+        m_o = New Point(Me.Location.X - MousePosition.X, Me.Location.Y - MousePosition.Y)
+    End Sub
+    Private Sub PictureBox_Title_MouseDown(sender As System.Object, e As System.Windows.Forms.MouseEventArgs)
+        Form2_MouseDown(sender, e)
+    End Sub
     Private Sub Form2_MouseMove(sender As System.Object, e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         Try
             If e.Button = Windows.Forms.MouseButtons.Left Then ' Mouse.

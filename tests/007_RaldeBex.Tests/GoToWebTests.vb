@@ -26,21 +26,6 @@ Public Class GoToWebTests
         Return New GoToWebWizard With {.PF = PF, .SAPI = ServerAPI.GetServerAPI(PF)}
     End Function
 
-    Private Shared Sub SignIn(ByVal f As Form, ByVal id As String, ByVal pwd As String)
-        WindowDriver.Find(f, "TextBox_Username").Text = id
-        WindowDriver.Find(f, "TextBox_Password").Text = pwd
-        WindowDriver.Click(f, "PictureBox_Next")
-    End Sub
-
-    Private Shared Sub Register(ByVal f As Form, ByVal id As String, ByVal pwd As String, ByVal confirm As String)
-        CType(WindowDriver.Find(f, "RadioButton_GetNewAccount"), RadioButton).Checked = True
-        WindowDriver.Find(f, "TextBox_Username").Text = id
-        WindowDriver.Find(f, "TextBox_Password").Text = pwd
-        WindowDriver.Find(f, "TextBox_EmailConfirm").Text = confirm
-        CType(WindowDriver.Find(f, "CheckBox_TermsOfUse"), CheckBox).Checked = True
-        WindowDriver.Click(f, "PictureBox_Next")
-    End Sub
-
     ''' <summary>
     ''' Runs GoToWeb as its shortcut does and returns the user named in the address it opens, ""
     ''' when it opens none. Mono 6.8 hands no address to a browser, but its process trace names the
@@ -175,19 +160,8 @@ Public Class GoToWebTests
 
     <Fact>
     Public Sub TheWizardIsDraggedByItsTitleOrItsBackground()
-        Dim moved As New List(Of Point)
-        Using ui As New WindowDriver(
-            Sub(f)
-                For Each grip As Control In {WindowDriver.Find(f, "PictureBox_Title"), f}
-                    f.Location = New Point(100, 100)
-                    Cursor.Position = New Point(150, 110)
-                    WindowDriver.Raise(grip, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 50, 10, 0))
-                    Cursor.Position = New Point(250, 170)
-                    WindowDriver.Raise(grip, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 150, 70, 0))
-                    moved.Add(f.Location)
-                Next
-                f.Close()
-            End Sub)
+        Dim moved As List(Of Point) = Nothing
+        Using ui As New WindowDriver(Sub(f) moved = DragByTitleAndBackground(f))
             NewWizard().ShowDialog()
             ui.AssertDone()
         End Using

@@ -1,0 +1,37 @@
+Imports System.Drawing
+Imports System.Windows.Forms
+
+''' <summary>What a user does on the wizards' sign-in page and with their window, for WindowDriver steps.</summary>
+Public Module WizardSteps
+    Public Sub SignIn(ByVal f As Form, ByVal id As String, ByVal pwd As String)
+        WindowDriver.Find(f, "TextBox_Username").Text = id
+        WindowDriver.Find(f, "TextBox_Password").Text = pwd
+        WindowDriver.Click(f, "PictureBox_Next")
+    End Sub
+
+    Public Sub Register(ByVal f As Form, ByVal id As String, ByVal pwd As String, ByVal confirm As String)
+        CType(WindowDriver.Find(f, "RadioButton_GetNewAccount"), RadioButton).Checked = True
+        WindowDriver.Find(f, "TextBox_Username").Text = id
+        WindowDriver.Find(f, "TextBox_Password").Text = pwd
+        WindowDriver.Find(f, "TextBox_EmailConfirm").Text = confirm
+        CType(WindowDriver.Find(f, "CheckBox_TermsOfUse"), CheckBox).Checked = True
+        WindowDriver.Click(f, "PictureBox_Next")
+    End Sub
+
+    ''' <summary>
+    ''' Drags the wizard at (100, 100) by its title, then by its background, 100 to the right and 60
+    ''' down, closes it and returns where each drag left it.
+    ''' </summary>
+    Public Function DragByTitleAndBackground(ByVal f As Form) As List(Of Point)
+        DragByTitleAndBackground = New List(Of Point)
+        For Each grip As Control In {WindowDriver.Find(f, "PictureBox_Title"), f}
+            f.Location = New Point(100, 100)
+            Cursor.Position = New Point(150, 110)
+            WindowDriver.Raise(grip, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 50, 10, 0))
+            Cursor.Position = New Point(250, 170)
+            WindowDriver.Raise(grip, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 150, 70, 0))
+            DragByTitleAndBackground.Add(f.Location)
+        Next
+        f.Close()
+    End Function
+End Module
