@@ -9,12 +9,13 @@ Public Class DriveTests
     Private ReadOnly Service As StorageServiceFixture
     Private ReadOnly PF As PublicFunction
     ''' <summary>Where the storage program's stand-in records each start.</summary>
-    Private ReadOnly StartedLog As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "BRIVERIA WebStorage", "started.log")
+    Private ReadOnly StartedLog As String
 
     Public Sub New(ByVal service As StorageServiceFixture)
         Me.Service = service
         service.ClearSettings()
         PF = PublicFunction.GetPF(200809170900)
+        StartedLog = IO.Path.Combine(PF.TempFolder, "started.log")
         IO.File.Delete(StartedLog)
     End Sub
 
