@@ -1059,17 +1059,6 @@ Public Class DriveWizard
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Close does not dispose a form shown with ShowDialog, so it is done here. Afterwards only
-    ''' DialogResult and plain fields stay meaningful, because the controls are disposed.
-    ''' </summary>
-    Private Sub _FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        Try
-            Me.Dispose()
-        Catch ex As Exception
-        End Try
-    End Sub
-
     Private Sub PictureBox_Close_Click(sender As System.Object, e As System.EventArgs) Handles PictureBox_Close.Click
         Dim fn As String = ""
         Dim pic As PictureBox = Nothing

@@ -811,21 +811,6 @@ Public Class GoToWebWizard
         Catch ex As Exception
         End Try
     End Sub
-    ''' <summary>
-    ''' Forms shown with ShowDialog are not disposed on close, so this one is disposed here. Callers
-    ''' must not use its controls after it closes.
-    ''' </summary>
-    Private Sub _FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        Try
-            Me.Dispose()
-
-
-        Catch ex As Exception
-
-        End Try
-
-    End Sub
-
     Private Sub PictureBox_Close_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox_Close.Click
         Dim FilePath As String = ""
         Dim SrcImage As System.Drawing.Image

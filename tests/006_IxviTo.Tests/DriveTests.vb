@@ -23,36 +23,10 @@ Public Class DriveTests
         Registry.CurrentUser.DeleteSubKeyTree(YoStore, False)
     End Sub
 
-    ''' <summary>
-    ''' Starts Drive's hidden loader as the program does, working the windows it opens with steps,
-    ''' and returns whether the storage program was started. The loader ends its thread's message
-    ''' loop, so it runs on a thread of its own, where Mono reports the ended loader as disposed.
-    ''' </summary>
+    ''' <summary>Runs Drive from its start, working its windows with steps; returns whether it started the storage program.</summary>
     Private Function RunDrive(ByVal ParamArray steps As Action(Of Form)()) As Boolean
-        Dim failure As Exception = Nothing
-        Dim program As New Threading.Thread(
-            Sub()
-                Try
-                    Using ui As New WindowDriver(steps)
-                        Try
-                            Call New DriveLoader().Show()
-                        Catch ex As ObjectDisposedException
-                        End Try
-                        ui.AssertDone()
-                    End Using
-                Catch ex As Exception
-                    failure = ex
-                End Try
-            End Sub)
-        program.SetApartmentState(Threading.ApartmentState.STA)
-        program.Start()
-        program.Join()
-        If failure IsNot Nothing Then Throw New Exception("the run failed", failure)
-        For i As Integer = 1 To 50
-            If IO.File.Exists(StartedLog) Then Return IO.File.ReadAllText(StartedLog).Contains("BriveriaWSPanel")
-            Threading.Thread.Sleep(100)
-        Next
-        Return False
+        WindowDriver.RunLoader(Sub() Call New DriveLoader().Show(), steps)
+        Return WindowDriver.WasStarted(StartedLog, "BriveriaWSPanel")
     End Function
 
     ''' <summary>Stores credentials as the wizards do and marks Drive's wizard as run.</summary>
@@ -95,10 +69,7 @@ Public Class DriveTests
             Sub(f) Register(f, "a@example", "short", "other"),
             Sub(f) seen.Add(WindowDriver.Answer(f)),
             Sub(f) Register(f, id, "password1", "password1"),
-            Sub(dialog)
-                Service.OpenVerificationMail(id)
-                dialog.AcceptButton.PerformClick()
-            End Sub))
+            Sub(dialog) VerifyAfterAWhile(dialog, Service, id)))
         Assert.Equal({PF.GetWording("FormSetAccountInfo_emailMsg", True) & vbCrLf & PF.GetWording("FormSetAccountInfo_Label_Help7", True) & vbCrLf & PF.GetWording("FormSetAccountInfo_pwdMsg", True)}, seen)
         Assert.Equal(id, PF.GetUID)
         Assert.True(PF.CheckFunctionWizardHadRun("DriveSetting", "Drive"))

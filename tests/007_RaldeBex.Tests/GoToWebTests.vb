@@ -129,10 +129,7 @@ Public Class GoToWebTests
             Sub(f) Register(f, Seeded, "password1", "password1"),
             Sub(f) seen.Add(WindowDriver.Answer(f)),
             Sub(f) Register(f, id, "password1", "password1"),
-            Sub(dialog)
-                Service.OpenVerificationMail(id)
-                dialog.AcceptButton.PerformClick()
-            End Sub)
+            Sub(dialog) VerifyAfterAWhile(dialog, Service, id))
             result = NewWizard().ShowDialog()
             ui.AssertDone()
         End Using

@@ -70,6 +70,42 @@ Public Class WindowDriver
         GetType(Control).GetMethod(onMethod, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {e})
     End Sub
 
+    ''' <summary>
+    ''' Starts a program's hidden loader as the program does, working the windows it opens with
+    ''' steps. A loader ends its thread's message loop, so it runs on a thread of its own, where
+    ''' Mono reports the ended loader as disposed.
+    ''' </summary>
+    Public Shared Sub RunLoader(ByVal startLoader As Action, ByVal ParamArray steps As Action(Of Form)())
+        Dim failure As Exception = Nothing
+        Dim program As New Threading.Thread(
+            Sub()
+                Try
+                    Using ui As New WindowDriver(steps)
+                        Try
+                            startLoader()
+                        Catch ex As ObjectDisposedException
+                        End Try
+                        ui.AssertDone()
+                    End Using
+                Catch ex As Exception
+                    failure = ex
+                End Try
+            End Sub)
+        program.SetApartmentState(Threading.ApartmentState.STA)
+        program.Start()
+        program.Join()
+        If failure IsNot Nothing Then Throw New Exception("the run failed", failure)
+    End Sub
+
+    ''' <summary>Whether the stand-in of the named program records a start in started.log within 5 seconds.</summary>
+    Public Shared Function WasStarted(ByVal startedLog As String, ByVal name As String) As Boolean
+        For i As Integer = 1 To 50
+            If IO.File.Exists(startedLog) Then Return IO.File.ReadAllText(startedLog).Contains(name)
+            Threading.Thread.Sleep(100)
+        Next
+        Return False
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Ticker.Dispose()
     End Sub

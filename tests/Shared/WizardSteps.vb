@@ -34,4 +34,18 @@ Public Module WizardSteps
         Next
         f.Close()
     End Function
+
+    ''' <summary>
+    ''' Answers the resend-mail dialog as a user does: reads the mail for a while first, so the
+    ''' wizard's login timer sees the new account's stored credentials and closes the wizard under
+    ''' the dialog, then opens the verification link and confirms.
+    ''' </summary>
+    Public Sub VerifyAfterAWhile(ByVal dialog As Form, ByVal service As StorageServiceFixture, ByVal id As String)
+        Dim readUntil As Date = Now.AddSeconds(1.5)
+        Do While Now < readUntil
+            Application.DoEvents()
+        Loop
+        service.OpenVerificationMail(id)
+        dialog.AcceptButton.PerformClick()
+    End Sub
 End Module
