@@ -1,0 +1,101 @@
+Imports BriviNia
+
+''' <summary>Calendar: its loader and wizard against the stand-in storage service.</summary>
+Public Class CalendarTests
+    Implements IClassFixture(Of StorageServiceFixture), IDisposable
+
+    Private Const YoStore As String = StorageServiceFixture.YoStore
+    Private Const Seeded As String = StorageServiceFixture.Seeded
+    Private ReadOnly Service As StorageServiceFixture
+    Private ReadOnly PF As PublicFunction
+    ''' <summary>Where the Calendar program's stand-in records each start.</summary>
+    Private ReadOnly StartedLog As String
+
+    Public Sub New(ByVal service As StorageServiceFixture)
+        Me.Service = service
+        service.ClearSettings()
+        PF = PublicFunction.GetPF(200809170900)
+        StartedLog = IO.Path.Combine(PF.TempFolder, "started.log")
+        IO.File.Delete(StartedLog)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Registry.CurrentUser.DeleteSubKeyTree(YoStore, False)
+    End Sub
+
+    ''' <summary>
+    ''' Runs Calendar from its start, working its windows with steps; returns whether it started
+    ''' the Calendar program. My.Application.Info names the program after the entry assembly, here
+    ''' the test runner, so the loader's thread points it at Calendar's own first.
+    ''' </summary>
+    Private Function RunCalendar(ByVal ParamArray steps As Action(Of Form)()) As Boolean
+        WindowDriver.RunLoader(
+            Sub()
+                Dim calendar As Reflection.Assembly = GetType(CalendarLoader).Assembly
+                Dim app As Object = calendar.GetType("BriviNia.My.MyProject").GetProperty("Application", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+                GetType(ApplicationServices.ApplicationBase).GetField("m_AssemblyInfo", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(app, New ApplicationServices.AssemblyInfo(calendar))
+                Call New CalendarLoader().Show()
+            End Sub, steps)
+        Return WindowDriver.WasStarted(StartedLog, "BriviNia_O")
+    End Function
+
+    <Fact>
+    Public Sub FirstRunSignsInThenStartsTheCalendarProgram()
+        Dim seen As New List(Of String)
+        Dim intro As String = ""
+        Assert.True(RunCalendar(
+            Sub(f)
+                intro = WindowDriver.Find(f, "Label_Title").Text
+                WindowDriver.Click(f, "PictureBox_Next")
+            End Sub,
+            Sub(f) SignIn(f, Seeded, "wrong password"),
+            Sub(f) seen.Add(WindowDriver.Answer(f)),
+            Sub(f) SignIn(f, Seeded, "password1")))
+        Assert.Equal("Calendar", intro)
+        Assert.Equal({PF.GetWording("FormLogin_Label_Loginfail", True)}, seen)
+        Assert.True(PF.CheckFunctionWizardHadRun("CalendarSetting", "Calendar"))
+        Assert.Equal(Seeded, PF.GetUID)
+    End Sub
+
+    <Fact>
+    Public Sub RegisteringChecksTheFieldsThenTheVerificationMail()
+        Dim id As String = "new." & Guid.NewGuid().ToString("N").Substring(0, 8) & "@example.com"
+        Dim seen As New List(Of String)
+        Assert.True(RunCalendar(
+            Sub(f) WindowDriver.Click(f, "PictureBox_Next"),
+            Sub(f) Register(f, Seeded, "password1", "password1"),
+            Sub(f) seen.Add(WindowDriver.Answer(f)),
+            Sub(f) Register(f, id, "password1", "password1"),
+            Sub(dialog) VerifyAfterAWhile(dialog, Service, id)))
+        Assert.Equal({PF.GetWording("dialog_common_ID_repeat", True)}, seen)
+        Assert.Equal(id, PF.GetUID)
+        Assert.True(PF.CheckFunctionWizardHadRun("CalendarSetting", "Calendar"))
+    End Sub
+
+    <Fact>
+    Public Sub ClosingTheWizardStartsNothingAndKeepsItForTheNextRun()
+        Assert.False(RunCalendar(Sub(f) WindowDriver.Click(f, "PictureBox_Close")))
+        Assert.False(PF.CheckFunctionWizardHadRun("CalendarSetting", "Calendar"))
+    End Sub
+
+    <Fact>
+    Public Sub LaterRunsStartTheCalendarProgramAtOnce()
+        PF.SetFunctionWizardHadRun("CalendarSetting", "Calendar", "")
+        Assert.True(RunCalendar())
+    End Sub
+
+    <Fact>
+    Public Sub AStoredUserWithoutAPasswordEndsAtOnce()
+        Dim C As New CRijndael
+        PF.USERID = "Encrypt:" & C.StringEncrypt(C.StringEncrypt(Seeded, ""), PF.GetPC_ID())
+        Assert.False(RunCalendar())
+    End Sub
+
+    <Fact>
+    Public Sub TheWizardIsDraggedByItsTitleOrItsBackground()
+        Dim moved As List(Of Point) = Nothing
+        RunCalendar(Sub(f) moved = DragByTitleAndBackground(f))
+        Assert.Equal({New Point(200, 160), New Point(200, 160)}, moved)
+    End Sub
+
+End Class
