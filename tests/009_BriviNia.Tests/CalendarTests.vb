@@ -58,7 +58,7 @@ Public Class CalendarTests
     End Sub
 
     <Fact>
-    Public Sub RegisteringChecksTheFieldsThenTheVerificationMail()
+    Public Sub RegisteringRefusesATakenIdThenWaitsForTheVerificationMail()
         Dim id As String = "new." & Guid.NewGuid().ToString("N").Substring(0, 8) & "@example.com"
         Dim seen As New List(Of String)
         Assert.True(RunCalendar(
