@@ -739,6 +739,15 @@ Exit1:
 
     Private m_o As System.Drawing.Point
 
+    Private Sub Form2_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        ' The offset from the cursor to the window's corner, kept while the window is dragged.
+        m_o = New System.Drawing.Point(Me.Location.X - MousePosition.X, Me.Location.Y - MousePosition.Y)
+    End Sub
+
+    Private Sub PictureBox_Title_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        Form2_MouseDown(sender, e)
+    End Sub
+
     ''' <summary>
     ''' While the left button is held, the form follows the cursor, keeping the offset m_o.
     ''' </summary>

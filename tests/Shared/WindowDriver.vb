@@ -13,6 +13,8 @@ Public Class WindowDriver
     Private WithEvents Ticker As New Timer With {.Interval = 250}
     Private ReadOnly Deadline As Date = Now.AddSeconds(90)
     Private Pending As Boolean
+    ''' <summary>The windows that a step is still working; the next step waits for another window.</summary>
+    Private ReadOnly Busy As New List(Of Form)
     ''' <summary>What went wrong in a step; the driver then closes every window so the test ends.</summary>
     Private Failure As Exception
 
@@ -29,16 +31,19 @@ Public Class WindowDriver
         If Failure IsNot Nothing OrElse Now > Deadline Then
             If Failure Is Nothing Then Failure = New TimeoutException(top.Text & " still open")
             top.Close()
-        ElseIf Steps.Count > 0 AndAlso top.Visible AndAlso Not Pending Then
+        ElseIf Steps.Count > 0 AndAlso top.Visible AndAlso Not Pending AndAlso Not Busy.Contains(top) Then
             ' The step runs after this tick, so the ticks go on while it waits for a window it opened.
             Dim s As Action(Of Form) = Steps.Dequeue()
             Pending = True
             top.BeginInvoke(New Action(Sub()
                                            Pending = False
+                                           Busy.Add(top)
                                            Try
                                                s(top)
                                            Catch ex As Exception
                                                Failure = ex
+                                           Finally
+                                               Busy.Remove(top)
                                            End Try
                                        End Sub))
         End If
@@ -67,7 +72,7 @@ Public Class WindowDriver
 
     ''' <summary>Raises one of the control's events through its protected On... method.</summary>
     Public Shared Sub Raise(ByVal c As Control, ByVal onMethod As String, ByVal e As EventArgs)
-        GetType(Control).GetMethod(onMethod, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {e})
+        c.GetType().GetMethod(onMethod, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {e})
     End Sub
 
     ''' <summary>
@@ -105,6 +110,20 @@ Public Class WindowDriver
         Next
         Return False
     End Function
+
+    ''' <summary>
+    ''' Puts the browser stand-in on this process's PATH under each address, so that a program opening
+    ''' one of them records it in started.log (Mono looks an address up as a program on PATH).
+    ''' </summary>
+    Public Shared Sub LinkBrowser(ByVal ParamArray urls As String())
+        Dim web As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "web")
+        Dim browser As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../stubs/browser/browser"))
+        For Each url As String In urls
+            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(web & "/" & url))
+            Process.Start(New ProcessStartInfo("ln", "-sf """ & browser & """ """ & web & "/" & url & """") With {.UseShellExecute = False}).WaitForExit()
+        Next
+        If Not Environment.GetEnvironmentVariable("PATH").StartsWith(web) Then Environment.SetEnvironmentVariable("PATH", web & ":" & Environment.GetEnvironmentVariable("PATH"))
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Ticker.Dispose()
