@@ -12,8 +12,7 @@ Public Class WindowDriver
     Private ReadOnly Steps As New Queue(Of Action(Of Form))
     Private WithEvents Ticker As New Timer With {.Interval = 250}
     Private ReadOnly Deadline As Date = Now.AddSeconds(90)
-    Private Pending As Boolean
-    ''' <summary>The windows that a step is still working; the next step waits for another window.</summary>
+    ''' <summary>The windows that a step is about to work or still works; the next step waits for another window.</summary>
     Private ReadOnly Busy As New List(Of Form)
     ''' <summary>What went wrong in a step; the driver then closes every window so the test ends.</summary>
     Private Failure As Exception
@@ -31,13 +30,11 @@ Public Class WindowDriver
         If Failure IsNot Nothing OrElse Now > Deadline Then
             If Failure Is Nothing Then Failure = New TimeoutException(top.Text & " still open")
             top.Close()
-        ElseIf Steps.Count > 0 AndAlso top.Visible AndAlso Not Pending AndAlso Not Busy.Contains(top) Then
+        ElseIf Steps.Count > 0 AndAlso top.Visible AndAlso Not Busy.Contains(top) Then
             ' The step runs after this tick, so the ticks go on while it waits for a window it opened.
             Dim s As Action(Of Form) = Steps.Dequeue()
-            Pending = True
+            Busy.Add(top)
             top.BeginInvoke(New Action(Sub()
-                                           Pending = False
-                                           Busy.Add(top)
                                            Try
                                                s(top)
                                            Catch ex As Exception
