@@ -209,8 +209,8 @@ Public Class PublicFunction
 
     ''' <summary>
     ''' A 16-character machine id: the first disk's PNPDeviceID, or the ProcessorId when the disk
-    ''' query fails, its last 16 characters or repeated up to 16. The outer key of the stored
-    ''' credentials.
+    ''' query fails, its last 16 characters or repeated up to 16; "" when WMI gives neither (Mono),
+    ''' as the engine's pcid. The outer key of the stored credentials.
     ''' </summary>
     Public Function GetPC_ID() As String
         If PC_ID IsNot Nothing Then Return PC_ID
@@ -231,8 +231,7 @@ Public Class PublicFunction
         End Try
         If id.Length > 16 Then
             id = id.Substring(id.Length - 16, 16)
-        ElseIf id.Length < 16 Then
-            If id.Length = 0 Then id = "0"
+        ElseIf id.Length > 0 And id.Length < 16 Then
             Do Until id.Length >= 16
                 id = id & id
             Loop

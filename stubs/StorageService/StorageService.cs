@@ -2,27 +2,40 @@
 // HttpListener server on http://127.0.0.1:<port>/ answering the service's XML-over-POST calls.
 // Each request body is an XML element named after the operation; the answer is an element of
 // the same name whose first child is <status> ("0" = OK). Passwords travel as the MD5 hex of the
-// lower-case password, names in <find> as Base64 of UTF-8.
+// lower-case password, names in <find> as Base64 of UTF-8. A body that is not XML is encrypted
+// as the engine's SimpleEncrypt does it on http:// (obsaZaDLL's CRijndael, built-in key); its
+// answer goes back encrypted the same way.
 //
 // State lives in the data folder given on the command line:
 //   accounts/<id>.txt   name=value lines: password, verified, code, otp, package, capacity (MB),
-//                       expire, maxbackuppc. Set otp= to make sign-in ask for that one-time code.
+//                       expire, maxbackuppc, bonus (1 once the referral bonus is applied). Set otp=
+//                       to make sign-in ask for that one-time code.
+//   accounts/<id>.lost  ids of files the service has lost, one a line, until the client gives them up
 //   accounts/<id>.ids   "<folder or file id><TAB><path under storage/<id>>" for every id handed out
 //   tokens/<token>      the user id the token was given to
 //   storage/<id>/sync   the MySyncFolder root (id -5), storage/<id>/backup the backup root (-3, 0)
+//                       holding a folder for each computer backed up, at most maxbackuppc of them
 // A registration creates an unverified account and prints the verification mail as a link that
 // verifies the account when opened. The auto-account check always refuses (returnstate 2).
 //
 // Usage: StorageService.exe <data folder> [--port N] [--account id:password]...
 // Seeded accounts are verified. On start it points this user's servicePortalURL at itself.
+// The engine signs in at that address with https:// in place of http://, so the port takes both:
+// a connection that opens with TLS is decrypted with localhost.pfx (a self-signed certificate for
+// 127.0.0.1, which the service adds to this user's Mono trust store with cert-sync on start).
 using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Net;
+using System.Net.Security;
+using System.Net.Sockets;
 using System.Security.Cryptography;
+using System.Security.Cryptography.X509Certificates;
 using System.Text;
 using System.Text.RegularExpressions;
+using System.Threading;
+using System.Threading.Tasks;
 using System.Xml.Linq;
 using Microsoft.Win32;
 
@@ -52,13 +65,56 @@ namespace StorageService
                 }
             }
             BaseURL = "http://127.0.0.1:" + port;
+            var free = new TcpListener(IPAddress.Loopback, 0);
+            free.Start();
+            int innerPort = ((IPEndPoint)free.LocalEndpoint).Port;
+            free.Stop();
             var listener = new HttpListener();
-            listener.Prefixes.Add(BaseURL + "/");
+            listener.Prefixes.Add("http://127.0.0.1:" + innerPort + "/");
             listener.Start();
+            var front = new TcpListener(IPAddress.Loopback, port);
+            front.Start();
+            var certificate = new X509Certificate2(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "localhost.pfx"), "");
+            Directory.CreateDirectory(Data);
+            File.WriteAllText(Path.Combine(Data, "localhost.pem"), "-----BEGIN CERTIFICATE-----\n"
+                + Convert.ToBase64String(certificate.Export(X509ContentType.Cert), Base64FormattingOptions.InsertLineBreaks) + "\n-----END CERTIFICATE-----\n");
+            System.Diagnostics.Process.Start("cert-sync", "--quiet --user \"" + Path.Combine(Data, "localhost.pem") + "\"").WaitForExit();
+            new Thread(() =>
+            {
+                while (true)
+                {
+                    TcpClient client = front.AcceptTcpClient();
+                    new Thread(() => Relay(client, innerPort, certificate)).Start();
+                }
+            }) { IsBackground = true }.Start();
             using (RegistryKey key = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\OBSAZA\OmniStore\YoStore"))
                 key.SetValue("servicePortalURL", BaseURL);
             Console.WriteLine("Storage service stand-in listening on " + BaseURL + "/, data in " + Data);
             while (true) Serve(listener.GetContext());
+        }
+
+        // Hands a connection to the HttpListener, decrypting it first when it opens with TLS.
+        static void Relay(TcpClient client, int innerPort, X509Certificate2 certificate)
+        {
+            try
+            {
+                using (client)
+                using (var inner = new TcpClient("127.0.0.1", innerPort))
+                {
+                    Stream stream = client.GetStream();
+                    byte[] first = new byte[1];
+                    if (client.Client.Receive(first, SocketFlags.Peek) == 1 && first[0] == 0x16)
+                    {
+                        var tls = new SslStream(stream);
+                        tls.AuthenticateAsServer(certificate);
+                        stream = tls;
+                    }
+                    Task.WaitAny(stream.CopyToAsync(inner.GetStream()), inner.GetStream().CopyToAsync(stream));
+                }
+            }
+            catch (Exception)
+            {
+            }
         }
 
         static void Serve(HttpListenerContext context)
@@ -72,8 +128,11 @@ namespace StorageService
                 else
                 {
                     string body = new StreamReader(context.Request.InputStream, Encoding.UTF8).ReadToEnd();
+                    bool encrypted = body != "" && !body.TrimStart().StartsWith("<");
+                    if (encrypted) body = new obsaZaDLL.CRijndael().StringDecrypt(body, "");
                     XElement answer = body == "" ? null : Handle(path, XElement.Parse(body));
                     reply = answer == null ? null : answer.ToString(SaveOptions.DisableFormatting);
+                    if (encrypted && reply != null) reply = new obsaZaDLL.CRijndael().StringEncrypt(reply, "");
                 }
             }
             catch (Exception ex)
@@ -129,6 +188,40 @@ namespace StorageService
                         Dictionary<string, string> account = LoadAccount(id);
                         if (account == null || account["verified"] == "1") return Answer(r, "2");
                         SendVerificationMail(id, account["code"]);
+                        return Answer(r, "0");
+                    }
+                case "/member/applyrefereebonus/":
+                    {
+                        Dictionary<string, string> account = LoadAccount(id);
+                        string bonus;
+                        if (account == null || account["password"] != (string)r.Element("password")) return Answer(r, "2");
+                        if (account.TryGetValue("bonus", out bonus) && bonus == "1") return Answer(r, "250");
+                        account["bonus"] = "1";
+                        SaveAccount(id, account);
+                        return Answer(r, "0");
+                    }
+                case "/folder/initbackup/":
+                    {
+                        string user = TokenUser(r);
+                        if (user == null) return Answer(r, "2");
+                        string name = Encoding.UTF8.GetString(Convert.FromBase64String((string)r.Element("display")));
+                        string folder = Path.Combine(Storage(user), "backup", name);
+                        if (!Directory.Exists(folder) && Directory.GetDirectories(Path.Combine(Storage(user), "backup")).Length >= int.Parse(LoadAccount(user)["maxbackuppc"]))
+                            return Answer(r, "241");
+                        Directory.CreateDirectory(folder);
+                        return Answer(r, "0", new XElement("scrip", "system.new"), new XElement("id", EntryId(user, Path.Combine("backup", name))));
+                    }
+                case "/file/getlostfiles/":
+                    {
+                        string user = TokenUser(r);
+                        if (user == null) return Answer(r, "2");
+                        return Answer(r, "0", LostFiles(user).Select(f => new XElement("file", new XElement("id", f))));
+                    }
+                case "/file/setclientunrecoverablefiles/":
+                    {
+                        string user = TokenUser(r);
+                        if (user == null) return Answer(r, "2");
+                        File.WriteAllLines(AccountFile(user, ".lost"), LostFiles(user).Where(f => f != (string)r.Element("fileid")));
                         return Answer(r, "0");
                     }
                 case "/member/selfactivation/":
@@ -198,6 +291,11 @@ namespace StorageService
         static string Storage(string id)
         {
             return Path.Combine(Data, "storage", id);
+        }
+
+        static string[] LostFiles(string user)
+        {
+            return File.Exists(AccountFile(user, ".lost")) ? File.ReadAllLines(AccountFile(user, ".lost")) : new string[0];
         }
 
         static long FolderSize(string folder)

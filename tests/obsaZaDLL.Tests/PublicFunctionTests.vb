@@ -40,7 +40,6 @@ Public Class PublicFunctionTests
         Assert.Equal("someone@example.com", PF.GetUID)
         Assert.False(PF.USERID_Is_Null Or PF.userPassword_Is_Null)
         Assert.False(PF.UserIdIsAutoAccount)
-        Assert.Equal(16, PF.GetPC_ID().Length)
         Using rk As RegistryKey = Registry.CurrentUser.OpenSubKey(YoStore)
             Assert.Equal(UID, rk.GetValue("USERID"))
         End Using

@@ -20,7 +20,7 @@ using System.Threading;
 
 using System.Resources;
 
-using RalvoRio.Lorravel;
+using RalvoRio.Yostore;
 
 using Obsaza.Utility;
 
@@ -569,7 +569,7 @@ namespace RalvoRio {
 
 		private void resetMySyncFolderChangeSeq()
 		{
-			RegistryKey regChangeSeq = Registry.CurrentUser.CreateSubKey(  "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\ChangeSeq");
+			RegistryKey regChangeSeq = Registry.CurrentUser.CreateSubKey(  "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\ChangeSeq");
 			regChangeSeq.SetValue("MySyncFolder" ,"");
 			regChangeSeq.Close();
 			regChangeSeq=null;
@@ -629,7 +629,7 @@ namespace RalvoRio {
 					webReq.Method="GET";
 				}
 
-				RegistryKey regTmp=Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel");
+				RegistryKey regTmp=Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
 				regTmp.SetValue("SystemTrayStatus", System.DateTime.Now.Year+"/"+System.DateTime.Now.Month+"/"+System.DateTime.Now.Day+" "+System.DateTime.Now.Hour+":"+System.DateTime.Now.Minute+":"+System.DateTime.Now.Second);
 				try {
 					bw=Convert.ToInt32( (string)regTmp.GetValue("UploadSpeedInKbps") );
@@ -859,7 +859,7 @@ namespace RalvoRio {
 				debugLog("INFO", "command mode = "+commandMode);
 
 
-				RegistryKey hKeyB17520=Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel");
+				RegistryKey hKeyB17520=Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
 
 				servicePortalURL=(string)hKeyB17520.GetValue("servicePortalURL");
 				if(servicePortalURL==null)servicePortalURL="https://portal.example";
@@ -912,7 +912,7 @@ namespace RalvoRio {
 
 
 
-				hKeyB17520=Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				hKeyB17520=Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				// if invalid backup setting then reinit
 				if((string)hKeyB17520.GetValue("AWSEnable")==null) {
 					debugLog("INFO",  "Can't find AWSEnable" );
@@ -1258,7 +1258,7 @@ namespace RalvoRio {
 				DBPath=logpath +"\\client.db";
 
 
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
 				string aNewDBneedload=(string)regTmp.GetValue("Upgarage");
 				debugLog("INFO","Upgarage:"+aNewDBneedload);
 				try
@@ -1270,7 +1270,7 @@ namespace RalvoRio {
 						if(File.Exists(DBPath))
 						{
 							debugLog("INFO", "DB file found:" + DBPath );
-							regTmp=Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting\\BackupRule");
+							regTmp=Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting\\BackupRule");
 
 							SetConnection();
 							sql_con.Open();
@@ -1295,13 +1295,13 @@ namespace RalvoRio {
 
 							debugLog("INFO", "BackupRule upgraded" );
 
-							regTmp=Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+							regTmp=Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 							try {
 							regTmp.DeleteSubKeyTree("BackupExcluRule");
 							}
 							catch {
 							}
-							regTmp=Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting\\BackupExcluRule");
+							regTmp=Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting\\BackupExcluRule");
 
 							SetConnection();
 							sql_con.Open();
@@ -1456,7 +1456,7 @@ namespace RalvoRio {
 
 		private void updateOnProcessingFileValue(string key, string name, string value) {
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\Stat\\" + key);
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\Stat\\" + key);
 				if(value=="")regTmp.SetValue(name ,"" );
 				else regTmp.SetValue(name ,value );
 				regTmp=null;
@@ -1597,9 +1597,9 @@ namespace RalvoRio {
 
 				try {
 
-					RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" +userID +"\\BackupSetting\\SyncRule\\Normal");
+					RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" +userID +"\\BackupSetting\\SyncRule\\Normal");
 					string[] normalArry=regTmp.GetValueNames();
-					RegistryKey regMisc  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" +userID +"\\BackupSetting\\SyncRule\\Misc");
+					RegistryKey regMisc  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" +userID +"\\BackupSetting\\SyncRule\\Misc");
 					string[] miscArry=regMisc.GetValueNames();
 					debugLog("INFO", "normal items:"+Convert.ToString( normalArry.Length) );
 					debugLog("INFO", "misc items:"+Convert.ToString( miscArry.Length ) );
@@ -1705,7 +1705,7 @@ namespace RalvoRio {
 
 		private void setRegistryExcluRules(string type, string key) {
 			
-			RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupExcluRule");
+			RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupExcluRule");
 			regTmp.SetValue(key,type);
 			regTmp=null;
 
@@ -1713,7 +1713,7 @@ namespace RalvoRio {
 
 		private void clearRegistryExcluRules() {
 			
-			RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupExcluRule");
+			RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupExcluRule");
 			string[] value=regTmp.GetValueNames();
 			for(int i=0;i<value.Length;i++) {
 				regTmp.DeleteValue(value[i],false);
@@ -1725,7 +1725,7 @@ namespace RalvoRio {
 		private void clearRegistryRules(string type)
 		{
 			
-			RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupRule");
+			RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupRule");
 			string[] value=regTmp.GetValueNames();
 			for(int i=0;i<value.Length;i++) {
 				if((string)regTmp.GetValue(value[i])==type) regTmp.DeleteValue(value[i],false);
@@ -1735,7 +1735,7 @@ namespace RalvoRio {
 
 		private void setRegistryRules(string type,string key) {
 			
-			RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupRule");
+			RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupRule");
 			regTmp.SetValue(key,type);
 			regTmp=null;
 
@@ -1750,10 +1750,10 @@ namespace RalvoRio {
 					if(path==backupExcludeFolderLocalPathList[i]) {
 						// clear exclude rule from both registry
 						try {
-							RegistryKey regTmp2  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupExcluRule");
+							RegistryKey regTmp2  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupExcluRule");
 							regTmp2.DeleteValue(path+"\\");
 							regTmp2=null;
-							regTmp2  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting\\BackupExcluRule");
+							regTmp2  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting\\BackupExcluRule");
 							regTmp2.DeleteValue(path+"\\");
 							regTmp2=null;
 							break;
@@ -1771,7 +1771,7 @@ namespace RalvoRio {
 		
 		private string getMachineName() {
 			try {
-				RegistryKey regComptuerName  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regComptuerName  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				string retComputer=(string)regComptuerName.GetValue("ComputerNickname");
 				regComptuerName=null;
 				if(retComputer==null) {
@@ -1814,7 +1814,7 @@ namespace RalvoRio {
 
 
 
-				RegistryKey regSchedule  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regSchedule  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 
 				try {
 					backupDay=(string)regSchedule.GetValue("BackupDay");
@@ -1876,7 +1876,7 @@ namespace RalvoRio {
 					backupExcludeFolderListCount=0;
 
 					clearRegistryExcluRules();
-					regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting\\BackupExcluRule");
+					regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting\\BackupExcluRule");
 					string[] value=regTmp.GetValueNames();
 					for(int i=0;i<value.Length;i++) {
 						backupExcludeFolderLocalPathList[i]=value[i];
@@ -1906,7 +1906,7 @@ namespace RalvoRio {
 					debugLog("INFO",  "load RuleTable." );
 					backupFolderListCount=0;
 					clearRegistryRules("0");
-					regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting\\BackupRule");
+					regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting\\BackupRule");
 					string[] value=regTmp.GetValueNames();
 					for(int i=0;i<value.Length;i++) {
 						debugLog("INFO",  "Add Rule: "+value[i]);
@@ -1984,7 +1984,7 @@ namespace RalvoRio {
 					scrip="";
 				}
 				else if(tmpString.IndexOf("<status>241</status>")!=-1) {
-					RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+					RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 					regTmp.SetValue("PCOverLimit","1" );
 					regTmp=null;
 					debugLog("Error", "initBackupFolder: Backuped computers exceed limits!" );
@@ -2091,7 +2091,7 @@ namespace RalvoRio {
 		private string getLastDownloadFile() {
 			try {
 				string value="";
-				RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting\\");
+				RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting\\");
 				value=(string)regTmp.GetValue("LastDownloadFile");
 				regTmp=null;
 				return value;
@@ -2476,7 +2476,7 @@ namespace RalvoRio {
 		{
 			RegistryKey hKeyB17520;
 			string value="";
-			hKeyB17520=Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\Stat\\"+key );
+			hKeyB17520=Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\Stat\\"+key );
 			value=(string)hKeyB17520.GetValue(name);
 			hKeyB17520=null;
 			return value;
@@ -2719,7 +2719,7 @@ namespace RalvoRio {
 
 		private void setDBNeedReload(string status) {
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				regTmp.SetValue("DBNeedReload" ,status );
 				regTmp=null;
 			}
@@ -2729,7 +2729,7 @@ namespace RalvoRio {
 
 		private void setHasBackupNowItem(string status) {
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				regTmp.SetValue("HasBackupNowItem" ,status );
 				regTmp=null;
 			}
@@ -2740,7 +2740,7 @@ namespace RalvoRio {
 
 		private void setPCFolderID(string value) {
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				regTmp.SetValue("PCFolderID",value);
 				regTmp=null;
 			}
@@ -2751,7 +2751,7 @@ namespace RalvoRio {
 		private string getPCFolderID() {
 			string ret="";
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				ret=(string)regTmp.GetValue("PCFolderID");
 				regTmp=null;
 				return ret;
@@ -2763,7 +2763,7 @@ namespace RalvoRio {
 
 		private void setTrayOK(string value) {
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				regTmp.SetValue("TrayOK" ,value );
 				regTmp=null;
 			}
@@ -2774,7 +2774,7 @@ namespace RalvoRio {
 		private string getTrayOK() {
 			string ret="";
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				ret=(string)regTmp.GetValue("TrayOK");
 				regTmp=null;
 				if(ret==null) ret="";
@@ -2790,7 +2790,7 @@ namespace RalvoRio {
 
 		private void setServiceGateway(string value) {
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
 				regTmp.SetValue("serviceGatewayURL",value);
 				regTmp=null;
 			}
@@ -2802,7 +2802,7 @@ namespace RalvoRio {
 
 		private void setToken(string token) {
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				if(token=="") regTmp.SetValue("Token" ,"" );
 				else regTmp.SetValue("Token" ,enc.StringEncrypt(token) );
 				regTmp=null;
@@ -2814,7 +2814,7 @@ namespace RalvoRio {
 		private string getToken( bool isDecode) {
 			string ret="";
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				if(isDecode) ret = enc.StringDecrypt( (string)regTmp.GetValue("Token"));
 				else ret=(string)regTmp.GetValue("Token");
 				regTmp=null;
@@ -2827,7 +2827,7 @@ namespace RalvoRio {
 		private string getSyncOnly() {
 			string ret="";
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\");
 				ret=(string)regTmp.GetValue("SyncOnly");
 				regTmp.Close();
 				regTmp=null;
@@ -2843,7 +2843,7 @@ namespace RalvoRio {
 		private string getDBNeedReload() {
 			string hasBackupNowItem="";
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				hasBackupNowItem=(string)regTmp.GetValue("DBNeedReload");
 				regTmp=null;
 			}
@@ -2855,7 +2855,7 @@ namespace RalvoRio {
 		private string getGetStat() {
 			string getStat="";
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				getStat=(string)regTmp.GetValue("GetStat");
 				regTmp=null;
 			}
@@ -2868,7 +2868,7 @@ namespace RalvoRio {
 		private string getAutomation(string type) {
 			string getStat="";
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				getStat=(string)regTmp.GetValue(type);
 				regTmp=null;
 			}
@@ -2880,7 +2880,7 @@ namespace RalvoRio {
 
 		private void setBackupEnable(bool enabled) {
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				if(enabled==false)regTmp.SetValue("AWSEnable" ,"0" ); else regTmp.SetValue("AWSEnable" ,"1" );
 				regTmp=null;
 			}
@@ -2890,7 +2890,7 @@ namespace RalvoRio {
 
 		private void setOldAWSServiceEnable(bool enabled) {
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				if(enabled==false)regTmp.SetValue("OldAWSEnable" ,"0" ); else regTmp.SetValue("OldAWSEnable" ,"1" );
 				regTmp=null;
 			}
@@ -2900,7 +2900,7 @@ namespace RalvoRio {
 
 		private string getOldAWSEnablee() {
 			string ret="";
-			RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+			RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 			ret=(string)regTmp.GetValue("OldAWSEnable");
 			regTmp=null;
 			return ret;
@@ -2909,7 +2909,7 @@ namespace RalvoRio {
 		private string getBackupEnable() {
 			string ret="";
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				ret=(string)regTmp.GetValue("AWSEnable");
 				regTmp=null;
 			}
@@ -2930,7 +2930,7 @@ namespace RalvoRio {
 		private bool getRealBackEnable() {
 			bool ret=false;
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				string ret2;
 				ret2=(string)regTmp.GetValue("BackupEnable");
 				if(ret2!=null) {
@@ -2948,7 +2948,7 @@ namespace RalvoRio {
 
 		private void setRealBackEnable(bool enabled) {
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				if(enabled==false) regTmp.SetValue("BackupEnable" ,"0" ); else regTmp.SetValue("BackupEnable" ,"1" );
 				regTmp.Close();
 				regTmp=null;
@@ -2961,7 +2961,7 @@ namespace RalvoRio {
 		private string getDisableSync() {
 			string ret="";
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				ret=(string)regTmp.GetValue("DisableSync");
 				regTmp.Close();
 				regTmp=null;
@@ -2977,7 +2977,7 @@ namespace RalvoRio {
 		private string getNoNeedWin7ShortCut() {
 			string ret="";
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				ret=(string)regTmp.GetValue("NoNeedWin7ShortCut");
 				regTmp.Close();
 				regTmp=null;
@@ -2989,7 +2989,7 @@ namespace RalvoRio {
 
 		private void setDisableSync(string value) {
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				regTmp.SetValue("DisableSync",value);
 				regTmp.Close();
 				regTmp=null;
@@ -3001,7 +3001,7 @@ namespace RalvoRio {
 		private string getStatus(string name) {
 			string ret="";
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\Stat");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\Stat");
 				ret=(string)regTmp.GetValue(name);
 				regTmp.Close();
 				regTmp=null;
@@ -3014,7 +3014,7 @@ namespace RalvoRio {
 		private string getHasBackupNowItem() {
 			string hasBackupNowItem="";
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				hasBackupNowItem=(string)regTmp.GetValue("HasBackupNowItem");
 				regTmp.Close();
 				regTmp=null;
@@ -3039,7 +3039,7 @@ namespace RalvoRio {
 
 		private string getBackupSettingValue(string name) {
 			string value;
-			RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+			RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 			value=(string)regTmp.GetValue(name);
 			regTmp.Close();
 			regTmp=null;
@@ -3048,7 +3048,7 @@ namespace RalvoRio {
 		}
 
 		private void setBackupSettingValue(string name,string value) {
-			RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+			RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 			regTmp.SetValue(name ,value);
 			regTmp.Close();
 			regTmp=null;
@@ -3056,7 +3056,7 @@ namespace RalvoRio {
 		}
 
 		private void setLocalFileSystemChangeFlag(string value) {
-			RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+			RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 			regTmp.SetValue("LocalFileSystemChange" ,value);
 			regTmp.Close();
 			regTmp=null;
@@ -3065,7 +3065,7 @@ namespace RalvoRio {
 
 		private string getStatValue(string name) {
 			string value;
-			RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\Stat");
+			RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\Stat");
 			value=(string)regTmp.GetValue(name);
 			regTmp.Close();
 			regTmp=null;
@@ -3073,7 +3073,7 @@ namespace RalvoRio {
 		}
 
 		private void setStatValue(string name,string value) {
-			RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\Stat");
+			RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\Stat");
 			regTmp.SetValue(name ,value);
 			regTmp.Close();
 			regTmp=null;
@@ -3085,7 +3085,7 @@ namespace RalvoRio {
 
 				syncScanTimer.Enabled = false;
 
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				if((string)regTmp.GetValue("SyncScanInterval")==null) syncScanInterval = 30;
 				else {
 					try {
@@ -3238,7 +3238,7 @@ namespace RalvoRio {
 		{
 			try
 			{
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\Stat");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\Stat");
 				if(status=="")regTmp.SetValue(type ,"" );
 				else regTmp.SetValue(type ,status );
 				regTmp.Close();
@@ -3255,7 +3255,7 @@ namespace RalvoRio {
 
 		private void sendBubbleMessage(string message) {
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\");
 				regTmp.SetValue("NewPop",message );
 				regTmp.Close();
 				regTmp=null;
@@ -3275,7 +3275,7 @@ namespace RalvoRio {
 			try {
 				RegistryKey s17520;
 				string value="";
-				s17520      		= Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel");
+				s17520      		= Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
 				value=(string)s17520.GetValue("PRODUCT_NAME");
 				return value;
 			}
@@ -3288,7 +3288,7 @@ namespace RalvoRio {
 			try {
 				RegistryKey s17520;
 				string value="";
-				s17520      		= Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel");
+				s17520      		= Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
 				value=(string)s17520.GetValue("CurrentUser");
 				if(value==null)value="";
 				s17520.Close();
@@ -3364,7 +3364,7 @@ namespace RalvoRio {
 
 				if(this.getCurrentUser()=="") { // logout
 					debugLog("INFO","userid = null, set userID, userPassword is null and exit application!"); // leave
-					RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel");
+					RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
 					regTmp.SetValue("USERPASSWORD","" );
 					regTmp.SetValue("USERID" ,"" );
 					regTmp.Close();
@@ -3487,7 +3487,7 @@ namespace RalvoRio {
 									debugLog("INFO", "id/pwd fail(2 or 5) , reset pwd to null" );
 									try {
 
-										RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel");
+										RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
 										regTmp.SetValue("USERPASSWORD","" );
 										clearLTINFO();
 										regTmp.Close();
@@ -3502,7 +3502,7 @@ namespace RalvoRio {
 									if(handleAAA.lastTokenString!="")
 										clearLTINFO();
 									else {
-										RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel");
+										RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
 										regTmp.SetValue("USERPASSWORD","" );
 										regTmp.SetValue("CurrentUser" ,"" );
 										regTmp.Close();
@@ -3644,7 +3644,7 @@ namespace RalvoRio {
 		private void moveOldSyncFiles()
 		{
 			try {
-				RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey(  "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\ChangeSeq");
+				RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey(  "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\ChangeSeq");
 				regTmp.SetValue("MySyncFolder" ,lastChangeSeq);
 				regTmp.Close();
 				regTmp=null;
@@ -3669,7 +3669,7 @@ namespace RalvoRio {
 		private void createMySyncFolderShortCut()
 		{
 			try {
-				RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey(  "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupSetting");
+				RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey(  "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				string quickStart=(string)regTmp.GetValue("CreateMySyncFolderShortcut" );
 				regTmp.Close();
 				regTmp=null;
@@ -3708,7 +3708,7 @@ namespace RalvoRio {
 		private string[] findBackupNowItems() {
 			string[] value= new string[1];
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupNow");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupNow");
 				value=regTmp.GetValueNames();
 				regTmp.Close();
 				regTmp=null;
@@ -3722,7 +3722,7 @@ namespace RalvoRio {
 		private void deleteBackupNowItems() {
 			string[] value= new string[1];
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID + "\\BackupNow");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupNow");
 				value=regTmp.GetValueNames();
 				for(int i=0;i<value.Length;i++) {
 					regTmp.DeleteValue(value[i]);
@@ -3736,7 +3736,7 @@ namespace RalvoRio {
 
 		private string GetUid(string pcid) {
 			try {
-				RegistryKey regTmp              = Registry.CurrentUser.CreateSubKey(  "Software\\OBSAZA\\OmniStore\\LorraVel");
+				RegistryKey regTmp              = Registry.CurrentUser.CreateSubKey(  "Software\\OBSAZA\\OmniStore\\YoStore");
 				String userid = RegistryDecode(pcid, (String) regTmp.GetValue("USERID"));
 				return userid;
 			}
@@ -3747,7 +3747,7 @@ namespace RalvoRio {
 
 		private string GetPwd(string pcid) {
 			try {
-				RegistryKey regTmp              =Registry.CurrentUser.CreateSubKey(   "Software\\OBSAZA\\OmniStore\\LorraVel"  );
+				RegistryKey regTmp              =Registry.CurrentUser.CreateSubKey(   "Software\\OBSAZA\\OmniStore\\YoStore"  );
 				String password = RegistryDecode(pcid, (String) regTmp.GetValue("USERPASSWORD"));
 				return password;
 			}
@@ -3759,7 +3759,7 @@ namespace RalvoRio {
 
 		private string GetLTINFO(string pcid) {
 			try {
-				RegistryKey regTmp              =Registry.CurrentUser.CreateSubKey(   "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID);
+				RegistryKey regTmp              =Registry.CurrentUser.CreateSubKey(   "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID);
 				String ltinfo = RegistryDecode(pcid, (String) regTmp.GetValue("LTINFO"));
 				return ltinfo;
 			}
@@ -3770,7 +3770,7 @@ namespace RalvoRio {
 
 		private void clearLTINFO() {
 			try {
-				RegistryKey regTmp              =Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID  );
+				RegistryKey regTmp              =Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore\\" + userID  );
 				regTmp.SetValue("LTINFO" ,"");
 			}
 			catch {
@@ -3781,8 +3781,8 @@ namespace RalvoRio {
 			try{
 
 				RegistryKey regTmp;
-				if(isBackup)regTmp              = Registry.CurrentUser.CreateSubKey(  "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID  +"\\ProblemFiles\\Backup");
-				else regTmp              = Registry.CurrentUser.CreateSubKey(  "Software\\OBSAZA\\OmniStore\\LorraVel\\" + userID  +"\\ProblemFiles\\Sync");
+				if(isBackup)regTmp              = Registry.CurrentUser.CreateSubKey(  "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID  +"\\ProblemFiles\\Backup");
+				else regTmp              = Registry.CurrentUser.CreateSubKey(  "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID  +"\\ProblemFiles\\Sync");
 				regTmp.SetValue(fullPath ,DateTime.Now+"|"+status );
 				regTmp.Close();
 				regTmp=null;
@@ -3797,7 +3797,7 @@ namespace RalvoRio {
 
 		public void PutUidPwd( String uid, String pwd, String pcid) {
 			try {
-				RegistryKey regTmp              = Registry.CurrentUser.CreateSubKey(  "Software\\OBSAZA\\OmniStore\\LorraVel");
+				RegistryKey regTmp              = Registry.CurrentUser.CreateSubKey(  "Software\\OBSAZA\\OmniStore\\YoStore");
 				regTmp.SetValue("USERID" ,"Encrypt:"+enc.StringEncrypt(enc.StringEncrypt(uid),pcid ));
 				regTmp.SetValue("USERPASSWORD" ,"Encrypt:"+enc.StringEncrypt(enc.StringEncrypt(pwd),pcid ));
 				regTmp.SetValue("REMIDPWD" ,"1" );
@@ -3827,7 +3827,7 @@ namespace RalvoRio {
 
 		private string LanguageSetCheck() {
 			string languageString="";
-			languageString=(string)Registry.CurrentUser.OpenSubKey("Software\\OBSAZA\\OmniStore\\LorraVel").GetValue("UserLanguage", "");
+			languageString=(string)Registry.CurrentUser.OpenSubKey("Software\\OBSAZA\\OmniStore\\YoStore").GetValue("UserLanguage", "");
 			if(languageString==""||languageString==null) {
 				// change to default language form registry for webstorage
 				languageString=(string)Registry.CurrentUser.OpenSubKey(@"Software\Microsoft\Internet Explorer\International").GetValue("AcceptLanguage", "");

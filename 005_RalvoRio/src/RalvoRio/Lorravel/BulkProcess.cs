@@ -16,7 +16,7 @@ using System.Security.Principal;
 using System.Security.AccessControl;
 using System.Web;
 
-namespace RalvoRio.Lorravel
+namespace RalvoRio.Yostore
 {
     internal partial class BulkProcess
     {

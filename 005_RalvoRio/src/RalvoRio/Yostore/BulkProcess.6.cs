@@ -5,7 +5,6 @@ using System.Xml;
 using log4net;
 using log4net.Config;
 using Microsoft.Win32;
-using MBS;
 using Obsaza.Utility;
 
 namespace RalvoRio.Yostore

@@ -10,7 +10,6 @@ using Obsaza.Utility;
 using System.Threading;
 using System.Diagnostics;
 using System.Data;
-using SimpleAES64Lib;
 using RalvoRio.Yostore;
 using Microsoft.VisualBasic.Devices;
 using Microsoft.VisualBasic.Logging;

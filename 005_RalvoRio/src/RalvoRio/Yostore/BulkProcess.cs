@@ -26,12 +26,12 @@ namespace RalvoRio.Yostore
         private FileInfo sync;
         private LOGCONFIG config;
         public bool triggerBackupStatus;
-        private static object locker1;
-        private static object locker3;
-        private static object lockerBigPacker;
-        private static object lockerCalendar;
-        private static object lockerBookmark;
-        private static object lockerBackupNow;
+        private static object locker1 = new object();
+        private static object locker3 = new object();
+        private static object lockerBigPacker = new object();
+        private static object lockerCalendar = new object();
+        private static object lockerBookmark = new object();
+        private static object lockerBackupNow = new object();
         private long lastActionTime;
         private long lastActionDelta;
         private long lastActionLength;
