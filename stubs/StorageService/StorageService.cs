@@ -15,6 +15,7 @@
 //   tokens/<token>      the user id the token was given to
 //   storage/<id>/sync   the MySyncFolder root (id -5), storage/<id>/backup the backup root (-3, 0)
 //                       holding a folder for each computer backed up, at most maxbackuppc of them
+// Files.cs keeps the folders and files themselves.
 // A registration creates an unverified account and prints the verification mail as a link that
 // verifies the account when opened. The auto-account check always refuses (returnstate 2).
 //
@@ -41,7 +42,7 @@ using Microsoft.Win32;
 
 namespace StorageService
 {
-    static class Program
+    static partial class Program
     {
         static string Data;
         static string BaseURL;
@@ -123,6 +124,11 @@ namespace StorageService
             string reply;
             try
             {
+                if (path.StartsWith("/webrelay/"))
+                {
+                    WebRelay(context);
+                    return;
+                }
                 if (path == "/member/verify/")
                     reply = Verify(context.Request.QueryString["id"], context.Request.QueryString["code"]);
                 else
@@ -140,6 +146,17 @@ namespace StorageService
                 Console.Error.WriteLine(path + ": " + ex.Message);
                 reply = null;
             }
+            try
+            {
+                Reply(context, reply);
+            }
+            catch (Exception)
+            {
+            }
+        }
+
+        static void Reply(HttpListenerContext context, string reply)
+        {
             if (reply == null) context.Response.StatusCode = 404;
             else
             {
@@ -246,9 +263,10 @@ namespace StorageService
                         string type = (string)r.Element("type") ?? "";
                         string found = Directory.Exists(full) ? "system.folder" : File.Exists(full) ? "system.file" : null;
                         if (name.IndexOfAny(new[] { '/', '\\' }) >= 0 || found == null || type != "" && type != found)
-                            return Answer(r, "219");
-                        return Answer(r, "0", new XElement("scrip", "system.new"), new XElement("type", found),
-                            new XElement("id", EntryId(user, Path.Combine(parent, name))));
+                            return Answer(r, "0", new XElement("scrip", "system.new"), new XElement("type", "system.notfund"), new XElement("id", ""));
+                        string entryId = EntryId(user, Path.Combine(parent, name));
+                        return Answer(r, "0", new XElement("scrip", "system.new"), new XElement("type", found), new XElement("id", entryId),
+                            EntryAttribute(user, entryId, full));
                     }
                 case "/folder/sumfoldersize/":
                     {
@@ -259,7 +277,7 @@ namespace StorageService
                         return Answer(r, "0", new XElement("size", FolderSize(Path.Combine(Storage(user), folder))));
                     }
             }
-            return null;
+            return HandleFiles(path, r);
         }
 
         static string Verify(string id, string code)
@@ -355,7 +373,7 @@ namespace StorageService
         static string EntryPath(string user, string id)
         {
             string path;
-            return Entries(user).TryGetValue(id ?? "", out path) ? path : null;
+            return Entries(user).TryGetValue(id ?? "", out path) && path != "" ? path : null;
         }
 
         static string EntryId(string user, string path)

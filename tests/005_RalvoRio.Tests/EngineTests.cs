@@ -10,7 +10,7 @@ using Xunit;
 
 // The engine as the VB programs start it (PF.RunBackupService): its own process from the program
 // folder, against the storage service stand-in, with the settings an installation and a wizard leave.
-public class EngineTests : IDisposable
+public partial class EngineTests : IDisposable
 {
     const string YoStore = @"SOFTWARE\OBSAZA\OmniStore\YoStore";
     const string User = "seeded@example.com";
@@ -29,6 +29,8 @@ public class EngineTests : IDisposable
         probe.Stop();
         URL = "http://127.0.0.1:" + port;
         Registry.CurrentUser.DeleteSubKeyTree(YoStore, false);
+        foreach (string folder in new[] { Path.GetDirectoryName(LocalSync), Path.Combine(Drive, "aws") })
+            if (Directory.Exists(folder)) Directory.Delete(folder, true);
         using (RegistryKey k = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\OBSAZA")) k.DeleteValue("Rb", false);
         Service = Start(Path.Combine(Bin, "StorageService.exe"), "\"" + Data + "\" --port " + port + " --account " + User + ":password1");
         WaitUntil(() => Setting("", "servicePortalURL") == URL);

@@ -1372,7 +1372,7 @@ namespace RalvoRio {
 
 				mainSyncFolder=defaultRootFolder;
 				if(mainSyncFolder==""||mainSyncFolder==null)mainSyncFolder="MySyncFolder";
-				mainSyncFolderPath=this.webStoragePath+ "\\" +userID +"\\" + syncFolderTB.Text;
+				mainSyncFolderPath=Path.GetFullPath(this.webStoragePath+ "\\" +userID +"\\" + syncFolderTB.Text);
 				if(mySyncFolderPath!=null&& mySyncFolderPath!="") {
 					mainSyncFolderPath=mySyncFolderPath;
 				}
@@ -2508,7 +2508,7 @@ namespace RalvoRio {
 					infoPath=this.mirrorFolderPath +"\\"+ folder+"\\.awo\\"+userID+"_"+PCFolderID+"_info.eeesync";
 					string[] files=Directory.GetFiles(mirrorFolderPath +"\\" +folder+"\\.awo\\","*.*");    
 					foreach(string file in files) {
-						if(file!=infoPath)File.Delete(file);
+						if(Path.GetFileName(file)!=Path.GetFileName(infoPath))File.Delete(file);
 					}
 				}
 				catch {
@@ -2638,7 +2638,7 @@ namespace RalvoRio {
 					infoPath=this.mirrorFolderPath +"\\"+ folder+"\\.awo\\"+userID+"_"+PCFolderID+"_info.eeesync";
 					string[] files=Directory.GetFiles(mirrorFolderPath +"\\" +folder+"\\.awo\\","*.*");    
 					foreach(string file in files) {
-						if(file!=infoPath)File.Delete(file);
+						if(Path.GetFileName(file)!=Path.GetFileName(infoPath))File.Delete(file);
 					}
 				}
 				catch {

@@ -599,11 +599,12 @@ namespace Obsaza.Utility {
         private string getTransID(string filePath, string hashValue) {
             string transID = "";
 
-            // Backslashes would be read as registry key separators, so they become underscores.
+            // Backslashes (and the slashes of a Unix path) would be read as registry key
+            // separators, so they become underscores.
             // The path is cut to 100 characters before the 128-character hash is appended. Two
             // paths that share their first 100 characters and have identical content use the same
             // key.
-            filePath = filePath.Replace("\\", "_");
+            filePath = filePath.Replace("\\", "_").Replace("/", "_");
             if (filePath.Length > 100) {
                 filePath = filePath.Substring(0, 100);
             }
@@ -635,7 +636,7 @@ namespace Obsaza.Utility {
         /// </summary>
         private void setTransID(string filePath, string hashValue, string transactionID) {
             try {
-                filePath = filePath.Replace("\\", "_");
+                filePath = filePath.Replace("\\", "_").Replace("/", "_");
                 if (filePath.Length > 100) {
                     filePath = filePath.Substring(0, 100);
                 }
@@ -867,7 +868,7 @@ namespace Obsaza.Utility {
                     // Uses the whole file length, so a resumed upload starts near its offset. For
                     // example, 50 MB already uploaded of 100 MB starts at about 50%.
                     percent = (int)(uploadSize * 100 / fs.Length);
-                    storeKey.SetValue("SystemTrayStatus", DateTime.Now.Year + "/" + DateTime.Now.Month + "/" + DateTime.Now.Day + " " + DateTime.Now.Hour + ":" + DateTime.Now.Minute + ":" + DateTime.Now.Second);
+                    Registry.SetValue(storeKey.Name, "SystemTrayStatus", DateTime.Now.Year + "/" + DateTime.Now.Month + "/" + DateTime.Now.Day + " " + DateTime.Now.Hour + ":" + DateTime.Now.Minute + ":" + DateTime.Now.Second);
 
                     updateOnProcessingFileValue("OnProcessingUploadFile", "ProcessedSize", uploadSize.ToString());
                     updateOnProcessingFileValue("OnProcessingUploadFile", "FilePath", originalFilePath);
@@ -928,7 +929,8 @@ namespace Obsaza.Utility {
                 storeKey.Close();
                 storeKey = null;
 
-                return sr2.ReadToEnd();
+                using (response)
+                    return sr2.ReadToEnd();
             } catch (WebException ex) {
                 debugLog("ERROR", "UploadBinaryFile Error!" + ex.Message);
                 if (fs != null) {

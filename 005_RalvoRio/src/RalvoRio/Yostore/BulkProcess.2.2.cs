@@ -164,7 +164,7 @@ namespace RalvoRio.Yostore
                             num7 = responseStream.Read(buffer, 0, buffer.Length);
                             stream2.Write(buffer, 0, num7);
                             num += num7;
-                            key.SetValue("SystemTrayStatus", DateTime.Now.Year + "/" + DateTime.Now.Month + "/" + DateTime.Now.Day + " " + DateTime.Now.Hour + ":" + DateTime.Now.Minute + ":" + DateTime.Now.Second);
+                            Registry.SetValue(key.Name, "SystemTrayStatus", DateTime.Now.Year + "/" + DateTime.Now.Month + "/" + DateTime.Now.Day + " " + DateTime.Now.Hour + ":" + DateTime.Now.Minute + ":" + DateTime.Now.Second);
                             int num8 = 0;
                             if (contentLength > 0L)
                             {
@@ -247,7 +247,7 @@ namespace RalvoRio.Yostore
             try
             {
                 string str = "";
-                filePath = filePath.Replace(@"\", "_");
+                filePath = filePath.Replace(@"\", "_").Replace("/", "_");
                 if (filePath.Length > 200)
                 {
                     filePath = filePath.Substring(0, 200);
@@ -292,7 +292,7 @@ namespace RalvoRio.Yostore
 
             try
             {
-                filePath = filePath.Replace(@"\", "_");
+                filePath = filePath.Replace(@"\", "_").Replace("/", "_");
                 if (filePath.Length > 200)
                 {
                     filePath = filePath.Substring(0, 200);

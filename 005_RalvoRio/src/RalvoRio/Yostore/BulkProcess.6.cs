@@ -88,7 +88,7 @@ namespace RalvoRio.Yostore
 					{
 						etagString = "system.new";
 					}
-					fileNameArray = folderFullPath.Split(new char[]{'\\'});
+					fileNameArray = folderFullPath.Split(new char[]{'\\', '/'});
 					localFolderName = fileNameArray[fileNameArray.Length - 1];
 					folderID = getMirrorValue("FOLDER_ID", folderFullPath);
 					// Only a folder with no stored FOLDER_ID is created remotely. A stored id is
@@ -561,7 +561,7 @@ namespace RalvoRio.Yostore
 					}
 				}
 				if (Directory.Exists(backupRuleList[i]) == true) {
-					if (uploadPath.ToLower().StartsWith(backupRuleList[i].ToLower() + "\\")) {
+					if (uploadPath.ToLower().Replace('/', '\\').StartsWith(backupRuleList[i].ToLower().Replace('/', '\\') + "\\")) {
 						return true;
 					}
 				}
@@ -770,16 +770,15 @@ namespace RalvoRio.Yostore
 		/// counts as temp and is excluded.
 		/// </summary>
 		private bool isOfficeTempFile(string path) {
-			path = path.ToLower();
 			try
 			{
 				if ((File.GetAttributes(path) & System.IO.FileAttributes.Hidden) == System.IO.FileAttributes.Hidden)
 				{
-					if (Path.GetExtension(path) == ".tmp")
+					if (Path.GetExtension(path).ToLower() == ".tmp")
 					{
 						return true;
 					}
-					if (Path.GetExtension(path) == ".doc")
+					if (Path.GetExtension(path).ToLower() == ".doc")
 					{
 						return true;
 					}
@@ -802,14 +801,15 @@ namespace RalvoRio.Yostore
 		{
 			try
 			{
+				string filePath = path;
 				path = path.ToLower();
 				string[] excludeArray;
 				int i;
-				if (File.Exists(path))
+				if (File.Exists(filePath))
 				{
 					try
 					{
-						if ((File.GetAttributes(path) & System.IO.FileAttributes.System) == System.IO.FileAttributes.System)
+						if ((File.GetAttributes(filePath) & System.IO.FileAttributes.System) == System.IO.FileAttributes.System)
 						{
 							return true;
 						}
@@ -843,7 +843,7 @@ namespace RalvoRio.Yostore
 				}
 				else
 				{
-					System.IO.DirectoryInfo di = new System.IO.DirectoryInfo(path);
+					System.IO.DirectoryInfo di = new System.IO.DirectoryInfo(filePath);
 					if ((di.Attributes & System.IO.FileAttributes.System) == System.IO.FileAttributes.System)
 					{
 						return true;
@@ -872,7 +872,7 @@ namespace RalvoRio.Yostore
 						}
 					}
 				}
-				if (isOfficeTempFile(path) == true)
+				if (isOfficeTempFile(filePath) == true)
 				{
 					return true;
 				}
