@@ -4,9 +4,9 @@
 //   accounts/<id>.attr  "<id><TAB><head version><TAB><attribute XML>" for every entry given
 //                       attributes (the last line of an id counts); a file's x-timeforsynccheck
 //                       is its last write time, which an upload or updateattribute sets
+//   transactions/<tx>.txt, .data  an upload in progress and the bytes received so far
 // Every folder at the top of the sync root has a change sequence: "0" while it is empty, else a
 // hash of its tree.
-//   transactions/<tx>.txt, .data  an upload in progress and the bytes received so far
 // A name that Windows cannot hold gets 213. Plan limits on upload: maxfilesize= (MB) in the
 // account gives 221 for a larger file, a full capacity 224, a past expire date 226.
 using System;
@@ -67,7 +67,7 @@ namespace StorageService
                         if (Directory.Exists(full) || File.Exists(full)) return Answer(r, "214");
                         Directory.CreateDirectory(full);
                         string id = EntryId(user, Path.Combine(parent, name));
-                        SetAttribute(user, id, "1", r.Element("attribute"));
+                        SetAttribute(user, id, true, r.Element("attribute"));
                         return Answer(r, "0", new XElement("scrip", scrip), new XElement("id", id));
                     }
                 case "/folder/remove/":
@@ -102,9 +102,7 @@ namespace StorageService
                         string id = (string)r.Element("fileid");
                         string entry = EntryPath(user, id);
                         if (entry == null || !File.Exists(Path.Combine(Storage(user), entry))) return Answer(r, "219");
-                        string version;
-                        Attributes(user).TryGetValue(id, out version);
-                        SetAttribute(user, id, version == null ? "1" : version.Split('\t')[0], r.Element("attribute"));
+                        SetAttribute(user, id, false, r.Element("attribute"));
                         return Answer(r, "0", new XElement("scrip", scrip));
                     }
                 case "/fsentry/getentryinfo/":
@@ -115,10 +113,8 @@ namespace StorageService
                         if (full == null || !((string)r.Element("isfolder") == "1" ? Directory.Exists(full) : File.Exists(full))) return Answer(r, "219");
                         string parent = Path.GetDirectoryName(entry);
                         string parentId = Roots.Where(root => root.Value == parent).Select(root => root.Key).FirstOrDefault() ?? EntryId(user, parent);
-                        string version;
-                        Attributes(user).TryGetValue(id, out version);
                         return Answer(r, "0", new XElement("scrip", scrip), new XElement("parent", parentId),
-                            new XElement("headversion", version == null ? "1" : version.Split('\t')[0]),
+                            new XElement("headversion", Math.Max(1, HeadVersion(user, id))),
                             new XElement("filesize", File.Exists(full) ? new FileInfo(full).Length : 0), EntryAttribute(user, id, full));
                     }
             }
@@ -193,9 +189,7 @@ namespace StorageService
                 latest = Sha512(Path.Combine(Storage(user), entry));
                 if (latest == q["sg"])
                 {
-                    string version;
-                    Attributes(user).TryGetValue(fileId, out version);
-                    SetAttribute(user, fileId, version == null ? "1" : version.Split('\t')[0], XElement.Parse("<attribute>" + q["at"] + "</attribute>"));
+                    SetAttribute(user, fileId, false, XElement.Parse("<attribute>" + q["at"] + "</attribute>"));
                     return new XElement("initbinaryupload", new XElement("status", "0"), new XElement("fileid", fileId));
                 }
             }
@@ -228,9 +222,7 @@ namespace StorageService
             File.Delete(data);
             File.Delete(Path.Combine(folder, tx + ".txt"));
             string id = t["fileid"] != "" ? t["fileid"] : EntryId(user, t["target"]);
-            string version;
-            Attributes(user).TryGetValue(id, out version);
-            SetAttribute(user, id, version == null ? "1" : (int.Parse(version.Split('\t')[0]) + 1).ToString(), XElement.Parse("<attribute>" + t["at"] + "</attribute>"));
+            SetAttribute(user, id, true, XElement.Parse("<attribute>" + t["at"] + "</attribute>"));
             return new XElement("finishbinaryupload", new XElement("status", "0"), new XElement("fileid", id));
         }
 
@@ -244,9 +236,18 @@ namespace StorageService
             return attributes;
         }
 
-        // Stores an entry's attributes; a file's x-timeforsynccheck becomes its last write time.
-        static void SetAttribute(string user, string id, string version, XElement attribute)
+        // The head version of an entry, 0 while it has no attributes.
+        static int HeadVersion(string user, string id)
         {
+            string stored;
+            return Attributes(user).TryGetValue(id, out stored) ? int.Parse(stored.Split('\t')[0]) : 0;
+        }
+
+        // Stores an entry's attributes; new content raises its head version. A file's
+        // x-timeforsynccheck becomes its last write time.
+        static void SetAttribute(string user, string id, bool newContent, XElement attribute)
+        {
+            int version = newContent ? HeadVersion(user, id) + 1 : Math.Max(1, HeadVersion(user, id));
             if (attribute == null) attribute = new XElement("attribute");
             string full = Path.Combine(Storage(user), EntryPath(user, id));
             string time = (string)attribute.Element("x-timeforsynccheck");

@@ -323,9 +323,8 @@ namespace StorageService
 
         static Dictionary<string, string> LoadAccount(string id)
         {
-            if (id == "" || id.IndexOfAny(Path.GetInvalidFileNameChars()) >= 0 || !File.Exists(AccountFile(id, ".txt"))) return null;
-            return File.ReadAllLines(AccountFile(id, ".txt")).Select(l => l.Split(new[] { '=' }, 2))
-                .Where(kv => kv.Length == 2).ToDictionary(kv => kv[0], kv => kv[1]);
+            if (id == "" || id.IndexOfAny(Path.GetInvalidFileNameChars()) >= 0) return null;
+            return Values(AccountFile(id, ".txt"));
         }
 
         static void SaveAccount(string id, Dictionary<string, string> account)

@@ -27,11 +27,17 @@ public partial class EngineTests
         catch (IOException) { return null; }
     }
 
-    void StartSyncing()
+    // The engine signed in with a wizard's credentials, syncing every second.
+    void StartSignedIn()
     {
         SetAccount("syncinterval", "1");
         SignInWithWizard(User, "password1");
         StartEngine();
+    }
+
+    void StartSyncing()
+    {
+        StartSignedIn();
         WaitUntil(() => Setting(@"\" + User + @"\Stat", "LastSyncFromServerTime") != null, 60);
     }
 
@@ -118,10 +124,20 @@ public partial class EngineTests
         Directory.Delete(Path.Combine(LocalSync, "Trash"), true);
         WaitUntil(() => !Directory.Exists(Path.Combine(RemoteSync, "Trash")));
 
-        // "Sync now" in the programs: the engine reloads its rules and syncs at once.
+        // "Sync now" in the programs: the engine reloads its rules and syncs at once. Asked again
+        // every 5 s, as Mono's registry can lose a value another process writes to a key that the
+        // engine holds open.
         File.Delete(Path.Combine(RemoteSync, "gone elsewhere.txt"));
-        using (RegistryKey k = Registry.CurrentUser.CreateSubKey(YoStore + @"\" + User + @"\BackupSetting")) k.SetValue("DBNeedReload", "1");
-        WaitUntil(() => !File.Exists(Path.Combine(LocalSync, "gone elsewhere.txt")));
+        var asked = DateTime.MinValue;
+        WaitUntil(() =>
+        {
+            if (DateTime.Now - asked > TimeSpan.FromSeconds(5))
+            {
+                using (RegistryKey k = Registry.CurrentUser.CreateSubKey(YoStore + @"\" + User + @"\BackupSetting")) k.SetValue("DBNeedReload", "1");
+                asked = DateTime.Now;
+            }
+            return !File.Exists(Path.Combine(LocalSync, "gone elsewhere.txt"));
+        });
         Assert.True(File.Exists(Path.Combine(LocalSync, "new name.txt")));
     }
 
@@ -212,13 +228,12 @@ public partial class EngineTests
     [Fact]
     public void DisableSyncStopsTheSyncAndADownloadItCutResumesFromItsOffset()
     {
-        byte[] big = new byte[24 * 1024 * 1024];
+        // Big enough to be cut halfway: the engine fetches it a KiB at a time.
+        byte[] big = new byte[6 * 1024 * 1024];
         new Random(1).NextBytes(big);
         Directory.CreateDirectory(RemoteSync);
         File.WriteAllBytes(Path.Combine(RemoteSync, "big.bin"), big);
-        SetAccount("syncinterval", "1");
-        SignInWithWizard(User, "password1");
-        StartEngine();
+        StartSignedIn();
         string temp = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Briveria WebStorage", "TempDownload");
         WaitUntil(() => Directory.Exists(temp) && Directory.GetFiles(temp).Any(f => new FileInfo(f).Length > 0), 60);
         using (RegistryKey k = Registry.CurrentUser.CreateSubKey(YoStore + @"\" + User + @"\BackupSetting")) k.SetValue("DisableSync", "1");
@@ -236,7 +251,7 @@ public partial class EngineTests
 
         using (RegistryKey k = Registry.CurrentUser.CreateSubKey(YoStore + @"\" + User + @"\BackupSetting")) k.SetValue("DisableSync", "0");
         WaitUntil(() => File.Exists(Path.Combine(LocalSync, "while disabled.txt")) && File.Exists(Path.Combine(LocalSync, "big.bin"))
-            && new FileInfo(Path.Combine(LocalSync, "big.bin")).Length == big.Length, 60);
+            && new FileInfo(Path.Combine(LocalSync, "big.bin")).Length == big.Length, 90);
         byte[] got = File.ReadAllBytes(Path.Combine(LocalSync, "big.bin"));
         Assert.Equal(big.Length, got.Length);
         Assert.True(got.Take((int)offset).All(b => b == 0));
@@ -248,9 +263,7 @@ public partial class EngineTests
     {
         Write(Path.Combine(RemoteSync, "stays.txt"), "not fetched");
         using (RegistryKey k = Registry.CurrentUser.CreateSubKey(YoStore + @"\" + User + @"\BackupSetting")) k.SetValue("DisableSyncAutomation", "1");
-        SetAccount("syncinterval", "1");
-        SignInWithWizard(User, "password1");
-        StartEngine();
+        StartSignedIn();
         WaitUntil(() => SyncSetting("BackupSetting", "Token") != null && Directory.Exists(LocalSync));
         Thread.Sleep(6000);
         Assert.False(File.Exists(Path.Combine(LocalSync, "stays.txt")));
