@@ -4,11 +4,14 @@
 //   accounts/<id>.attr  "<id><TAB><head version><TAB><attribute XML>" for every entry given
 //                       attributes (the last line of an id counts); a file's x-timeforsynccheck
 //                       is its last write time, which an upload or updateattribute sets
-//   transactions/<tx>.txt, .data  an upload in progress and the bytes received so far
+//   transactions/<tx>.txt, .data  an upload in progress and the bytes received so far; a backup's
+//                       differential upload (file/allocate) starts from the file's bytes and
+//                       takes 16 KiB blocks (file/trunk) whose CRC-32 must match, until the final one
 // Every folder at the top of the sync root has a change sequence: "0" while it is empty, else a
 // hash of its tree.
 // A name that Windows cannot hold gets 213. Plan limits on upload: maxfilesize= (MB) in the
-// account gives 221 for a larger file, a full capacity 224, a past expire date 226.
+// account gives 221 for a larger file, a full capacity 224, a past expire date 226. A file that
+// arrives with the wrong size, checksum or block CRC gets 999.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -65,6 +68,7 @@ namespace StorageService
                         if (name == null) return Answer(r, "213");
                         string full = Path.Combine(Storage(user), parent, name);
                         if (Directory.Exists(full) || File.Exists(full)) return Answer(r, "214");
+                        Repoint(user, Path.Combine(parent, name), "");
                         Directory.CreateDirectory(full);
                         string id = EntryId(user, Path.Combine(parent, name));
                         SetAttribute(user, id, true, r.Element("attribute"));
@@ -104,6 +108,42 @@ namespace StorageService
                         if (entry == null || !File.Exists(Path.Combine(Storage(user), entry))) return Answer(r, "219");
                         SetAttribute(user, id, false, r.Element("attribute"));
                         return Answer(r, "0", new XElement("scrip", scrip));
+                    }
+                case "/file/allocate/":
+                    {
+                        string folder = EntryPath(user, (string)r.Element("folder"));
+                        if (folder == null || !Directory.Exists(Path.Combine(Storage(user), folder))) return Answer(r, "218");
+                        string id = (string)r.Element("fileid");
+                        string entry = EntryPath(user, id);
+                        if (entry == null || !File.Exists(Path.Combine(Storage(user), entry))) return Answer(r, "219");
+                        long size = long.Parse((string)r.Element("size"));
+                        string refusal = PlanRefusal(user, size);
+                        if (refusal != null) return Answer(r, refusal);
+                        string tx = Guid.NewGuid().ToString("N");
+                        string data = Path.Combine(Data, "transactions", tx + ".data");
+                        Directory.CreateDirectory(Path.GetDirectoryName(data));
+                        File.Copy(Path.Combine(Storage(user), entry), data);
+                        using (var file = new FileStream(data, FileMode.Open)) file.SetLength(size);
+                        File.WriteAllLines(Path.Combine(Data, "transactions", tx + ".txt"), new[] { "user=" + user, "target=" + entry, "fileid=" + id,
+                            "size=" + size, "at=" + string.Concat(r.Element("attribute").Nodes()) });
+                        return Answer(r, "0", new XElement("scrip", scrip), new XElement("transid", tx));
+                    }
+                case "/file/trunk/":
+                    {
+                        string tx = (string)r.Element("transid") ?? "";
+                        Dictionary<string, string> t = Transaction(tx);
+                        if (t == null || t["user"] != user) return Answer(r, "219");
+                        byte[] block = Convert.FromBase64String((string)r.Element("data"));
+                        long position = (long.Parse((string)r.Element("sequence")) - 1) * 16384;
+                        if (System.IO.Hashing.Crc32.HashToUInt32(block).ToString() != (string)r.Element("crc") || position < 0 || position + block.Length > long.Parse(t["size"]))
+                            return Answer(r, "999");
+                        using (var file = new FileStream(Path.Combine(Data, "transactions", tx + ".data"), FileMode.Open))
+                        {
+                            file.Position = position;
+                            file.Write(block, 0, block.Length);
+                        }
+                        if ((string)r.Element("final") == "1" && !Commit(user, tx, t)) return Answer(r, "218");
+                        return Answer(r, "0", new XElement("scrip", scrip), new XElement("fileid", t["fileid"]));
                     }
                 case "/fsentry/getentryinfo/":
                     {
@@ -173,11 +213,8 @@ namespace StorageService
             string name = Name(q["na"]);
             if (name == null) return status("213");
             long size = long.Parse(q["fs"]);
-            Dictionary<string, string> account = LoadAccount(user);
-            string maxFileSize;
-            if (account.TryGetValue("maxfilesize", out maxFileSize) && size > long.Parse(maxFileSize) * 1024 * 1024) return status("221");
-            if (FolderSize(Storage(user)) + size > long.Parse(account["capacity"]) * 1024 * 1024) return status("224");
-            if (DateTime.ParseExact(account["expire"], "yyyy/MM/dd", null) < DateTime.Today) return status("226");
+            string refusal = PlanRefusal(user, size);
+            if (refusal != null) return status(refusal);
             string target = Path.Combine(parent, name);
             string fileId = q["fi"];
             string latest = null;
@@ -197,7 +234,7 @@ namespace StorageService
             string folder = Path.Combine(Data, "transactions");
             Directory.CreateDirectory(folder);
             string tx = q["tx"];
-            Dictionary<string, string> old = tx == null || tx.IndexOfAny(Path.GetInvalidFileNameChars()) >= 0 ? null : Values(Path.Combine(folder, tx + ".txt"));
+            Dictionary<string, string> old = Transaction(tx ?? "");
             if (old == null || old["user"] != user || old["sg"] != q["sg"] || old["target"] != target)
             {
                 tx = Guid.NewGuid().ToString("N");
@@ -211,19 +248,41 @@ namespace StorageService
 
         static XElement FinishUpload(string user, string tx)
         {
-            string folder = Path.Combine(Data, "transactions");
-            Dictionary<string, string> t = tx.IndexOfAny(Path.GetInvalidFileNameChars()) >= 0 ? null : Values(Path.Combine(folder, tx + ".txt"));
-            string data = Path.Combine(folder, tx + ".data");
+            Dictionary<string, string> t = Transaction(tx);
+            string data = Path.Combine(Data, "transactions", tx + ".data");
             if (t == null || t["user"] != user) return new XElement("finishbinaryupload", new XElement("status", "219"));
             if (new FileInfo(data).Length != long.Parse(t["size"]) || Sha512(data) != t["sg"]) return new XElement("finishbinaryupload", new XElement("status", "999"));
+            if (!Commit(user, tx, t)) return new XElement("finishbinaryupload", new XElement("status", "218"));
+            return new XElement("finishbinaryupload", new XElement("status", "0"), new XElement("fileid", t["fileid"] != "" ? t["fileid"] : EntryId(user, t["target"])));
+        }
+
+        // A transaction's values, null for an unknown one.
+        static Dictionary<string, string> Transaction(string tx)
+        {
+            return tx.IndexOfAny(Path.GetInvalidFileNameChars()) >= 0 ? null : Values(Path.Combine(Data, "transactions", tx + ".txt"));
+        }
+
+        // Puts a finished transaction's bytes in place as new content; false when its folder is gone.
+        static bool Commit(string user, string tx, Dictionary<string, string> t)
+        {
             string full = Path.Combine(Storage(user), t["target"]);
-            if (!Directory.Exists(Path.GetDirectoryName(full))) return new XElement("finishbinaryupload", new XElement("status", "218"));
-            File.Copy(data, full, true);
-            File.Delete(data);
-            File.Delete(Path.Combine(folder, tx + ".txt"));
-            string id = t["fileid"] != "" ? t["fileid"] : EntryId(user, t["target"]);
-            SetAttribute(user, id, true, XElement.Parse("<attribute>" + t["at"] + "</attribute>"));
-            return new XElement("finishbinaryupload", new XElement("status", "0"), new XElement("fileid", id));
+            if (!Directory.Exists(Path.GetDirectoryName(full))) return false;
+            File.Copy(Path.Combine(Data, "transactions", tx + ".data"), full, true);
+            File.Delete(Path.Combine(Data, "transactions", tx + ".data"));
+            File.Delete(Path.Combine(Data, "transactions", tx + ".txt"));
+            SetAttribute(user, t["fileid"] != "" ? t["fileid"] : EntryId(user, t["target"]), true, XElement.Parse("<attribute>" + t["at"] + "</attribute>"));
+            return true;
+        }
+
+        // The plan's refusal of a file of this size: 221 over maxfilesize, 224 over capacity, 226 expired.
+        static string PlanRefusal(string user, long size)
+        {
+            Dictionary<string, string> account = LoadAccount(user);
+            string maxFileSize;
+            if (account.TryGetValue("maxfilesize", out maxFileSize) && size > long.Parse(maxFileSize) * 1024 * 1024) return "221";
+            if (FolderSize(Storage(user)) + size > long.Parse(account["capacity"]) * 1024 * 1024) return "224";
+            if (DateTime.ParseExact(account["expire"], "yyyy/MM/dd", null) < DateTime.Today) return "226";
+            return null;
         }
 
         // "<version><TAB><attribute XML>" of every entry that has attributes.

@@ -11,7 +11,9 @@
 //                       expire, maxbackuppc, bonus (1 once the referral bonus is applied). Set otp=
 //                       to make sign-in ask for that one-time code.
 //   accounts/<id>.lost  ids of files the service has lost, one a line, until the client gives them up
-//   accounts/<id>.ids   "<folder or file id><TAB><path under storage/<id>>" for every id handed out
+//   accounts/<id>.ids   "<folder or file id><TAB><path under storage/<id>>" for every id handed out;
+//                       an entry no longer in the storage folder is gone, and a folder made again
+//                       where one was gets a new id
 //   tokens/<token>      the user id the token was given to
 //   storage/<id>/sync   the MySyncFolder root (id -5), storage/<id>/backup the backup root (-3, 0)
 //                       holding a folder for each computer backed up, at most maxbackuppc of them
@@ -225,6 +227,7 @@ namespace StorageService
                         string folder = Path.Combine(Storage(user), "backup", name);
                         if (!Directory.Exists(folder) && Directory.GetDirectories(Path.Combine(Storage(user), "backup")).Length >= int.Parse(LoadAccount(user)["maxbackuppc"]))
                             return Answer(r, "241");
+                        if (!Directory.Exists(folder)) Repoint(user, Path.Combine("backup", name), "");
                         Directory.CreateDirectory(folder);
                         return Answer(r, "0", new XElement("scrip", "system.new"), new XElement("id", EntryId(user, Path.Combine("backup", name))));
                     }
@@ -257,11 +260,10 @@ namespace StorageService
                         string user = TokenUser(r);
                         if (user == null) return Answer(r, "2");
                         string parent = EntryPath(user, (string)r.Element("parent"));
-                        if (parent == null) return Answer(r, "218");
                         string name = Encoding.UTF8.GetString(Convert.FromBase64String((string)r.Element("find")));
-                        string full = Path.Combine(Storage(user), parent, name);
+                        string full = parent == null ? null : Path.Combine(Storage(user), parent, name);
                         string type = (string)r.Element("type") ?? "";
-                        string found = Directory.Exists(full) ? "system.folder" : File.Exists(full) ? "system.file" : null;
+                        string found = full == null ? null : Directory.Exists(full) ? "system.folder" : File.Exists(full) ? "system.file" : null;
                         if (name.IndexOfAny(new[] { '/', '\\' }) >= 0 || found == null || type != "" && type != found)
                             return Answer(r, "0", new XElement("scrip", "system.new"), new XElement("type", "system.notfund"), new XElement("id", ""));
                         string entryId = EntryId(user, Path.Combine(parent, name));
@@ -369,10 +371,13 @@ namespace StorageService
             return entries;
         }
 
+        // The path of an entry, null for one removed or no longer in the storage folder.
         static string EntryPath(string user, string id)
         {
             string path;
-            return Entries(user).TryGetValue(id ?? "", out path) && path != "" ? path : null;
+            if (!Entries(user).TryGetValue(id ?? "", out path) || path == "") return null;
+            string full = Path.Combine(Storage(user), path);
+            return File.Exists(full) || Directory.Exists(full) ? path : null;
         }
 
         static string EntryId(string user, string path)

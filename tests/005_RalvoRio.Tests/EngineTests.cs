@@ -16,6 +16,8 @@ public partial class EngineTests : IDisposable
     const string User = "seeded@example.com";
     static readonly string Bin = AppDomain.CurrentDomain.BaseDirectory;
     static readonly string AppData = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "BRIVERIA WebStorage");
+    // The block CRCs of the files backed up, by file id.
+    static readonly string Unique = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Briveria WebStorage", "UNIQUE");
     readonly string Data = Path.Combine(Path.GetTempPath(), "storage-service-" + Guid.NewGuid().ToString("N"));
     readonly string URL;
     readonly Process Service;
@@ -29,7 +31,7 @@ public partial class EngineTests : IDisposable
         probe.Stop();
         URL = "http://127.0.0.1:" + port;
         Registry.CurrentUser.DeleteSubKeyTree(YoStore, false);
-        foreach (string folder in new[] { Path.GetDirectoryName(LocalSync), Path.Combine(Drive, "aws") })
+        foreach (string folder in new[] { Path.GetDirectoryName(LocalSync), Path.Combine(Drive, "aws"), Unique })
             if (Directory.Exists(folder)) Directory.Delete(folder, true);
         using (RegistryKey k = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\OBSAZA")) k.DeleteValue("Rb", false);
         Service = Start(Path.Combine(Bin, "StorageService.exe"), "\"" + Data + "\" --port " + port + " --account " + User + ":password1");

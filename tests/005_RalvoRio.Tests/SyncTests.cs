@@ -124,20 +124,9 @@ public partial class EngineTests
         Directory.Delete(Path.Combine(LocalSync, "Trash"), true);
         WaitUntil(() => !Directory.Exists(Path.Combine(RemoteSync, "Trash")));
 
-        // "Sync now" in the programs: the engine reloads its rules and syncs at once. Asked again
-        // every 5 s, as Mono's registry can lose a value another process writes to a key that the
-        // engine holds open.
+        // "Sync now" in the programs: the engine reloads its rules and syncs at once.
         File.Delete(Path.Combine(RemoteSync, "gone elsewhere.txt"));
-        var asked = DateTime.MinValue;
-        WaitUntil(() =>
-        {
-            if (DateTime.Now - asked > TimeSpan.FromSeconds(5))
-            {
-                using (RegistryKey k = Registry.CurrentUser.CreateSubKey(YoStore + @"\" + User + @"\BackupSetting")) k.SetValue("DBNeedReload", "1");
-                asked = DateTime.Now;
-            }
-            return !File.Exists(Path.Combine(LocalSync, "gone elsewhere.txt"));
-        });
+        AskUntil(() => !File.Exists(Path.Combine(LocalSync, "gone elsewhere.txt")), "DBNeedReload", "1");
         Assert.True(File.Exists(Path.Combine(LocalSync, "new name.txt")));
     }
 
@@ -160,7 +149,8 @@ public partial class EngineTests
     {
         Write(Path.Combine(RemoteSync, "keep.txt"), "not an empty folder, so no sample");
         StartSyncing();
-        WaitUntil(() => File.Exists(Path.Combine(LocalSync, "keep.txt")));
+        // After the first full scan, which would otherwise send the file itself.
+        WaitUntil(() => File.Exists(Path.Combine(LocalSync, "keep.txt")) && SyncSetting("Stat", "LastSyncScanTime") != null);
         // While a file goes up, the programs see which, which way and how far.
         File.WriteAllBytes(Path.Combine(Data, "status.bin"), new byte[16 * 1024 * 1024]);
         File.Move(Path.Combine(Data, "status.bin"), Path.Combine(LocalSync, "status.bin"));
@@ -236,7 +226,7 @@ public partial class EngineTests
         StartSignedIn();
         string temp = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Briveria WebStorage", "TempDownload");
         WaitUntil(() => Directory.Exists(temp) && Directory.GetFiles(temp).Any(f => new FileInfo(f).Length > 0), 60);
-        using (RegistryKey k = Registry.CurrentUser.CreateSubKey(YoStore + @"\" + User + @"\BackupSetting")) k.SetValue("DisableSync", "1");
+        SetBackupSetting("DisableSync", "1");
         Thread.Sleep(3000);
         string part = Directory.GetFiles(temp).Single();
         long offset = new FileInfo(part).Length;
@@ -249,7 +239,7 @@ public partial class EngineTests
         Assert.False(File.Exists(Path.Combine(LocalSync, "while disabled.txt")));
         Assert.False(File.Exists(Path.Combine(LocalSync, "big.bin")));
 
-        using (RegistryKey k = Registry.CurrentUser.CreateSubKey(YoStore + @"\" + User + @"\BackupSetting")) k.SetValue("DisableSync", "0");
+        SetBackupSetting("DisableSync", "0");
         WaitUntil(() => File.Exists(Path.Combine(LocalSync, "while disabled.txt")) && File.Exists(Path.Combine(LocalSync, "big.bin"))
             && new FileInfo(Path.Combine(LocalSync, "big.bin")).Length == big.Length, 90);
         byte[] got = File.ReadAllBytes(Path.Combine(LocalSync, "big.bin"));
@@ -262,7 +252,7 @@ public partial class EngineTests
     public void DisableSyncAutomationLeavesTheServicesFilesWhereTheyAre()
     {
         Write(Path.Combine(RemoteSync, "stays.txt"), "not fetched");
-        using (RegistryKey k = Registry.CurrentUser.CreateSubKey(YoStore + @"\" + User + @"\BackupSetting")) k.SetValue("DisableSyncAutomation", "1");
+        SetBackupSetting("DisableSyncAutomation", "1");
         StartSignedIn();
         WaitUntil(() => SyncSetting("BackupSetting", "Token") != null && Directory.Exists(LocalSync));
         Thread.Sleep(6000);

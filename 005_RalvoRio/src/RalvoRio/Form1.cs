@@ -3146,7 +3146,7 @@ namespace RalvoRio {
 			if(getStatValue("NoBackupCountDown")==null)setStatValue("NoBackupCountDown","-1");
 			if(getStatValue("NoBackupCountDown")=="-1" && getStatValue("ProcessedFiles")!=getStatValue("TotalFiles") && getStatValue("BackupEventStatus")=="0" && getStatValue("BackupScanStatus")=="0")
 			{
-				if(getBackupSettingValue("ShowBackupPopUP_NoBackupInterval")!=null)
+				if(getBackupSettingValue("ShowBackupPopUP_NoBackupInterval")!="")
 					setStatValue("NoBackupCountDown",getBackupSettingValue("ShowBackupPopUP_NoBackupInterval"));
 				else
 					setStatValue("NoBackupCountDown","604800");
@@ -3168,7 +3168,8 @@ namespace RalvoRio {
 			{
 				if(getBackupSettingValue("HideBackupPopUP_NoBackup")!="1")
 				{
-					int noBackupCountDownSet=Convert.ToInt32(getBackupSettingValue("ShowBackupPopUP_NoBackupInterval"));
+					string noBackupInterval=getBackupSettingValue("ShowBackupPopUP_NoBackupInterval");
+					int noBackupCountDownSet=noBackupInterval!="" ? Convert.ToInt32(noBackupInterval) : 604800;
 					this.sendBubbleMessage(MSG3.Replace("%value1%",Convert.ToString(noBackupCountDownSet/86400)));
 				}
 				setStatValue("NoBackupCountDown","-1");

@@ -259,7 +259,6 @@ namespace RalvoRio.Yostore
             tempStatus = "";
             XmlDocument xmlDoc;
             XmlNodeList nodeList;
-            xmlDoc = new XmlDocument();
             nodeList = null;
             if (parentFolderID == "system.notfund")
             {
@@ -268,6 +267,8 @@ namespace RalvoRio.Yostore
             }
             for (int i = 0; i < 50; i++)
             {
+                // A fresh document each pass: a network error drops the last one.
+                xmlDoc = new XmlDocument();
                 string returnData;
                 returnData = postData(infoRelayURL + "/find/propfind/", "<propfind><token>" + tokenString + "</token><scrip>" + etagString + "</scrip><userid>" + userID + "</userid><parent>" + parentFolderID + "</parent><find>" + SimpleBase64.Encode(currentFolderName) + "</find><type>system.folder</type></propfind>", true);
                 if (returnData.IndexOf("<status>2</status>") != -1)
@@ -778,7 +779,7 @@ namespace RalvoRio.Yostore
                         string lookatme = specialFolderLocalPathList[i];
                         if (Directory.Exists(lookatme))
                         {
-                            lookatme += "\\";
+                            lookatme += Path.DirectorySeparatorChar;
                         }
                         if (path.ToLower().StartsWith(lookatme.ToLower()))
                         {
@@ -794,7 +795,7 @@ namespace RalvoRio.Yostore
                         string lookatme = backupFolderLocalPathList[j];
                         if (Directory.Exists(lookatme))
                         {
-                            lookatme += "\\";
+                            lookatme += Path.DirectorySeparatorChar;
                         }
                         if (path.ToLower().StartsWith(lookatme.ToLower()))
                         {
@@ -835,7 +836,7 @@ namespace RalvoRio.Yostore
                             string lookatme = specialFolderLocalPathList[i];
                             if (Directory.Exists(lookatme))
                             {
-                                lookatme += "\\";
+                                lookatme += Path.DirectorySeparatorChar;
                             }
                             if (path.ToLower().StartsWith(lookatme.ToLower()))
                             {
@@ -851,7 +852,7 @@ namespace RalvoRio.Yostore
                             string lookatme = backupFolderLocalPathList[j];
                             if (Directory.Exists(lookatme))
                             {
-                                lookatme += "\\";
+                                lookatme += Path.DirectorySeparatorChar;
                             }
                             if (path.ToLower().StartsWith(lookatme.ToLower()))
                             {

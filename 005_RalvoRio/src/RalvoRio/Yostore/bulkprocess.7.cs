@@ -342,8 +342,9 @@ namespace RalvoRio.Yostore
                             // Walks the path one component at a time from PCFolderID, with colons
                             // removed. For "C:\Users\a\Docs", the names "C", "Users", "a" and
                             // "Docs" are resolved in turn, each under the previous id. For a file,
-                            // the last component (its name) is skipped.
-                            string[] folderArr = backupFolderLocalPathList[i].Split('\\');
+                            // the last component (its name) is skipped. Either separator
+                            // splits, and a path from the root ("/home/a") starts with its first name.
+                            string[] folderArr = backupFolderLocalPathList[i].Split(new char[] { '\\', '/' }, StringSplitOptions.RemoveEmptyEntries);
                             tempFolderID = PCFolderID;
                             if (File.Exists(backupFolderLocalPathList[i]))
                             {
