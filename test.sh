@@ -6,10 +6,15 @@ export MONO_IOMAP=all
 dotnet build OmniStore.slnx -nologo -v quiet
 runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 status=0
-xvfb-run -a mono --debug "$runner" tests/*/bin/*.Tests.dll -parallel none -noshadow -xml bin/test-results.xml || status=$?
+# One process for each test assembly, so that no assembly's tests share Mono's in-process registry
+# handles and cached keys with another's (the engine tests read what the engine writes).
+rm -f bin/test-results-*.xml
+for tests in tests/*/bin/*.Tests.dll; do
+    xvfb-run -a mono --debug "$runner" "$tests" -parallel none -noshadow -xml "bin/test-results-$(basename "$tests" .dll).xml" || status=$?
+done
 python3 - <<'PY'
-import xml.etree.ElementTree as ET
-r = ET.parse('bin/test-results.xml').getroot().findall('assembly')
+import glob, xml.etree.ElementTree as ET
+r = [a for f in glob.glob('bin/test-results-*.xml') for a in ET.parse(f).getroot().findall('assembly')]
 print(f"{sum(int(a.get('passed')) for a in r)} passed, {sum(int(a.get('failed')) + int(a.get('errors', 0)) for a in r)} failed")
 PY
 exit $status

@@ -149,8 +149,8 @@ public partial class EngineTests : IDisposable
         SignInWithWizard(User, "password1");
         StartEngine();
 
-        WaitUntil(() => Setting(@"\" + User + @"\BackupSetting", "PCOverLimit") == "1");
-        Assert.Equal("-10000", Setting(@"\" + User + @"\BackupSetting", "PCFolderID"));
+        // Two writes, one after the other.
+        WaitUntil(() => Setting(@"\" + User + @"\BackupSetting", "PCOverLimit") == "1" && Setting(@"\" + User + @"\BackupSetting", "PCFolderID") == "-10000");
         Assert.False(Directory.Exists(Path.Combine(Data, "storage", User, "backup", Environment.MachineName)));
     }
 
