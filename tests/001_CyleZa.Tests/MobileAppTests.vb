@@ -2,27 +2,13 @@ Imports CyleZa
 
 ''' <summary>Mobile App: its start and wizard against the stand-in storage service.</summary>
 Public Class MobileAppTests
-    Implements IClassFixture(Of StorageServiceFixture), IDisposable
+    Inherits ProgramTests
 
-    Private Const YoStore As String = StorageServiceFixture.YoStore
-    Private Const Seeded As String = StorageServiceFixture.Seeded
     Private Const AppStore As String = "http://itunes.apple.com/us/app/briveria-webstorage/id390124521?mt=8"
     Private Const Market As String = "https://market.android.com/details?id=com.obsaza.asuswebstorage"
-    Private ReadOnly Service As StorageServiceFixture
-    Private ReadOnly PF As PublicFunction
-    ''' <summary>Where the browser stand-in records each address it opens.</summary>
-    Private ReadOnly StartedLog As String
 
     Public Sub New(ByVal service As StorageServiceFixture)
-        Me.Service = service
-        service.ClearSettings()
-        PF = PublicFunction.GetPF(200809170900)
-        StartedLog = IO.Path.Combine(PF.TempFolder, "started.log")
-        IO.File.Delete(StartedLog)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Registry.CurrentUser.DeleteSubKeyTree(YoStore, False)
+        MyBase.New(service)
     End Sub
 
     ''' <summary>Runs Mobile App from its start, working its window with steps.</summary>

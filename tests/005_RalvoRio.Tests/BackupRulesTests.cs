@@ -18,8 +18,7 @@ public partial class EngineTests
     public void OnlyScheduledBackupStopsAtItsStopTimeAndAWindowPastMidnightBelongsToItsFirstDay()
     {
         object process = BackupProcess();
-        DayOfWeek before = DateTime.Now.AddDays(-1).DayOfWeek;
-        string yesterday = before == DayOfWeek.Sunday ? "7" : ((int)before).ToString();
+        string yesterday = DayNumber(DateTime.Now.AddDays(-1));
         Func<string, string, string, string, bool> drops = (scheduled, days, start, stop) =>
         {
             SetBackupSetting("DisableBackupAutomation", scheduled);

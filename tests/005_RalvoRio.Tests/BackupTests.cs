@@ -17,9 +17,15 @@ public partial class EngineTests
         return Path.Combine(Data, "storage", User, "backup", Environment.MachineName) + localPath;
     }
 
+    // A day as the schedule numbers it: 1 Monday to 7 Sunday.
+    static string DayNumber(DateTime date)
+    {
+        return date.DayOfWeek == DayOfWeek.Sunday ? "7" : ((int)date.DayOfWeek).ToString();
+    }
+
     static string Today
     {
-        get { return DateTime.Now.DayOfWeek == DayOfWeek.Sunday ? "7" : ((int)DateTime.Now.DayOfWeek).ToString(); }
+        get { return DayNumber(DateTime.Now); }
     }
 
     static void SetBackupSetting(string name, string value)

@@ -2,25 +2,10 @@ Imports IxviTo
 
 ''' <summary>Drive: its loader and wizard against the stand-in storage service.</summary>
 Public Class DriveTests
-    Implements IClassFixture(Of StorageServiceFixture), IDisposable
-
-    Private Const YoStore As String = StorageServiceFixture.YoStore
-    Private Const Seeded As String = StorageServiceFixture.Seeded
-    Private ReadOnly Service As StorageServiceFixture
-    Private ReadOnly PF As PublicFunction
-    ''' <summary>Where the storage program's stand-in records each start.</summary>
-    Private ReadOnly StartedLog As String
+    Inherits ProgramTests
 
     Public Sub New(ByVal service As StorageServiceFixture)
-        Me.Service = service
-        service.ClearSettings()
-        PF = PublicFunction.GetPF(200809170900)
-        StartedLog = IO.Path.Combine(PF.TempFolder, "started.log")
-        IO.File.Delete(StartedLog)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Registry.CurrentUser.DeleteSubKeyTree(YoStore, False)
+        MyBase.New(service)
     End Sub
 
     ''' <summary>Runs Drive from its start, working its windows with steps; returns whether it started the storage program.</summary>

@@ -2,21 +2,10 @@ Imports RaldeBex
 
 ''' <summary>GoToWeb: its loader and wizard against the stand-in storage service.</summary>
 Public Class GoToWebTests
-    Implements IClassFixture(Of StorageServiceFixture), IDisposable
-
-    Private Const YoStore As String = StorageServiceFixture.YoStore
-    Private Const Seeded As String = StorageServiceFixture.Seeded
-    Private ReadOnly Service As StorageServiceFixture
-    Private ReadOnly PF As PublicFunction
+    Inherits ProgramTests
 
     Public Sub New(ByVal service As StorageServiceFixture)
-        Me.Service = service
-        service.ClearSettings()
-        PF = PublicFunction.GetPF(200809170900)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Registry.CurrentUser.DeleteSubKeyTree(YoStore, False)
+        MyBase.New(service)
     End Sub
 
     ''' <summary>The wizard as GoToWebLoader makes it on a first run.</summary>
