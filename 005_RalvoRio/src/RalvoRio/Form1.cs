@@ -2091,7 +2091,7 @@ namespace RalvoRio {
 		private string getLastDownloadFile() {
 			try {
 				string value="";
-				RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting\\");
+				RegistryKey regTmp  = Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				value=(string)regTmp.GetValue("LastDownloadFile");
 				regTmp=null;
 				return value;
@@ -2827,7 +2827,7 @@ namespace RalvoRio {
 		private string getSyncOnly() {
 			string ret="";
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
 				ret=(string)regTmp.GetValue("SyncOnly");
 				regTmp.Close();
 				regTmp=null;
@@ -3256,7 +3256,7 @@ namespace RalvoRio {
 
 		private void sendBubbleMessage(string message) {
 			try {
-				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\");
+				RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
 				regTmp.SetValue("NewPop",message );
 				regTmp.Close();
 				regTmp=null;

@@ -276,7 +276,7 @@ namespace RalvoRio.Yostore
         {
             try
             {
-                RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\OBSAZA\OmniStore\YoStore\" + this.userID + @"\BackupSetting\");
+                RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\OBSAZA\OmniStore\YoStore\" + this.userID + @"\BackupSetting");
                 key.SetValue("LastDownloadFile", value);
                 key.Close();
                 key = null;
@@ -545,7 +545,7 @@ namespace RalvoRio.Yostore
             {
                 try
                 {
-                    RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\OBSAZA\OmniStore\YoStore\", RegistryKeyPermissionCheck.ReadWriteSubTree);
+                    RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\OBSAZA\OmniStore\YoStore", RegistryKeyPermissionCheck.ReadWriteSubTree);
                     key.SetValue("PC218", "1");
                     try
                     {

@@ -492,7 +492,7 @@ namespace RalvoRio.Yostore
                                         setRealBackEnable(false);
                                         try
                                         {
-                                            RegistryKey rk = Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore\\", RegistryKeyPermissionCheck.ReadWriteSubTree);
+                                            RegistryKey rk = Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore", RegistryKeyPermissionCheck.ReadWriteSubTree);
                                             rk.SetValue("PC224", "1");
                                             sendBubbleMessage(MSG5);
                                         }
@@ -511,7 +511,7 @@ namespace RalvoRio.Yostore
                                         xmldoc = null;
                                         try
                                         {
-                                            RegistryKey rk = Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore\\", RegistryKeyPermissionCheck.ReadWriteSubTree);
+                                            RegistryKey rk = Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore", RegistryKeyPermissionCheck.ReadWriteSubTree);
                                             rk.SetValue("PC226", "1");
                                             sendBubbleMessage(MSG4);
                                         }
@@ -1085,7 +1085,7 @@ namespace RalvoRio.Yostore
                     System.IO.File.Delete(tempFileName);
                     try
                     {
-                        RegistryKey rk = Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore\\", RegistryKeyPermissionCheck.ReadWriteSubTree);
+                        RegistryKey rk = Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore", RegistryKeyPermissionCheck.ReadWriteSubTree);
                         rk.SetValue("PC224", "1");
                         sendBubbleMessage(MSG5);
                     }
@@ -1103,7 +1103,7 @@ namespace RalvoRio.Yostore
                     System.IO.File.Delete(tempFileName);
                     try
                     {
-                        RegistryKey rk = Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore\\", RegistryKeyPermissionCheck.ReadWriteSubTree);
+                        RegistryKey rk = Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore", RegistryKeyPermissionCheck.ReadWriteSubTree);
                         rk.SetValue("PC226", "1");
                         sendBubbleMessage(MSG4);
                     }

@@ -261,7 +261,7 @@ namespace RalvoRio.Yostore
 		{
 			try
 			{
-				RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\OBSAZA\OmniStore\YoStore\" + this.userID + @"\BigPacker\Outbox\");
+				RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\OBSAZA\OmniStore\YoStore\" + this.userID + @"\BigPacker\Outbox");
 				key.DeleteSubKeyTree(messageID);
 				key.Close();
 				key = null;

@@ -667,7 +667,7 @@ namespace RalvoRio.Yostore
 				{
 					string newPopData = "";
 					newPopData = MSG_Normal_CurrentPackage1.Replace("%value%", maxfilesize) + " MB/n" + MSG_Normal_CurrentPackage2 + Chr(2) + Chr(2) + Chr(1);
-					RegistryKey regCU = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore\\");
+					RegistryKey regCU = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore");
 					regCU.SetValue("NewPop", newPopData);
 					regCU.SetValue("PC221", "1");
 					regCU.Close();

@@ -115,7 +115,7 @@ namespace RalvoRio.Yostore
         {
             try
             {
-                RegistryKey Key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@"Software\OBSAZA\OmniStore\YoStore\");
+                RegistryKey Key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@"Software\OBSAZA\OmniStore\YoStore");
                 Key.SetValue("NewPop", message);
                 Key.Close();
                 Key = null;
