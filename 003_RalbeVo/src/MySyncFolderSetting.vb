@@ -92,7 +92,7 @@ Public Class MySyncFolderSetting
                 tCRijndael = Nothing
             End If
 
-            tempPF = "C:\Briveria WebStorage\" & tempUser & "\MySyncFolder\"
+            tempPF = IO.Path.GetFullPath(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).Substring(0, 1) & ":\BRIVERIA WebStorage\" & tempUser & "\MySyncFolder\")
             TextBox_MySyncFolderPath.Text = tempPF
         End If
 
@@ -493,7 +493,7 @@ _Nextone:
 
         End Try
         Try
-            File.Delete(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) & "\Links\MySyncFolder.lnk")
+            File.Delete(IO.Path.GetDirectoryName(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)) & "\Links\MySyncFolder.lnk")
         Catch ex As Exception
 
         End Try
@@ -517,7 +517,7 @@ _Nextone:
                     tCRijndael = Nothing
                 End If
 
-                MySyncFolderPath = "C:\Briveria WebStorage\" & tempUser & "\MySyncFolder\"
+                MySyncFolderPath = IO.Path.GetFullPath(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).Substring(0, 1) & ":\BRIVERIA WebStorage\" & tempUser & "\MySyncFolder\")
                 Try
                     If tempUser.Trim = "" Then Exit Try
                     IO.Directory.CreateDirectory(MySyncFolderPath)
@@ -531,11 +531,11 @@ _Nextone:
             Catch ex As Exception
 
             End Try
-            ' On Windows Vista and later, a second shortcut goes to the Links folder. Its path
-            ' comes from the lower-cased Documents path with "documents" replaced.
+            ' On Windows Vista and later, a second shortcut goes to the Links folder beside
+            ' Documents, the folder the engine copies its shortcut into.
             If Environment.OSVersion.Version.Major >= 6 Then
                 Try
-                    PF.CreateShortCut("MySyncFolder", Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments).ToLower.Replace("documents", "Links"), MySyncFolderPath, PF.GetParentPathFromPath(MySyncFolderPath), PF.WorkFolder + "ICON\SyncFolderBlue.ico", 0)
+                    PF.CreateShortCut("MySyncFolder", IO.Path.GetDirectoryName(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)) & "\Links", MySyncFolderPath, PF.GetParentPathFromPath(MySyncFolderPath), PF.WorkFolder + "ICON\SyncFolderBlue.ico", 0)
                 Catch ex As Exception
 
                 End Try
@@ -547,6 +547,15 @@ _Nextone:
 
     End Sub
     Private m_o As Point
+
+    Private Sub Form2_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        ' The offset from the cursor to the window's corner, kept while the window is dragged.
+        m_o = New Point(Me.Location.X - MousePosition.X, Me.Location.Y - MousePosition.Y)
+    End Sub
+
+    Private Sub PictureBox_Title_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        Form2_MouseDown(sender, e)
+    End Sub
 
     Private Sub Form2_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         Try

@@ -453,7 +453,7 @@ Public Class MySyncFolderWizard
                     _CRijndael = Nothing
                 End If
             End If
-            _Path = "C:\Briveria WebStorage\" & CurrentUserID & "\MySyncFolder\"
+            _Path = IO.Path.GetFullPath(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).Substring(0, 1) & ":\BRIVERIA WebStorage\" & CurrentUserID & "\MySyncFolder\")
 
             ' The folder is created only when a user ID is known. The path is returned and the
             ' shortcut is attempted either way.
@@ -1026,6 +1026,15 @@ Public Class MySyncFolderWizard
 
     Private m_o As Point
 
+    Private Sub Form2_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        ' The offset from the cursor to the window's corner, kept while the window is dragged.
+        m_o = New Point(Me.Location.X - MousePosition.X, Me.Location.Y - MousePosition.Y)
+    End Sub
+
+    Private Sub PictureBox_Title_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        Form2_MouseDown(sender, e)
+    End Sub
+
     ''' <summary>
     ''' Location becomes the screen cursor position shifted by m_o, for as long as the left button
     ''' is down.
@@ -1058,15 +1067,6 @@ Public Class MySyncFolderWizard
         End Try
     End Sub
 
-
-    Private Sub _FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        Try
-            ' The form disposes itself when closed, so it cannot be shown again after closing.
-            Me.Dispose()
-        Catch ex As Exception
-
-        End Try
-    End Sub
 
     Private Sub PictureBox_Close_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox_Close.Click
         Dim tmpFilePath As String = ""

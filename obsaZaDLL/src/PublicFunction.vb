@@ -550,10 +550,9 @@ Public Class PublicFunction
         End Get
     End Property
 
+    ''' <summary>The drive the engine keeps its folders on (X:\aws, X:\BRIVERIA WebStorage): that of the application data folder.</summary>
     Public Function GetSystemDefaultDisk() As String
-        Dim dir As String = Environment.SystemDirectory
-        If dir = "" Then dir = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
-        Return Path.GetPathRoot(dir)
+        Return Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).Substring(0, 1) & ":\"
     End Function
 
     Private Shared ReadOnly Separators As Char() = {"\"c, "/"c}

@@ -14,12 +14,8 @@ Public Class DriveTests
         Return WindowDriver.WasStarted(StartedLog, "BriveriaWSPanel")
     End Function
 
-    ''' <summary>Stores credentials as the wizards do and marks Drive's wizard as run.</summary>
-    Private Sub StoreCredentials(ByVal id As String, ByVal pwd As String)
-        Dim C As New CRijndael
-        If id <> "" Then PF.USERID = "Encrypt:" & C.StringEncrypt(C.StringEncrypt(id, ""), PF.GetPC_ID())
-        If pwd <> "" Then PF.userPassword = "Encrypt:" & C.StringEncrypt(C.StringEncrypt(pwd, ""), PF.GetPC_ID())
-        PF.SetFunctionWizardHadRun("DriveSetting", "Drive", "")
+    Private Overloads Sub StoreCredentials(ByVal id As String, ByVal pwd As String)
+        StoreCredentials(id, pwd, "DriveSetting", "Drive")
     End Sub
 
     <Fact>

@@ -20,7 +20,17 @@ Public MustInherit Class ProgramTests
         IO.File.Delete(StartedLog)
     End Sub
 
+    ''' <summary>Stores credentials as the wizards do ("" stores none) and marks the program's wizard as run.</summary>
+    Protected Sub StoreCredentials(ByVal id As String, ByVal pwd As String, ByVal regKey As String, ByVal apName As String)
+        Dim C As New Global.obsaZaDLL.CRijndael
+        If id <> "" Then PF.USERID = "Encrypt:" & C.StringEncrypt(C.StringEncrypt(id, ""), PF.GetPC_ID())
+        If pwd <> "" Then PF.userPassword = "Encrypt:" & C.StringEncrypt(C.StringEncrypt(pwd, ""), PF.GetPC_ID())
+        PF.SetFunctionWizardHadRun(regKey, apName, "")
+    End Sub
+
+    ''' <summary>Ends the engine a program started, then clears the settings.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
+        PF.KillRunningAWSservice()
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(YoStore, False)
     End Sub
 End Class

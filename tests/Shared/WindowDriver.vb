@@ -52,10 +52,10 @@ Public Class WindowDriver
         Assert.Equal(0, Steps.Count)
     End Sub
 
-    ''' <summary>Closes a message box with its button and returns its text.</summary>
-    Public Shared Function Answer(ByVal box As Form) As String
+    ''' <summary>Closes a message box, with the named button if one is given, and returns its text.</summary>
+    Public Shared Function Answer(ByVal box As Form, Optional ByVal button As String = Nothing) As String
         Answer = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)
-        box.Close()
+        If button Is Nothing Then box.Close() Else box.Controls.OfType(Of Button)().First(Function(b) b.Text = button).PerformClick()
     End Function
 
     Public Shared Function Find(ByVal f As Form, ByVal name As String) As Control

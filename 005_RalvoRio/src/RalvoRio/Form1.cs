@@ -3650,7 +3650,7 @@ namespace RalvoRio {
 				regTmp.Close();
 				regTmp=null;
 
-				string oldMySyncFolderPath=this.webStoragePath + "\\" +userID +"\\MySyncFolder";
+				string oldMySyncFolderPath=Path.GetFullPath(this.webStoragePath + "\\" +userID +"\\MySyncFolder");
 				if(Directory.Exists(oldMySyncFolderPath)==false)return;
 				DirectoryInfo sourceX=new DirectoryInfo(oldMySyncFolderPath);
 				DirectoryInfo targetX=new DirectoryInfo(mainSyncFolderPath);

@@ -1,0 +1,7 @@
+''' <summary>
+''' Public fields, not constants, so any code can reassign these names.
+''' </summary>
+Module PublicModule
+    Public AP_Name As String = "MySyncFolder"
+    Public RegKey_Name As String = "MySyncFolderSetting"
+End Module
