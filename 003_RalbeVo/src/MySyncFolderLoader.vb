@@ -110,7 +110,7 @@ Public Class MySyncFolderLoader
                                 End Try
                                 CR1 = Nothing
                             End If
-                            StrAPData = IO.Path.GetFullPath(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).Substring(0, 1) & ":\BRIVERIA WebStorage\" & UserID_Temp & "\MySyncFolder\")
+                            StrAPData = IO.Path.GetFullPath(PF.GetSystemDefaultDisk() & "BRIVERIA WebStorage\" & UserID_Temp & "\MySyncFolder\")
                             LaunchStringArg = StrAPData
                         End If
                         Dim StartInfo1 As New ProcessStartInfo(LaunchStringArg)

@@ -92,7 +92,7 @@ Public Class MySyncFolderSetting
                 tCRijndael = Nothing
             End If
 
-            tempPF = IO.Path.GetFullPath(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).Substring(0, 1) & ":\BRIVERIA WebStorage\" & tempUser & "\MySyncFolder\")
+            tempPF = IO.Path.GetFullPath(PF.GetSystemDefaultDisk() & "BRIVERIA WebStorage\" & tempUser & "\MySyncFolder\")
             TextBox_MySyncFolderPath.Text = tempPF
         End If
 
@@ -517,7 +517,7 @@ _Nextone:
                     tCRijndael = Nothing
                 End If
 
-                MySyncFolderPath = IO.Path.GetFullPath(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).Substring(0, 1) & ":\BRIVERIA WebStorage\" & tempUser & "\MySyncFolder\")
+                MySyncFolderPath = IO.Path.GetFullPath(PF.GetSystemDefaultDisk() & "BRIVERIA WebStorage\" & tempUser & "\MySyncFolder\")
                 Try
                     If tempUser.Trim = "" Then Exit Try
                     IO.Directory.CreateDirectory(MySyncFolderPath)

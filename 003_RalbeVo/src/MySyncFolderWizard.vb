@@ -453,7 +453,7 @@ Public Class MySyncFolderWizard
                     _CRijndael = Nothing
                 End If
             End If
-            _Path = IO.Path.GetFullPath(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).Substring(0, 1) & ":\BRIVERIA WebStorage\" & CurrentUserID & "\MySyncFolder\")
+            _Path = IO.Path.GetFullPath(PF.GetSystemDefaultDisk() & "BRIVERIA WebStorage\" & CurrentUserID & "\MySyncFolder\")
 
             ' The folder is created only when a user ID is known. The path is returned and the
             ' shortcut is attempted either way.
