@@ -31,8 +31,12 @@ Public Class MySyncFolderTests
 
     ''' <summary>What an installation records for the engine: the program folder and the browser's languages.</summary>
     Private Sub Installed()
-        Registry.CurrentUser.CreateSubKey(YoStore).SetValue("PATH", PF.WorkFolder)
-        Registry.CurrentUser.CreateSubKey("Software\Microsoft\Internet Explorer\International").SetValue("AcceptLanguage", "en-US")
+        Using rk As RegistryKey = Registry.CurrentUser.CreateSubKey(YoStore)
+            rk.SetValue("PATH", PF.WorkFolder)
+        End Using
+        Using rk As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Microsoft\Internet Explorer\International")
+            rk.SetValue("AcceptLanguage", "en-US")
+        End Using
     End Sub
 
     ''' <summary>Writes a value under the signed-in user's key, as the engine does.</summary>
