@@ -20,11 +20,9 @@ Partial Public Class BackupSetting
                 End If
             ElseIf CType(e.Object, ListViewSubItem).Tag = "detail" Then
                 Dim strExplorerPath As String = ""
-                strExplorerPath = System.Environment.GetFolderPath(Environment.SpecialFolder.System)
-                ' Turns the system folder into the Windows folder's explorer.exe, e.g.
-                ' "C:\Windows\System32" becomes "C:\WINDOWS\explorer.exe". The path is upper-cased
-                ' first so the match ignores case.
-                strExplorerPath = strExplorerPath.ToUpper().Replace("SYSTEM32", "explorer.exe")
+                ' The Windows folder's explorer.exe, e.g. "C:\Windows\explorer.exe". A system with
+                ' no Windows folder (Mono) gives "explorer.exe", looked up on PATH.
+                strExplorerPath = IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.Windows), "explorer.exe")
 
                 Dim processinfo As ProcessStartInfo
                 processinfo = New ProcessStartInfo(strExplorerPath)
@@ -93,10 +91,10 @@ Partial Public Class BackupSetting
                     Dim cchange As String
                     Dim csource As String
                     cchange = strPath.ToLower(System.Globalization.CultureInfo.CurrentCulture).Trim
-                    ' The trailing backslash keeps folder prefixes exact. Without it, "c:\data"
+                    ' The trailing separator keeps folder prefixes exact. Without it, "c:\data"
                     ' would count as containing "c:\database".
-                    If cchange.EndsWith("\") = False Then
-                        cchange = cchange & "\"
+                    If cchange.EndsWith(IO.Path.DirectorySeparatorChar) = False Then
+                        cchange = cchange & IO.Path.DirectorySeparatorChar
                     End If
                     needadd = True
                     ' Redundant items are collected here and removed after the loop, so the Items
@@ -108,8 +106,8 @@ Partial Public Class BackupSetting
                         ' Entries whose paths no longer exist are neither folders nor files. They
                         ' are left untouched and never block the add.
                         If IO.Directory.Exists(csource) = True Then
-                            If csource.EndsWith("\") = False Then
-                                csource = csource & "\"
+                            If csource.EndsWith(IO.Path.DirectorySeparatorChar) = False Then
+                                csource = csource & IO.Path.DirectorySeparatorChar
                             End If
                             ' An existing folder that is a prefix of the new one already covers
                             ' it. Example: "c:\data\" exists, so adding "c:\data\docs\" is
@@ -204,7 +202,7 @@ Partial Public Class BackupSetting
                     Dim needadd As Boolean
                     Dim cchange As String
                     Dim csource As String
-                    ' No trailing backslash here: the file path is matched as-is against folder
+                    ' No trailing separator here: the file path is matched as-is against folder
                     ' prefixes and against listed file paths.
                     cchange = strPath.ToLower(System.Globalization.CultureInfo.CurrentCulture).Trim
                     needadd = True
@@ -213,8 +211,8 @@ Partial Public Class BackupSetting
                     For Each itemlist In ListView_Rules.Items
                         csource = itemlist.SubItems.Item(1).Text.ToLower(System.Globalization.CultureInfo.CurrentCulture).Trim
                         If IO.Directory.Exists(csource) = True Then
-                            If csource.EndsWith("\") = False Then
-                                csource = csource & "\"
+                            If csource.EndsWith(IO.Path.DirectorySeparatorChar) = False Then
+                                csource = csource & IO.Path.DirectorySeparatorChar
                             End If
                             ' A file that lies inside an already listed folder is not added.
                             If cchange.Length > csource.Length Then
@@ -364,6 +362,8 @@ Partial Public Class BackupSetting
             ' does not respond during that time.
             System.Threading.Thread.Sleep(2000)
             PF.Backup_ReflashExplorer("", True)
+            ' The engine reads the rules as it starts, and nothing else here starts it again.
+            PF.RunBackupService(True)
         Catch ex As Exception
 
         End Try

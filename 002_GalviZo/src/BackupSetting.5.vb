@@ -352,7 +352,12 @@ Partial Public Class BackupSetting
         Catch ex As System.Exception
         End Try
     End Sub
-    Private Sub PictureBox_Title_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub Form2_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown, PictureBox_Title.MouseDown
+        ' The offset from the cursor to the window's corner, kept while the window is dragged.
+        m_o = New Point(Me.Location.X - MousePosition.X, Me.Location.Y - MousePosition.Y)
+    End Sub
+
+    Private Sub PictureBox_Title_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureBox_Title.MouseMove
         Try
             If e.Button = System.Windows.Forms.MouseButtons.Left Then
                 ' Relocate the form while the user moves the mouse

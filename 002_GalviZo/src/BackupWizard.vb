@@ -1365,15 +1365,16 @@ Public Class BackupWizard
         End Try
     End Sub
 
-    Private Sub _FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
-        Try
-            Me.Dispose()
-        Catch ex As Exception
+    Private m_o As System.Drawing.Point
 
-        End Try
+    Private Sub Form2_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        ' The offset from the cursor to the window's corner, kept while the window is dragged.
+        m_o = New Point(Me.Location.X - MousePosition.X, Me.Location.Y - MousePosition.Y)
     End Sub
 
-    Private m_o As System.Drawing.Point
+    Private Sub PictureBox_Title_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        Form2_MouseDown(sender, e)
+    End Sub
 
     ''' <summary>
     ''' Shows the pressed image, from AP_Dir\image if present and otherwise from resources, then

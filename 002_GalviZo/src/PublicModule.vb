@@ -8,4 +8,9 @@ Module PublicModule
 
     Public RegKey_Name As String = "BackupSetting"
 
+    ''' <summary>
+    ''' The program folder.
+    ''' </summary>
+    Public AP_Dir As String = Application.StartupPath
+
 End Module

@@ -28,6 +28,44 @@ Public MustInherit Class ProgramTests
         PF.SetFunctionWizardHadRun(regKey, apName, "")
     End Sub
 
+    ''' <summary>What an installation records for the engine: the program folder and the browser's languages.</summary>
+    Protected Sub Installed()
+        Using rk As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(YoStore)
+            rk.SetValue("PATH", PF.WorkFolder)
+        End Using
+        Using rk As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Internet Explorer\International")
+            rk.SetValue("AcceptLanguage", "en-US")
+        End Using
+    End Sub
+
+    ''' <summary>Writes a value under the signed-in user's key, as the engine does.</summary>
+    Protected Sub WriteUser(ByVal subKey As String, ByVal name As String, ByVal value As String)
+        Using rk As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(YoStore & "\" & Seeded & "\" & subKey)
+            rk.SetValue(name, value)
+        End Using
+    End Sub
+
+    ''' <summary>Whether done becomes true within the seconds given, the window's messages handled meanwhile.</summary>
+    Protected Shared Function Within(ByVal seconds As Integer, ByVal done As Func(Of Boolean)) As Boolean
+        Dim until As Date = Now.AddSeconds(seconds)
+        Do Until done() OrElse Now > until
+            System.Windows.Forms.Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        Loop
+        Return done()
+    End Function
+
+    ''' <summary>The ids of the running engines (Mono names their processes after itself).</summary>
+    Protected Shared Function Engines() As List(Of Integer)
+        Engines = New List(Of Integer)
+        For Each p As Process In Process.GetProcesses()
+            Try
+                If p.Modules.Cast(Of ProcessModule)().Any(Function(m) m.ModuleName = "BriveriaWSService.exe") Then Engines.Add(p.Id)
+            Catch ex As Exception
+            End Try
+        Next
+    End Function
+
     ''' <summary>Ends the engine a program started, then clears the settings.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         PF.KillRunningAWSservice()

@@ -113,12 +113,21 @@ Public Class WindowDriver
     ''' one of them records it in started.log (Mono looks an address up as a program on PATH).
     ''' </summary>
     Public Shared Sub LinkBrowser(ByVal ParamArray urls As String())
-        Dim web As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "web")
-        Dim browser As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../stubs/browser/browser"))
         For Each url As String In urls
-            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(web & "/" & url))
-            Process.Start(New ProcessStartInfo("ln", "-sf """ & browser & """ """ & web & "/" & url & """") With {.UseShellExecute = False}).WaitForExit()
+            LinkOnPath("browser/browser", url)
         Next
+    End Sub
+
+    ''' <summary>Puts the file-manager stand-in on this process's PATH as explorer.exe, so that a folder a program shows is recorded in started.log.</summary>
+    Public Shared Sub LinkExplorer()
+        LinkOnPath("explorer/explorer.exe", "explorer.exe")
+    End Sub
+
+    Private Shared Sub LinkOnPath(ByVal stub As String, ByVal name As String)
+        Dim web As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "web")
+        Dim target As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../stubs", stub))
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(web & "/" & name))
+        Process.Start(New ProcessStartInfo("ln", "-sf """ & target & """ """ & web & "/" & name & """") With {.UseShellExecute = False}).WaitForExit()
         If Not Environment.GetEnvironmentVariable("PATH").StartsWith(web) Then Environment.SetEnvironmentVariable("PATH", web & ":" & Environment.GetEnvironmentVariable("PATH"))
     End Sub
 
