@@ -96,7 +96,8 @@ public partial class EngineTests
         Thread.Sleep(1100);
         bytes[100] ^= 0xFF;
         File.WriteAllBytes(single, bytes);
-        WaitUntil(() => File.ReadAllBytes(Remote(single))[100] == bytes[100]);
+        // The service copies the new content over the file, so a read can meet it still short.
+        WaitUntil(() => File.ReadAllBytes(Remote(single)) is var b && b.Length > 100 && b[100] == bytes[100]);
         Assert.Equal(held[40000], File.ReadAllBytes(Remote(single))[40000]);
         Assert.Equal((int.Parse(version) + 1).ToString(), HeadVersion(Remote(single)));
 
