@@ -156,41 +156,21 @@ Public Class BackupProgramTests
 
     <Fact>
     Public Sub SignInAnswersEachRefusalAsTheLoginCodeSays()
-        Dim account As String = IO.Path.Combine(Service.Data, "accounts", Seeded & ".txt")
-        Dim seen As New List(Of String), quiet As Boolean, otpAsked As Boolean
+        Dim seen As New List(Of String), quiet As Boolean, codeAsked As New List(Of Boolean)
         Dim nextPage As Action(Of Form) = Sub(f) WindowDriver.Click(f, "PictureBox_Next")
         Try
-            RunBackup(nextPage, nextPage, nextPage, nextPage, nextPage,
+            RunBackup(New Action(Of Form)() {nextPage, nextPage, nextPage, nextPage, nextPage,
                 Sub(f) SignIn(f, "", ""),
                 Sub(box) seen.Add(WindowDriver.Answer(box)),
                 Sub(f)
                     SignIn(f, Seeded, "wrong password")
                     quiet = Not WindowDriver.Find(f, "TextBox_OTP").Visible AndAlso Not WindowDriver.Find(f, "LinkLabel_LoginLock").Visible
-                    StorageServiceFixture.SetPortal("http://127.0.0.1:1")
-                    SignIn(f, Seeded, "password1")
-                End Sub,
-                Sub(box)
-                    seen.Add(WindowDriver.Answer(box))
-                    StorageServiceFixture.SetPortal(Service.URL)
-                    IO.File.WriteAllText(account, IO.File.ReadAllText(account).Replace("otp=" & vbLf, "otp=123456" & vbLf))
-                End Sub,
-                Sub(f) SignIn(f, Seeded, "password1"),
-                Sub(f)
-                    otpAsked = WindowDriver.Find(f, "TextBox_OTP").Visible
-                    WindowDriver.Find(f, "TextBox_OTP").Text = "000000"
-                    WindowDriver.Click(f, "PictureBox_Next")
-                End Sub,
-                Sub(box) seen.Add(WindowDriver.Answer(box)),
-                Sub(f)
-                    WindowDriver.Find(f, "TextBox_OTP").Text = "123456"
-                    WindowDriver.Click(f, "PictureBox_Next")
-                End Sub,
-                Sub(f) f.Close())
+                End Sub}.Concat(NoServiceThenCodeSteps(Service, seen, codeAsked)).Concat({Sub(f) f.Close()}).ToArray())
         Finally
-            IO.File.WriteAllText(account, IO.File.ReadAllText(account).Replace("otp=123456", "otp="))
+            Service.SetCode("")
         End Try
         Assert.True(quiet)
-        Assert.True(otpAsked)
+        Assert.Equal({True}, codeAsked)
         Assert.Equal({PF.GetWording("FormLogin_Label_Loginfail", True), PF.GetWording("Msg_NotConnection", True), PF.GetWording("otp.authfail", True)}, seen)
         Assert.Equal(Seeded, PF.GetUID)
     End Sub

@@ -65,42 +65,20 @@ Public Class GoToWebTests
     Public Sub SignInAnswersEachRefusalAsTheLoginCodeSays()
         Dim unverified As String = "unverified." & Guid.NewGuid().ToString("N").Substring(0, 8) & "@example.com"
         Assert.True(ServerAPI.GetServerAPI(PF).NewRegister(unverified, "password1", "Test"))
-        Dim account As String = IO.Path.Combine(Service.Data, "accounts", Seeded & ".txt")
-        Dim seen As New List(Of String)
-        Dim otpAsked As Boolean
+        Dim seen As New List(Of String), codeAsked As New List(Of Boolean)
         Dim result As DialogResult
         Try
-            Using ui As New WindowDriver(
+            Using ui As New WindowDriver(New Action(Of Form)() {
                 Sub(f) WindowDriver.Click(f, "PictureBox_Next"),
                 Sub(f) SignIn(f, unverified, "password1"),
-                Sub(dialog) dialog.CancelButton.PerformClick(),
-                Sub(f)
-                    StorageServiceFixture.SetPortal("http://127.0.0.1:1")
-                    SignIn(f, Seeded, "password1")
-                End Sub,
-                Sub(f)
-                    seen.Add(WindowDriver.Answer(f))
-                    StorageServiceFixture.SetPortal(Service.URL)
-                    IO.File.WriteAllText(account, IO.File.ReadAllText(account).Replace("otp=" & vbLf, "otp=123456" & vbLf))
-                End Sub,
-                Sub(f) SignIn(f, Seeded, "password1"),
-                Sub(f)
-                    otpAsked = WindowDriver.Find(f, "TextBox_OTP").Visible
-                    WindowDriver.Find(f, "TextBox_OTP").Text = "000000"
-                    WindowDriver.Click(f, "PictureBox_Next")
-                End Sub,
-                Sub(f) seen.Add(WindowDriver.Answer(f)),
-                Sub(f)
-                    WindowDriver.Find(f, "TextBox_OTP").Text = "123456"
-                    WindowDriver.Click(f, "PictureBox_Next")
-                End Sub)
+                Sub(dialog) dialog.CancelButton.PerformClick()}.Concat(NoServiceThenCodeSteps(Service, seen, codeAsked)).ToArray())
                 result = NewWizard().ShowDialog()
                 ui.AssertDone()
             End Using
         Finally
-            IO.File.WriteAllText(account, IO.File.ReadAllText(account).Replace("otp=123456", "otp="))
+            Service.SetCode("")
         End Try
-        Assert.True(otpAsked)
+        Assert.Equal({True}, codeAsked)
         Assert.Equal({PF.GetWording("Msg_NotConnection", True), PF.GetWording("otp.authfail", True)}, seen)
         Assert.Equal(DialogResult.OK, result)
         Assert.Equal(Seeded, PF.GetUID)

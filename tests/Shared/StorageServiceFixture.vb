@@ -49,6 +49,12 @@ Public Class StorageServiceFixture
         End Using
     End Sub
 
+    ''' <summary>Sets the one-time code that signing in to the seeded account asks for ("" for none).</summary>
+    Public Sub SetCode(ByVal code As String)
+        Dim account As String = IO.Path.Combine(Data, "accounts", Seeded & ".txt")
+        IO.File.WriteAllLines(account, IO.File.ReadAllLines(account).Select(Function(l) If(l.StartsWith("otp="), "otp=" & code, l)))
+    End Sub
+
     ''' <summary>Clears this user's settings but the service's address.</summary>
     Public Sub ClearSettings()
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(YoStore, False)

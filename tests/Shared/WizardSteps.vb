@@ -48,4 +48,33 @@ Public Module WizardSteps
         service.OpenVerificationMail(id)
         dialog.AcceptButton.PerformClick()
     End Sub
+
+    ''' <summary>
+    ''' Signs in to the seeded account while the service cannot be reached, then with a one-time code
+    ''' on the account: a wrong code, then the right one. The messages shown go to seen and whether
+    ''' the code box showed to codeAsked; the caller clears the code with service.SetCode("").
+    ''' </summary>
+    Public Function NoServiceThenCodeSteps(ByVal service As StorageServiceFixture, ByVal seen As List(Of String), ByVal codeAsked As List(Of Boolean)) As Action(Of Form)()
+        Return {
+            Sub(f)
+                StorageServiceFixture.SetPortal("http://127.0.0.1:1")
+                SignIn(f, StorageServiceFixture.Seeded, "password1")
+            End Sub,
+            Sub(box)
+                seen.Add(WindowDriver.Answer(box))
+                StorageServiceFixture.SetPortal(service.URL)
+                service.SetCode("123456")
+            End Sub,
+            Sub(f) SignIn(f, StorageServiceFixture.Seeded, "password1"),
+            Sub(f)
+                codeAsked.Add(WindowDriver.Find(f, "TextBox_OTP").Visible)
+                WindowDriver.Find(f, "TextBox_OTP").Text = "000000"
+                WindowDriver.Click(f, "PictureBox_Next")
+            End Sub,
+            Sub(box) seen.Add(WindowDriver.Answer(box)),
+            Sub(f)
+                WindowDriver.Find(f, "TextBox_OTP").Text = "123456"
+                WindowDriver.Click(f, "PictureBox_Next")
+            End Sub}
+    End Function
 End Module
