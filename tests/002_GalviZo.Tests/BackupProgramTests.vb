@@ -29,19 +29,6 @@ Public Class BackupProgramTests
         Return IO.Directory.CreateDirectory(IO.Path.Combine(Items, name)).FullName
     End Function
 
-    ''' <summary>A control or dialog a form keeps but does not show, such as its folder dialog.</summary>
-    Private Shared Function Hidden(ByVal f As Form, ByVal name As String) As Object
-        Return f.GetType().GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
-    End Function
-
-    ''' <summary>Picks path in the form's folder dialog, opened by the named button.</summary>
-    Private Shared Function Browse(ByVal button As String, ByVal path As String) As Action(Of Form)
-        Return Sub(f)
-                   CType(Hidden(f, "FolderBrowserDialog1"), FolderBrowserDialog).SelectedPath = path
-                   WindowDriver.Click(f, button)
-               End Sub
-    End Function
-
     Private Shared ReadOnly OK As Action(Of Form) = Sub(dialog) dialog.AcceptButton.PerformClick()
 
     Private Shared Sub ShowTab(ByVal f As Form, ByVal page As String)
@@ -93,7 +80,7 @@ Public Class BackupProgramTests
                                           End Sub
         Dim pick As Func(Of String, Action(Of Form)) = Function(path) Sub(f)
                                                                           shown.Add(WindowDriver.Find(f, "TextBox_UserSelect").Text)
-                                                                          Browse("Button_UserSelect", path)(f)
+                                                                          Browse(f, "Button_UserSelect", path)
                                                                       End Sub
         RunBackup(nextPage,
             Sub(f)
@@ -275,7 +262,7 @@ Public Class BackupProgramTests
         Dim listed As New List(Of String()), seen As New List(Of String), backedUpColor As Color, applyAfter As Boolean = True, engine As New List(Of Integer)
         Dim show As Action(Of Form) = Sub(f) listed.Add(Rows(f))
         Dim addFile As Action(Of Form) = Sub(f)
-                                             Dim dialog As FileDialog = Hidden(f, "OpenFileDialog1")
+                                             Dim dialog As FileDialog = WindowDriver.Hidden(f, "OpenFileDialog1")
                                              ' Runs in the dialog's own message loop, before the driver's next tick.
                                              f.BeginInvoke(New Action(Sub()
                                                                           CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog), ComboBox).Text = notes
@@ -288,19 +275,19 @@ Public Class BackupProgramTests
                 ShowTab(f, "TabPage_BackedUpItems")
                 show(f)
                 backedUpColor = Rules(f).Items(0).SubItems(1).NormalStyle.TextColor
-                Browse("Button_AddFolder", data)(f)
+                Browse(f, "Button_AddFolder", data)
             End Sub, OK,
             Sub(f)
                 show(f)
-                Browse("Button_AddFolder", docs)(f)
+                Browse(f, "Button_AddFolder", docs)
             End Sub, OK,
             Sub(f)
                 show(f)
-                Browse("Button_AddFolder", "/")(f)
+                Browse(f, "Button_AddFolder", "/")
             End Sub, OK,
             Sub(f)
                 show(f)
-                Browse("Button_AddFolder", synced)(f)
+                Browse(f, "Button_AddFolder", synced)
             End Sub, OK,
             Sub(box) seen.Add(WindowDriver.Answer(box)),
             Sub(f)

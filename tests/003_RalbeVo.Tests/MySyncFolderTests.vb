@@ -196,8 +196,7 @@ Public Class MySyncFolderTests
         Dim browse As Func(Of String, Action(Of Form)) =
             Function(path) Sub(f)
                                 shown.Add(WindowDriver.Find(f, "TextBox_MySyncFolderPath").Text)
-                                CType(f.GetType().GetProperty("FolderBrowserDialog1", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), FolderBrowserDialog).SelectedPath = path
-                                WindowDriver.Click(f, "Button_Browse")
+                                WizardSteps.Browse(f, "Button_Browse", path)
                             End Sub
         Dim ok As Action(Of Form) = Sub(dialog) dialog.AcceptButton.PerformClick()
         RunMySyncFolder(

@@ -62,6 +62,11 @@ Public Class WindowDriver
         Return f.Controls.Find(name, True)(0)
     End Function
 
+    ''' <summary>A component the form keeps but does not show, such as its folder dialog.</summary>
+    Public Shared Function Hidden(ByVal f As Form, ByVal name As String) As Object
+        Return f.GetType().GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)
+    End Function
+
     ''' <summary>A click on the named control, as the mouse makes it.</summary>
     Public Shared Sub Click(ByVal f As Form, ByVal name As String)
         Raise(Find(f, name), "OnClick", EventArgs.Empty)

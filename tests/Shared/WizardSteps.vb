@@ -18,6 +18,12 @@ Public Module WizardSteps
         WindowDriver.Click(f, "PictureBox_Next")
     End Sub
 
+    ''' <summary>Picks path in the form's folder dialog, opened by the named button; the dialog is then the top window.</summary>
+    Public Sub Browse(ByVal f As Form, ByVal button As String, ByVal path As String)
+        CType(WindowDriver.Hidden(f, "FolderBrowserDialog1"), FolderBrowserDialog).SelectedPath = path
+        WindowDriver.Click(f, button)
+    End Sub
+
     ''' <summary>
     ''' Drags the wizard at (100, 100) by its title, then by its background, 100 to the right and 60
     ''' down, closes it and returns where each drag left it.
