@@ -39,9 +39,9 @@ Public Class BackupProgramTests
         Return WindowDriver.Find(f, "ListView_Rules")
     End Function
 
-    ''' <summary>The rows of the backed-up items: path, backed-up size, total size.</summary>
+    ''' <summary>The rows of the backed-up items (path, backed-up size, total size), by path: Mono's registry keeps no order of the stored rules.</summary>
     Private Shared Function Rows(ByVal f As Form) As String()
-        Return Rules(f).Items.Cast(Of Lists.ListViewItem)().Select(Function(i) String.Join("|", i.SubItems(1).Text, i.SubItems(2).Text, i.SubItems(3).Text)).ToArray()
+        Return Rules(f).Items.Cast(Of Lists.ListViewItem)().Select(Function(i) String.Join("|", i.SubItems(1).Text, i.SubItems(2).Text, i.SubItems(3).Text)).OrderBy(Function(r) r).ToArray()
     End Function
 
     ''' <summary>Clicks the control in a row's cell, as the mouse does: the first click selects the row, the next one the cell.</summary>
@@ -274,7 +274,7 @@ Public Class BackupProgramTests
             Sub(f)
                 ShowTab(f, "TabPage_BackedUpItems")
                 show(f)
-                backedUpColor = Rules(f).Items(0).SubItems(1).NormalStyle.TextColor
+                backedUpColor = Rules(f).Items.Cast(Of Lists.ListViewItem)().First(Function(i) i.SubItems(1).Text = docs).SubItems(1).NormalStyle.TextColor
                 Browse(f, "Button_AddFolder", data)
             End Sub, OK,
             Sub(f)
@@ -306,7 +306,7 @@ Public Class BackupProgramTests
             End Sub)
         Dim row As Func(Of String, String) = Function(path) path & "|" & PF.SizeStrFromLength(PF.BackupState_RuleProcessedSize(path)) & "|" & PF.SizeStrFromLength(PF.BackupState_RuleTotalSize(path))
         Dim gone As String = "( " & PF.GetWording("Msg_Path_does_not_exist", True) & " ) " & missing
-        Assert.Equal({row(docs), gone & "|0 KB|0 KB"}, listed(0))
+        Assert.Equal({gone & "|0 KB|0 KB", row(docs)}, listed(0))
         Assert.Equal(Color.Green, backedUpColor)
         Assert.Equal({gone & "|0 KB|0 KB", row(data)}, listed(1))
         Assert.Equal(listed(1), listed(2))
