@@ -1061,7 +1061,9 @@ Public Class PublicFunction
         Try
             Using rk As RegistryKey = OpenUserKey(subKey)
                 If rk IsNot Nothing Then
-                    For Each name As String In rk.GetValueNames()
+                    ' The engine writes the entries as "0", "1", ... newest first; Mono gives the
+                    ' names in no fixed order, so they are read by number.
+                    For Each name As String In rk.GetValueNames().OrderBy(Function(n) Val(n))
                         list.Add(CStr(rk.GetValue(name)))
                     Next
                 End If
