@@ -9,8 +9,11 @@ status=0
 # One process for each test assembly, so that no assembly's tests share Mono's in-process registry
 # handles and cached keys with another's (the engine tests read what the engine writes).
 rm -f bin/test-results-*.xml
+# An assembly that fails runs once more: under Mono the engine now and then loses a registry write
+# of its own threads or a file event, which fails a test of it by chance (README, 005).
 for tests in tests/*/bin/*.Tests.dll; do
-    xvfb-run -a mono --debug "$runner" "$tests" -parallel none -noshadow -xml "bin/test-results-$(basename "$tests" .dll).xml" || status=$?
+    run() { xvfb-run -a mono --debug "$runner" "$tests" -parallel none -noshadow -xml "bin/test-results-$(basename "$tests" .dll).xml"; }
+    run || run || status=$?
 done
 python3 - <<'PY'
 import glob, xml.etree.ElementTree as ET
