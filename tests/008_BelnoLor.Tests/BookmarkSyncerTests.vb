@@ -24,6 +24,11 @@ Public Class BookmarkSyncerTests
         Return Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(name))
     End Function
 
+    ''' <summary>Selects the settings tab, as a click on it does.</summary>
+    Private Shared Sub ShowSettings(ByVal f As Form)
+        CType(WindowDriver.Find(f, "TabControl_BookmarkSyncer"), Containers.TabControl).SelectedPage = WindowDriver.Find(f, "TabPage_AdvSetting")
+    End Sub
+
     Private Function Box(ByVal f As Form, ByVal name As String) As Controls.CheckBox
         Return WindowDriver.Find(f, name)
     End Function
@@ -62,7 +67,7 @@ Public Class BookmarkSyncerTests
         Dim shown As Boolean() = Nothing, afterApply, afterTick As Boolean, stopped As Boolean
         RunBookmarkSyncer(
             Sub(f)
-                CType(WindowDriver.Find(f, "TabControl_BookmarkSyncer"), Containers.TabControl).SelectedPage = WindowDriver.Find(f, "TabPage_AdvSetting")
+                ShowSettings(f)
                 shown = {Box(f, "CheckBox_IE").Checked, Box(f, "CheckBox_Chrome").Checked, Box(f, "CheckBox_FireFox").Checked}
                 ' The list is not refreshed while the settings are shown.
                 WriteUser("RecentSyncBookmark\Files", "0", "CHROME_BOOKMARK|2026/12/15 10:05|" & Device("Laptop"))
@@ -97,7 +102,7 @@ Public Class BookmarkSyncerTests
         Try
             RunBookmarkSyncer(
                 Sub(f)
-                    CType(WindowDriver.Find(f, "TabControl_BookmarkSyncer"), Containers.TabControl).SelectedPage = WindowDriver.Find(f, "TabPage_AdvSetting")
+                    ShowSettings(f)
                     visible = {Box(f, "CheckBox_IE").Visible, Box(f, "CheckBox_Chrome").Visible, Box(f, "CheckBox_FireFox").Visible}
                     f.Close()
                 End Sub)
