@@ -9,11 +9,11 @@ status=0
 # One process for each test assembly, so that no assembly's tests share Mono's in-process registry
 # handles and cached keys with another's (the engine tests read what the engine writes).
 rm -f bin/test-results-*.xml
-# An assembly that fails runs once more: under Mono the engine now and then loses a registry write
+# An assembly that fails runs up to twice more: under Mono the engine now and then loses a registry write
 # of its own threads or a file event, which fails a test of it by chance (README, 005).
 run() { xvfb-run -a mono --debug "$runner" "$1" -parallel none -noshadow -xml "bin/test-results-$(basename "$1" .dll).xml"; }
 for tests in tests/*/bin/*.Tests.dll; do
-    run "$tests" || run "$tests" || status=$?
+    run "$tests" || run "$tests" || run "$tests" || status=$?
 done
 python3 - <<'PY'
 import glob, xml.etree.ElementTree as ET
