@@ -4,7 +4,8 @@
 //   accounts/<id>.attr  "<id><TAB><head version><TAB><attribute XML>" for every entry given
 //                       attributes (the last line of an id counts); a file's x-timeforsynccheck
 //                       is its last write time, which an upload or updateattribute sets
-//   transactions/<tx>.txt, .data  an upload in progress and the bytes received so far; a backup's
+//   transactions/<tx>.txt, .data  an upload in progress and the bytes received so far (a call
+//                       whose body is cut short adds none); a backup's
 //                       differential upload (file/allocate) starts from the file's bytes and
 //                       takes 16 KiB blocks (file/trunk) whose CRC-32 must match, until the final one
 // Every folder at the top of the sync root has a change sequence: "0" while it is empty, else a
@@ -162,7 +163,7 @@ namespace StorageService
         }
 
         // The webrelay calls: uploads in three steps on GET and POST query strings, and downloads.
-        static void WebRelay(HttpListenerContext context)
+        static void WebRelay(HttpListenerContext context, Stream input)
         {
             var q = context.Request.QueryString;
             string[] segments = context.Request.Url.AbsolutePath.Trim('/').Split('/');
@@ -196,7 +197,7 @@ namespace StorageService
                 if (!File.Exists(data) || q["tx"].IndexOfAny(Path.GetInvalidFileNameChars()) >= 0) reply = new XElement(step, new XElement("status", "219"));
                 else
                 {
-                    using (var file = new FileStream(data, FileMode.Append)) context.Request.InputStream.CopyTo(file);
+                    using (var file = new FileStream(data, FileMode.Append)) input.CopyTo(file);
                     reply = new XElement(step, new XElement("status", "0"));
                 }
             }

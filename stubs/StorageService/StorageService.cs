@@ -93,7 +93,13 @@ namespace StorageService
             using (RegistryKey key = Registry.CurrentUser.CreateSubKey(@"SOFTWARE\OBSAZA\OmniStore\YoStore"))
                 key.SetValue("servicePortalURL", BaseURL);
             Console.WriteLine("Storage service stand-in listening on " + BaseURL + "/, data in " + Data);
-            while (true) Serve(listener.GetContext());
+            while (true)
+            {
+                HttpListenerContext context = listener.GetContext();
+                // Each call on its own thread: a client that stops sending a body in the middle
+                // holds up only its own call.
+                new Thread(() => Serve(context)) { IsBackground = true }.Start();
+            }
         }
 
         // Hands a connection to the HttpListener, decrypting it first when it opens with TLS.
@@ -120,7 +126,26 @@ namespace StorageService
             }
         }
 
+        static readonly object Gate = new object();
+
         static void Serve(HttpListenerContext context)
+        {
+            // The whole body is read first; a body cut short is dropped. Then the calls touch the
+            // data folder one at a time.
+            var body = new MemoryStream();
+            try
+            {
+                context.Request.InputStream.CopyTo(body);
+            }
+            catch (Exception)
+            {
+            }
+            if (context.Request.ContentLength64 > 0 && body.Length != context.Request.ContentLength64) return;
+            body.Position = 0;
+            lock (Gate) Serve(context, body);
+        }
+
+        static void Serve(HttpListenerContext context, Stream input)
         {
             string path = context.Request.Url.AbsolutePath;
             string reply;
@@ -128,14 +153,14 @@ namespace StorageService
             {
                 if (path.StartsWith("/webrelay/"))
                 {
-                    WebRelay(context);
+                    WebRelay(context, input);
                     return;
                 }
                 if (path == "/member/verify/")
                     reply = Verify(context.Request.QueryString["id"], context.Request.QueryString["code"]);
                 else
                 {
-                    string body = new StreamReader(context.Request.InputStream, Encoding.UTF8).ReadToEnd();
+                    string body = new StreamReader(input, Encoding.UTF8).ReadToEnd();
                     bool encrypted = body != "" && !body.TrimStart().StartsWith("<");
                     if (encrypted) body = new obsaZaDLL.CRijndael().StringDecrypt(body, "");
                     XElement answer = body == "" ? null : Handle(path, XElement.Parse(body));
