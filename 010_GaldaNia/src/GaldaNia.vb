@@ -115,7 +115,7 @@ Public Class GaldaNia
         Dim mProcessName As String
         Try
             mProcessName = Process.GetCurrentProcess.ProcessName
-            If UBound(Process.GetProcessesByName(mProcessName)) > 0 Then
+            If PublicFunction.FindProcesses(mProcessName).Count > 1 Then
                 PrevInstance = True
                 Exit Function
             Else

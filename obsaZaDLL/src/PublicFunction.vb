@@ -621,7 +621,7 @@ Public Class PublicFunction
     ''' The running copies of one of the product's programs: by process name, and by the program's
     ''' module in processes of a runtime that names them after itself (Mono: "mono-sgen").
     ''' </summary>
-    Private Shared Function FindProcesses(ByVal name As String) As List(Of Process)
+    Public Shared Function FindProcesses(ByVal name As String) As List(Of Process)
         Dim found As New List(Of Process)(Process.GetProcessesByName(name))
         For Each p As Process In Process.GetProcesses()
             Try

@@ -17,6 +17,9 @@
 //   tokens/<token>      the user id the token was given to
 //   storage/<id>/sync   the MySyncFolder root (id -5), storage/<id>/backup the backup root (-3, 0)
 //                       holding a folder for each computer backed up, at most maxbackuppc of them
+//   update.xml          the RSS feed the updater reads (GET /aws/win/?exe=<installed version>), as
+//                       the update server would publish it; each aws-updater item whose guid is no
+//                       newer than exe is left out. Without the file the feed has no item.
 // Files.cs keeps the folders and files themselves.
 // A registration creates an unverified account and prints the verification mail as a link that
 // verifies the account when opened. The auto-account check always refuses (returnstate 2).
@@ -73,7 +76,9 @@ namespace StorageService
             int innerPort = ((IPEndPoint)free.LocalEndpoint).Port;
             free.Stop();
             var listener = new HttpListener();
-            listener.Prefixes.Add("http://127.0.0.1:" + innerPort + "/");
+            // Any host: the updater asks for its feed through a proxy, that is this port, with the
+            // update server's name in the request.
+            listener.Prefixes.Add("http://*:" + innerPort + "/");
             listener.Start();
             var front = new TcpListener(IPAddress.Loopback, port);
             front.Start();
@@ -158,6 +163,8 @@ namespace StorageService
                 }
                 if (path == "/member/verify/")
                     reply = Verify(context.Request.QueryString["id"], context.Request.QueryString["code"]);
+                else if (path == "/aws/win/")
+                    reply = UpdateFeed(context.Request.QueryString["exe"]);
                 else
                 {
                     string body = new StreamReader(input, Encoding.UTF8).ReadToEnd();
@@ -180,6 +187,21 @@ namespace StorageService
             catch (Exception)
             {
             }
+        }
+
+        static string UpdateFeed(string exe)
+        {
+            string file = Path.Combine(Data, "update.xml");
+            XElement feed = File.Exists(file) ? XElement.Load(file) : new XElement("rss", new XElement("channel"));
+            Version installed;
+            if (Version.TryParse(exe ?? "", out installed))
+                feed.Descendants("item").Where(item =>
+                {
+                    Version offered;
+                    return ((string)item.Element("title") ?? "").ToLowerInvariant() == "aws-updater"
+                        && Version.TryParse((string)item.Element("guid") ?? "", out offered) && offered <= installed;
+                }).Remove();
+            return feed.ToString();
         }
 
         static void Reply(HttpListenerContext context, string reply)

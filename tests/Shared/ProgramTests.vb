@@ -67,7 +67,7 @@ Public MustInherit Class ProgramTests
     End Function
 
     ''' <summary>Ends the engine a program started, then clears the settings.</summary>
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
         PF.KillRunningAWSservice()
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(YoStore, False)
     End Sub
