@@ -5,7 +5,6 @@
 Public Class UpdaterTests
     Inherits ProgramTests
 
-    Private Const Installation As String = "SOFTWARE\OBSAZA\OmniStore\YoStore"
     Private Const DownloadPage As String = "https://www.cloudsync.example/navigate/downloads/menu.jsp?menu=win&fud=1"
     Private Const Offer As String = "<item><title>AWS-Updater</title><link>http://127.0.0.1/BRIVERIAWebStorage.exe</link><guid>2.1.0.5</guid><description>&lt;oninstall cmd=""/S"" /&gt;</description></item>"
     Private ReadOnly Texts As New Resources.ResourceManager("GaldaNia.Resources", GetType(Global.GaldaNia.GaldaNia).Assembly)
@@ -27,7 +26,7 @@ Public Class UpdaterTests
     ''' <summary>Publishes a feed holding the items given, and records the version installed.</summary>
     Private Sub Feed(ByVal items As String, Optional ByVal installedVersion As String = "2.0.0.1")
         IO.File.WriteAllText(IO.Path.Combine(Service.Data, "update.xml"), "<rss version=""2.0""><channel><title>Updates</title>" & items & "</channel></rss>")
-        Using rk As RegistryKey = Registry.LocalMachine.CreateSubKey(Installation)
+        Using rk As RegistryKey = Registry.LocalMachine.CreateSubKey(YoStore)
             rk.SetValue("Version", installedVersion)
         End Using
     End Sub
@@ -114,7 +113,7 @@ Public Class UpdaterTests
     ''' <summary>Also removes the installed version and the feed.</summary>
     Public Overrides Sub Dispose()
         MyBase.Dispose()
-        Using rk As RegistryKey = Registry.LocalMachine.CreateSubKey(Installation)
+        Using rk As RegistryKey = Registry.LocalMachine.CreateSubKey(YoStore)
             rk.DeleteValue("Version", False)
         End Using
         IO.File.Delete(IO.Path.Combine(Service.Data, "update.xml"))
