@@ -1,6 +1,8 @@
 // Stand-in for IWshRuntimeLibrary, the COM Windows Script Host library that makes shell
 // shortcuts. COM does not exist on this machine. Only the members the product calls are here;
 // Save() makes the shortcut as a symbolic link named like the .lnk file, pointing at its target.
+// Both paths may be written the Windows way: a backslash is taken as a separator, as Mono's own
+// file calls take it under MONO_IOMAP.
 using System;
 using System.IO;
 using System.Runtime.InteropServices;
@@ -30,7 +32,7 @@ namespace IWshRuntimeLibrary
 
         public Shortcut(string pathLink)
         {
-            linkPath = pathLink;
+            linkPath = pathLink.Replace('\\', Path.DirectorySeparatorChar);
         }
 
         public string TargetPath { get; set; }
@@ -47,7 +49,7 @@ namespace IWshRuntimeLibrary
         public void Save()
         {
             unlink(linkPath);
-            if (symlink(TargetPath, linkPath) != 0)
+            if (symlink(TargetPath.Replace('\\', Path.DirectorySeparatorChar), linkPath) != 0)
                 throw new IOException("Cannot create the shortcut " + linkPath + " (errno " + Marshal.GetLastWin32Error() + ")");
         }
     }

@@ -161,6 +161,13 @@ public partial class EngineTests
         Assert.Equal(Path.Combine(LocalSync, "status.bin"),
             Encoding.UTF8.GetString(Convert.FromBase64String(SyncSetting(@"RecentSyncFiles\Files", "0").Split('|')[3])));
         WaitUntil(() => SyncSetting("Stat", "SyncEventStatus") == "0" && SyncSetting(@"File\OnProcessingMySyncFolderFile", "Direction") == "");
+        // The five files synced last, newest first, as the programs' Status lists them.
+        foreach (string name in new[] { "r1.txt", "r2.txt", "r3.txt", "r4.txt", "r5.txt" })
+        {
+            Write(Path.Combine(LocalSync, name), name);
+            WaitUntil(() => (SyncSetting(@"RecentSyncFiles\Files", "0") ?? "").StartsWith(name + "|"));
+        }
+        Assert.Equal(new[] { "r5.txt", "r4.txt", "r3.txt", "r2.txt", "r1.txt" }, new[] { "0", "1", "2", "3", "4" }.Select(n => SyncSetting(@"RecentSyncFiles\Files", n).Split('|')[0]));
 
         SetAccount("maxfilesize", "1");
         File.WriteAllBytes(Path.Combine(LocalSync, "movie.bin"), new byte[1024 * 1024 + 1]);
@@ -169,6 +176,12 @@ public partial class EngineTests
         WaitUntil(() => (SyncSetting(@"ProblemFiles\Sync", Path.Combine(LocalSync, "movie.bin")) ?? "").EndsWith("|221")
             && (SyncSetting(@"ProblemFiles\Sync", Path.Combine(LocalSync, "what?.txt")) ?? "").EndsWith("|213"), 90);
         Assert.False(File.Exists(Path.Combine(RemoteSync, "movie.bin")));
+        // Their tries read the files, which is no change: they then rest, and the engine is idle.
+        WaitUntil(() => SyncSetting("Stat", "SyncEventStatus") == "0");
+        Func<string> refused = () => SyncSetting(@"ProblemFiles\Sync", Path.Combine(LocalSync, "movie.bin")) + SyncSetting(@"ProblemFiles\Sync", Path.Combine(LocalSync, "what?.txt"));
+        string recorded = refused();
+        Thread.Sleep(3000);
+        Assert.Equal(recorded, refused());
 
         // A lapsed plan is flagged for the programs; a full one also stops the sync.
         SetAccount("expire", "2000/01/01");
@@ -203,6 +216,9 @@ public partial class EngineTests
             WaitUntil(() => Read(Path.Combine(remote, "CHROME_BOOKMARK", "Bookmarks")) == "{\"roots\":{}}" && Read(Path.Combine(remote, "FF3_BOOKMARK", "places.sqlite")) == "firefox places");
             WaitUntil(() => SyncSetting(@"RecentSyncBookmark\Files", "1") != null);
             Assert.Equal(new[] { "CHROME_BOOKMARK", "FF3_BOOKMARK" }, new[] { "0", "1" }.Select(n => SyncSetting(@"RecentSyncBookmark\Files", n).Split('|')[0]).OrderBy(s => s));
+            // A bookmark added in Chrome.
+            Write(chrome, "{\"roots\":{\"added\":\"here\"}}");
+            WaitUntil(() => Read(Path.Combine(remote, "CHROME_BOOKMARK", "Bookmarks")) == "{\"roots\":{\"added\":\"here\"}}");
 
             Write(Path.Combine(remote, "CHROME_BOOKMARK", "Bookmarks"), "{\"roots\":{\"from\":\"another computer\"}}");
             File.SetLastWriteTimeUtc(Path.Combine(remote, "CHROME_BOOKMARK", "Bookmarks"), DateTime.UtcNow.AddMinutes(10));

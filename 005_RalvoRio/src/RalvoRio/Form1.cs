@@ -1575,7 +1575,7 @@ namespace RalvoRio {
 						fsw.Changed += new System.IO.FileSystemEventHandler(this.fsw_Changed);
 						fsw.Renamed += new System.IO.RenamedEventHandler(this.fsw_Renamed);
 						fsw.Deleted += new System.IO.FileSystemEventHandler(this.fsw_Deleted);
-						fsw.NotifyFilter = System.IO.NotifyFilters.FileName | System.IO.NotifyFilters.DirectoryName | System.IO.NotifyFilters.Attributes | System.IO.NotifyFilters.Size | System.IO.NotifyFilters.LastWrite | System.IO.NotifyFilters.LastAccess | System.IO.NotifyFilters.Security;
+						fsw.NotifyFilter = System.IO.NotifyFilters.FileName | System.IO.NotifyFilters.DirectoryName | System.IO.NotifyFilters.Attributes | System.IO.NotifyFilters.Size | System.IO.NotifyFilters.LastWrite | System.IO.NotifyFilters.Security;
 
 						// Begin watching.
 						fsw.EnableRaisingEvents = true;
@@ -1644,15 +1644,15 @@ namespace RalvoRio {
 							string displayname=miscArry[i];
 							debugLog("INFO",Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)+ "\\Google\\Chrome\\User Data\\Default\\Bookmarks");
 							if(File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)+ "\\Google\\Chrome\\User Data\\Default\\Bookmarks")) {
-								setRegistryRules("1",Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)+ "\\Google\\Chrome\\User Data\\Default\\Bookmarks");
-								clearBackupExcluRule(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)+ "\\Google\\Chrome\\User Data\\Default\\Bookmarks");
-								addSpecialFolder(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)+ "\\Google\\Chrome\\User Data\\Default\\Bookmarks",displayname);
+								setRegistryRules("1",Path.GetFullPath(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)+ "\\Google\\Chrome\\User Data\\Default\\Bookmarks"));
+								clearBackupExcluRule(Path.GetFullPath(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)+ "\\Google\\Chrome\\User Data\\Default\\Bookmarks"));
+								addSpecialFolder(Path.GetFullPath(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)+ "\\Google\\Chrome\\User Data\\Default\\Bookmarks"),displayname);
 							}
 						}
 						else if((string)regMisc.GetValue(miscArry[i])=="FF3_BOOKMARK") {
 							string cfgFile=Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)+ "\\Mozilla\\Firefox\\profiles.ini";
 							IniFile appSettingINIFile = new IniFile(cfgFile);
-							string tempPath=Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)+ "\\Mozilla\\Firefox\\"+appSettingINIFile.IniReadValue("Profile0","Path").Replace("/","\\")+"\\places.sqlite";
+							string tempPath=Path.GetFullPath(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)+ "\\Mozilla\\Firefox\\"+appSettingINIFile.IniReadValue("Profile0","Path").Replace("/","\\")+"\\places.sqlite");
 							if(File.Exists(tempPath)) {
 								string displayname=miscArry[i];
 								debugLog("INFO",tempPath);
@@ -3581,6 +3581,7 @@ namespace RalvoRio {
 			catch(Exception ex)
 			{
 				debugLog("INFO","timetick error "+ ex.Message+" "+ex.Source+" "+ex.StackTrace );
+				tickTimer.Enabled = true;
 			}
 		}
 

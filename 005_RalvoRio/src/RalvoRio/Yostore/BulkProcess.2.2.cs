@@ -441,7 +441,7 @@ namespace RalvoRio.Yostore
                 {
                     for (int j = 0; j < this.specialFolderListCount; j++)
                     {
-                        if (downloadPath.ToLower().StartsWith(this.specialFolderLocalPathList[j].ToLower()) && ((((this.specialFolderDisplayList[j] == "CHROME_BOOKMARK") || (this.specialFolderDisplayList[j] == "FF3_BOOKMARK")) || (this.specialFolderDisplayList[j] == "IE_FAVORITES"))))
+                        if (Path.GetFullPath(downloadPath).ToLower().StartsWith(this.specialFolderLocalPathList[j].ToLower()) && ((((this.specialFolderDisplayList[j] == "CHROME_BOOKMARK") || (this.specialFolderDisplayList[j] == "FF3_BOOKMARK")) || (this.specialFolderDisplayList[j] == "IE_FAVORITES"))))
                         {
                             this.updateRecentSyncBookmarkList(this.specialFolderDisplayList[j] + "|" + DateTime.Now + "|" + machineName);
                             break;

@@ -600,7 +600,7 @@ namespace RalvoRio.Yostore
 		}
 
 		/// <summary>
-		/// Puts input in slot "0" and shifts existing values down one, in value-name order, keeping
+		/// Puts input in slot "0" and shifts existing values down one, by their numbers, keeping
 		/// at most SIZE-1 of them. A missing NumberOfFiles converts to 0 and falls back to 5.
 		/// </summary>
 		private void updateRecentSyncFileList(string input)
@@ -624,7 +624,7 @@ namespace RalvoRio.Yostore
 					{
 						break;
 					}
-					recentArray[i + 1] = (string) regCU.GetValue(valueNameList[i]);
+					recentArray[i + 1] = (string) regCU.GetValue(Convert.ToString(i));
 				}
 				for (int i2 = 0; i2 < recentArray.Length; i2++)
 				{
@@ -702,7 +702,7 @@ namespace RalvoRio.Yostore
 					{
 						break;
 					}
-					recentArray[i + 1] = (string) regCU.GetValue(valueNameList[i]);
+					recentArray[i + 1] = (string) regCU.GetValue(Convert.ToString(i));
 				}
 				for (int i2 = 0; i2 < recentArray.Length; i2++)
 				{
