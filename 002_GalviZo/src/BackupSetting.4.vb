@@ -105,7 +105,7 @@ Partial Public Class BackupSetting
                         csource = itemlist.SubItems.Item(1).Text.ToLower(System.Globalization.CultureInfo.CurrentCulture).Trim
                         ' Entries whose paths no longer exist are neither folders nor files. They
                         ' are left untouched and never block the add.
-                        If IO.Directory.Exists(csource) = True Then
+                        If IO.Directory.Exists(itemlist.SubItems.Item(1).Text.Trim) = True Then
                             If csource.EndsWith(IO.Path.DirectorySeparatorChar) = False Then
                                 csource = csource & IO.Path.DirectorySeparatorChar
                             End If
@@ -128,7 +128,7 @@ Partial Public Class BackupSetting
                             If csource = cchange Then
                                 needadd = False
                             End If
-                        ElseIf IO.File.Exists(csource) = True Then
+                        ElseIf IO.File.Exists(itemlist.SubItems.Item(1).Text.Trim) = True Then
                             If csource.IndexOf(cchange) = 0 Then
                                 itemsaver.Add(itemlist)
                             End If
@@ -210,7 +210,7 @@ Partial Public Class BackupSetting
                     Dim itemlist As LidorSystems.IntegralUI.Lists.ListViewItem
                     For Each itemlist In ListView_Rules.Items
                         csource = itemlist.SubItems.Item(1).Text.ToLower(System.Globalization.CultureInfo.CurrentCulture).Trim
-                        If IO.Directory.Exists(csource) = True Then
+                        If IO.Directory.Exists(itemlist.SubItems.Item(1).Text.Trim) = True Then
                             If csource.EndsWith(IO.Path.DirectorySeparatorChar) = False Then
                                 csource = csource & IO.Path.DirectorySeparatorChar
                             End If
@@ -225,7 +225,7 @@ Partial Public Class BackupSetting
                                     itemsaver.Add(itemlist)
                                 End If
                             End If
-                        ElseIf IO.File.Exists(csource) = True Then
+                        ElseIf IO.File.Exists(itemlist.SubItems.Item(1).Text.Trim) = True Then
                             ' The same file already in the list is not added twice.
                             If csource = cchange Then
                                 needadd = False

@@ -200,7 +200,6 @@ Partial Class BackupSetting
         Me.Label_W.Name = "Label_W"
         Me.Label_W.Size = New System.Drawing.Size(511, 149)
         Me.Label_W.TabIndex = 27
-        Me.Label_W.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
         'Label_TabState_Title
         '
@@ -294,7 +293,7 @@ Partial Class BackupSetting
         '
         Me.Label_NowBackupFileSize.Location = New System.Drawing.Point(6, 7)
         Me.Label_NowBackupFileSize.Name = "Label_NowBackupFileSize"
-        Me.Label_NowBackupFileSize.Size = New System.Drawing.Size(403, 12)
+        Me.Label_NowBackupFileSize.Size = New System.Drawing.Size(403, 14)
         Me.Label_NowBackupFileSize.TabIndex = 27
         Me.Label_NowBackupFileSize.Text = "11MB / 15MB"
         Me.Label_NowBackupFileSize.TextAlign = System.Drawing.ContentAlignment.MiddleCenter

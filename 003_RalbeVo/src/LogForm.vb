@@ -108,6 +108,7 @@ Public Class LogForm
                 Next
             End If
         End If
+        If regSyncError IsNot Nothing Then regSyncError.Close()
         If ErrorLogUpdated > 0 Then
             Me.Label_Error.Text = PF.GetWording("File_log_general_sync", True).Replace("%value%", ErrorLogUpdated)
             Me.Label_Error.Visible = True

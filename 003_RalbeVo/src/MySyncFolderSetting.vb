@@ -318,6 +318,7 @@ _Nextone:
                     Else
                         LinkLabel_ProblemFiles.Visible = False
                     End If
+                    tOpenCurrentUserReg.Close()
                 Else
                     LinkLabel_ProblemFiles.Visible = False
                 End If

@@ -281,7 +281,7 @@ Public Class InstallAction
         Dim ex As Exception
 
         Try
-            Dim di As New IO.DirectoryInfo("c:\aws")
+            Dim di As New IO.DirectoryInfo(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData).Substring(0, 1) & ":\aws")
             ' Resets the top folder's attributes before the recursive delete, since a read-only
             ' directory can make Directory.Delete fail. Attributes of files inside are not
             ' changed.
@@ -291,7 +291,7 @@ Public Class InstallAction
         Try
             ' Recursive delete. It fails silently if any file inside is locked or read-only, which
             ' is why the processes are killed first in UninstallKillAction.
-            System.IO.Directory.Delete("c:\aws", True)
+            System.IO.Directory.Delete(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData).Substring(0, 1) & ":\aws", True)
         Catch ex
         End Try
         Try
@@ -309,98 +309,98 @@ Public Class InstallAction
         '' @Create Date: 2011/11/11
         ''                                                              ''
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-        Dim localByName As Process() = Nothing
+        Dim localByName As List(Of Process) = Nothing
 
         Try
-            ' GetProcessesByName takes the image name without ".exe".
-            localByName = Process.GetProcessesByName("asuswsdashboard")
+            ' FindProcesses takes the image name without ".exe".
+            localByName = PublicFunction.FindProcesses("asuswsdashboard")
             ' Only the first process found with each name is killed. When none is running,
-            ' indexing the empty array throws and is caught. Kill does not wait for the process to
+            ' indexing the empty list throws and is caught. Kill does not wait for the process to
             ' exit.
             localByName(0).Kill()
         Catch ex As Exception
         End Try
 
         Try
-            localByName = Process.GetProcessesByName("asuswsbigpacker")
+            localByName = PublicFunction.FindProcesses("asuswsbigpacker")
             localByName(0).Kill()
         Catch ex As Exception
         End Try
 
         Try
-            localByName = Process.GetProcessesByName("BriveriaWSUpdater")
+            localByName = PublicFunction.FindProcesses("BriveriaWSUpdater")
             localByName(0).Kill()
         Catch ex As Exception
         End Try
 
         Try
-            localByName = Process.GetProcessesByName("galvizo")
+            localByName = PublicFunction.FindProcesses("galvizo")
             localByName(0).Kill()
         Catch ex As Exception
         End Try
 
         Try
-            localByName = Process.GetProcessesByName("asuswsscbackup")
+            localByName = PublicFunction.FindProcesses("asuswsscbackup")
             localByName(0).Kill()
         Catch ex As Exception
         End Try
 
         Try
-            localByName = Process.GetProcessesByName("belnolor")
+            localByName = PublicFunction.FindProcesses("belnolor")
             localByName(0).Kill()
         Catch ex As Exception
         End Try
 
         Try
-            localByName = Process.GetProcessesByName("brivinia")
+            localByName = PublicFunction.FindProcesses("brivinia")
             localByName(0).Kill()
         Catch ex As Exception
         End Try
 
         Try
-            localByName = Process.GetProcessesByName("ixvito")
+            localByName = PublicFunction.FindProcesses("ixvito")
             localByName(0).Kill()
         Catch ex As Exception
         End Try
 
         Try
-            localByName = Process.GetProcessesByName("raldebex")
+            localByName = PublicFunction.FindProcesses("raldebex")
             localByName(0).Kill()
         Catch ex As Exception
         End Try
 
         Try
-            localByName = Process.GetProcessesByName("cyleza")
+            localByName = PublicFunction.FindProcesses("cyleza")
             localByName(0).Kill()
         Catch ex As Exception
         End Try
 
         Try
-            localByName = Process.GetProcessesByName("ralbevo")
+            localByName = PublicFunction.FindProcesses("ralbevo")
             localByName(0).Kill()
         Catch ex As Exception
         End Try
 
         Try
-            localByName = Process.GetProcessesByName("asuswspanel")
+            localByName = PublicFunction.FindProcesses("BriveriaWSPanel")
             localByName(0).Kill()
         Catch ex As Exception
         End Try
 
         Try
-            localByName = Process.GetProcessesByName("asuswsservice")
+            localByName = PublicFunction.FindProcesses("BriveriaWSService")
             localByName(0).Kill()
         Catch ex As Exception
         End Try
 
         Try
-            localByName = Process.GetProcessesByName("asuswsbigpacker_o")
+            localByName = PublicFunction.FindProcesses("asuswsbigpacker_o")
             localByName(0).Kill()
         Catch ex As Exception
         End Try
 
         Try
-            localByName = Process.GetProcessesByName("brivinia_o")
+            localByName = PublicFunction.FindProcesses("brivinia_o")
             localByName(0).Kill()
         Catch ex As Exception
         End Try

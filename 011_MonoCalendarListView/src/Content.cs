@@ -107,6 +107,7 @@ namespace MonoCalendar.ListView {
 			if (editBox == null) return;
 			TextBox box = editBox;
 			editBox = null;
+			if (box.Focused) Focus();
 			Controls.Remove(box);
 			if (commit && selected != null) {
 				selected.Text = box.Text;

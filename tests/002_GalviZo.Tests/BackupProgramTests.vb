@@ -12,7 +12,7 @@ Public Class BackupProgramTests
 
     Public Sub New(ByVal service As StorageServiceFixture)
         MyBase.New(service)
-        Items = IO.Path.Combine(service.Data, "items-" & Guid.NewGuid().ToString("N"))
+        Items = IO.Path.Combine(service.Data, "Items-" & Guid.NewGuid().ToString("N"))
         ' The wizard's folder page leaves an empty legacy database where it looked for one.
         IO.File.Delete(PF.TempFolder & "client.db")
     End Sub

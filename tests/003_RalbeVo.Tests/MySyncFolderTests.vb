@@ -112,11 +112,17 @@ Public Class MySyncFolderTests
         WriteUser("ProblemFiles\Sync", MySyncFolder(Seeded) & "big.iso", "2026/12/15 10:00|221")
         WriteUser("ProblemFiles\Sync", MySyncFolder(Seeded) & "gone.txt", "2026/12/15 10:01|-10")
         WriteUser("ProblemFiles\Sync", MySyncFolder(Seeded) & "a:b.txt", "2026/12/15 10:02|213")
-        Dim linkText As String = "", rows As String() = Nothing, others As String = "", reload As String = ""
+        Dim linkText As String = "", laterText As String = "", rows As String() = Nothing, others As String = "", reload As String = ""
+        ' The engine records a file it refuses from its own process.
+        Dim refuse As String = IO.Path.Combine(Service.Data, "refuse.csx")
+        IO.File.WriteAllText(refuse, "using (var k = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@""" & YoStore & "\" & Seeded & "\ProblemFiles\Sync"")) k.SetValue(@""" & MySyncFolder(Seeded) & "late.bin"", ""2026/12/15 11:00|221"");")
         RunMySyncFolder(
             Sub(f)
                 Dim link As LinkLabel = WindowDriver.Find(f, "LinkLabel_ProblemFiles")
                 linkText = link.Text
+                Process.Start("csharp", """" & refuse & """").WaitForExit()
+                Within(10, Function() link.Text <> linkText)
+                laterText = link.Text
                 WindowDriver.Raise(link, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(link.Links(0)))
             End Sub,
             Sub(log)
@@ -129,9 +135,11 @@ Public Class MySyncFolderTests
             End Sub,
             Sub(f) f.Close())
         Assert.Equal(PF.GetWording("File_log_general_sync", True).Replace("%value%", "3") & PF.GetWording("Form_status_syncfinish_viewdetail", True), linkText)
+        Assert.Equal(PF.GetWording("File_log_general_sync", True).Replace("%value%", "4") & PF.GetWording("Form_status_syncfinish_viewdetail", True), laterText)
         Dim folder As String = MySyncFolder(Seeded).TrimEnd("/"c)
         Assert.Equal({"big.iso " & folder & " " & PF.GetWording("File_log_reason6", True) & " " & PF.GetWording("Normal_CurrentPackage2", True),
-                      "gone.txt " & folder & " " & PF.GetWording("File_log_reason4", True) & " " & PF.GetWording("File_log_solution4", True)}, rows)
+                      "gone.txt " & folder & " " & PF.GetWording("File_log_reason4", True) & " " & PF.GetWording("File_log_solution4", True),
+                      "late.bin " & folder & " " & PF.GetWording("File_log_reason6", True) & " " & PF.GetWording("Normal_CurrentPackage2", True)}, rows)
         Assert.Equal(PF.GetWording("File_log_general_sync", True).Replace("%value%", "1"), others)
         Assert.Equal(0, Registry.CurrentUser.OpenSubKey(YoStore & "\" & Seeded & "\ProblemFiles\Sync").ValueCount)
         Assert.False(PF.DisableSync)

@@ -28,14 +28,18 @@ Public Class InstallActionTests
     End Function
 
     <Fact>
-    Public Sub KillAllProcessEndsAListedProgram()
+    Public Sub KillAllProcessEndsListedProgramsNativeAndUnderMono()
         Dim dir As String = TempDir()
         Dim galvizo As String = Path.Combine(dir, "galvizo")
         File.Copy("/bin/sleep", galvizo)
         Process.Start("chmod", "+x " & galvizo).WaitForExit()
-        Using running As Process = Process.Start(galvizo, "120")
+        ' A program under Mono is a "mono-sgen" process, known by its module, here the engine's name.
+        File.WriteAllText(Path.Combine(dir, "idle.cs"), "class Idle { static void Main() { System.Threading.Thread.Sleep(120000); } }")
+        Process.Start("mcs", "-out:""" & Path.Combine(dir, "BriveriaWSService.exe") & """ """ & Path.Combine(dir, "idle.cs") & """").WaitForExit()
+        Using running As Process = Process.Start(galvizo, "120"), engine As Process = Process.Start("mono", """" & Path.Combine(dir, "BriveriaWSService.exe") & """")
             RunInstallAction("KillAllProcess")
             Assert.True(running.WaitForExit(10000))
+            Assert.True(engine.WaitForExit(10000))
         End Using
         Directory.Delete(dir, True)
     End Sub
@@ -66,7 +70,8 @@ Public Class InstallActionTests
     <Fact>
     Public Sub UninstallKillActionDeletesTheProgramAndPanelFolders()
         Dim dir As String = TempDir()
-        Dim aws As String = Path.Combine(dir, "c:\aws")
+        ' The engine's records: "aws" on the drive of the application data folder, "/:/aws" here.
+        Dim aws As String = Path.GetFullPath(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).Substring(0, 1) & ":\aws")
         Dim panel As String = Path.Combine(dir, ".config") & "\Briveria WebStorage\panel"
         Directory.CreateDirectory(aws)
         File.WriteAllText(Path.Combine(aws, "left.txt"), "x")
