@@ -279,9 +279,11 @@ Public Class InstallAction
         ''                                                              ''
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         Dim ex As Exception
+        ' The engine's records, on the drive it keeps its folders on.
+        Dim aws As String = PublicFunction.GetPF(200809170900).GetSystemDefaultDisk() & "aws"
 
         Try
-            Dim di As New IO.DirectoryInfo(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData).Substring(0, 1) & ":\aws")
+            Dim di As New IO.DirectoryInfo(aws)
             ' Resets the top folder's attributes before the recursive delete, since a read-only
             ' directory can make Directory.Delete fail. Attributes of files inside are not
             ' changed.
@@ -291,7 +293,7 @@ Public Class InstallAction
         Try
             ' Recursive delete. It fails silently if any file inside is locked or read-only, which
             ' is why the processes are killed first in UninstallKillAction.
-            System.IO.Directory.Delete(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData).Substring(0, 1) & ":\aws", True)
+            System.IO.Directory.Delete(aws, True)
         Catch ex
         End Try
         Try

@@ -71,7 +71,7 @@ Public Class InstallActionTests
     Public Sub UninstallKillActionDeletesTheProgramAndPanelFolders()
         Dim dir As String = TempDir()
         ' The engine's records: "aws" on the drive of the application data folder, "/:/aws" here.
-        Dim aws As String = Path.GetFullPath(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).Substring(0, 1) & ":\aws")
+        Dim aws As String = Path.GetFullPath(PublicFunction.GetPF(200809170900).GetSystemDefaultDisk() & "aws")
         Dim panel As String = Path.Combine(dir, ".config") & "\Briveria WebStorage\panel"
         Directory.CreateDirectory(aws)
         File.WriteAllText(Path.Combine(aws, "left.txt"), "x")
