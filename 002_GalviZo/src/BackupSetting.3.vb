@@ -491,6 +491,7 @@ Partial Public Class BackupSetting
 
                         End If
                     End If
+                    rkeyBackup.Close()
 
                 End If
             Catch ex As Exception

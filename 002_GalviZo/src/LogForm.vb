@@ -114,6 +114,7 @@ Public Class LogForm
                 End If
             End If
         End If
+        If rg IsNot Nothing Then rg.Close()
         If TotalWrong > 0 Then
             'show error
             Label_Error.Text = PF.GetWording("File_log_general_3.0", True).Replace("%value%", TotalWrong)

@@ -204,6 +204,9 @@ Public Class BackupProgramTests
         PF.Backup_Enable = True
         Dim messages As New List(Of String), tag As String = "", rows As String() = Nothing, others As String = ""
         Dim message As Func(Of Form, String) = Function(f) WindowDriver.Find(f, "Label_W").Text
+        ' The engine records a file it refuses from its own process.
+        Dim refuse As String = IO.Path.Combine(Service.Data, "refuse.csx")
+        IO.File.WriteAllText(refuse, "using (var k = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@""" & YoStore & "\" & Seeded & "\ProblemFiles\Backup"")) k.SetValue(""/data/late.bin"", ""2026/12/15 11:00|-20"");")
         RunBackup(
             Sub(f)
                 messages.Add(message(f))
@@ -212,6 +215,9 @@ Public Class BackupProgramTests
                 WriteUser("ProblemFiles\Backup", "/data/a:b.txt", "2026/12/15 10:02|213")
                 WriteUser("ProblemFiles\Backup", "/data/odd.txt", "no reason")
                 Within(5, Function() message(f) <> messages(0))
+                messages.Add(message(f))
+                Process.Start("csharp", """" & refuse & """").WaitForExit()
+                Within(10, Function() message(f) <> messages(1))
                 messages.Add(message(f))
                 tag = WindowDriver.Find(f, "Label_W").Tag
                 Dim link As LinkLabel = WindowDriver.Find(f, "Label_W")
@@ -225,24 +231,26 @@ Public Class BackupProgramTests
             End Sub,
             Sub(f)
                 WriteUser("BackupSetting", "PCOverLimit", "1")
-                Within(5, Function() message(f) <> messages(1))
+                Within(5, Function() message(f) <> messages(2))
                 messages.Add(message(f))
                 Using rk As RegistryKey = Registry.CurrentUser.CreateSubKey(YoStore)
                     rk.SetValue("PC226", "1")
                 End Using
-                Within(5, Function() message(f) <> messages(2))
+                Within(5, Function() message(f) <> messages(3))
                 messages.Add(message(f))
                 f.Close()
             End Sub)
         Dim overLimit As String = PF.GetWording("Form_BackupSetup_Fail_2_TransparentRichTextBox_Msg1", True)
         Assert.Equal(PF.GetWording("Form_BackupSetup_Activate_TransparentRichTextBox_Msg3", True), messages(0))
         Assert.Equal(PF.GetWording("Form_status_backupfinish_someunsuccess", True).Replace("%value1%", PF.Sync_LastSyncTime).Replace("%value2%", "4") & PF.GetWording("Form_status_syncfinish_viewdetail", True), messages(1))
+        Assert.Equal(PF.GetWording("Form_status_backupfinish_someunsuccess", True).Replace("%value1%", PF.Sync_LastSyncTime).Replace("%value2%", "5") & PF.GetWording("Form_status_syncfinish_viewdetail", True), messages(2))
         Assert.Equal("LOG", tag)
         Assert.Equal({"2026/12/15 10:00 big.iso /data " & PF.GetWording("File_log_reason6", True) & " " & PF.GetWording("Normal_CurrentPackage2", True),
-                      "2026/12/15 10:01 gone.txt /data " & PF.GetWording("File_log_reason4", True) & " " & PF.GetWording("File_log_solution4", True)}, rows)
+                      "2026/12/15 10:01 gone.txt /data " & PF.GetWording("File_log_reason4", True) & " " & PF.GetWording("File_log_solution4", True),
+                      "2026/12/15 11:00 late.bin /data " & PF.GetWording("File_log_reason1", True) & " " & PF.GetWording("File_log_solution1", True)}, rows)
         Assert.Equal(PF.GetWording("File_log_general_3.0", True).Replace("%value%", "2"), others)
-        Assert.StartsWith(vbCrLf & vbCrLf & overLimit.Substring(0, overLimit.IndexOf("%value%")), messages(2))
-        Assert.Equal(PF.GetWording("Msg_NS_Status226", True), messages(3))
+        Assert.StartsWith(vbCrLf & vbCrLf & overLimit.Substring(0, overLimit.IndexOf("%value%")), messages(3))
+        Assert.Equal(PF.GetWording("Msg_NS_Status226", True), messages(4))
         Assert.False(PF.Backup_Enable)
     End Sub
 
