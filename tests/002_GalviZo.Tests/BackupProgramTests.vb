@@ -204,9 +204,6 @@ Public Class BackupProgramTests
         PF.Backup_Enable = True
         Dim messages As New List(Of String), tag As String = "", rows As String() = Nothing, others As String = ""
         Dim message As Func(Of Form, String) = Function(f) WindowDriver.Find(f, "Label_W").Text
-        ' The engine records a file it refuses from its own process.
-        Dim refuse As String = IO.Path.Combine(Service.Data, "refuse.csx")
-        IO.File.WriteAllText(refuse, "using (var k = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@""" & YoStore & "\" & Seeded & "\ProblemFiles\Backup"")) k.SetValue(""/data/late.bin"", ""2026/12/15 11:00|-20"");")
         RunBackup(
             Sub(f)
                 messages.Add(message(f))
@@ -216,7 +213,7 @@ Public Class BackupProgramTests
                 WriteUser("ProblemFiles\Backup", "/data/odd.txt", "no reason")
                 Within(5, Function() message(f) <> messages(0))
                 messages.Add(message(f))
-                Process.Start("csharp", """" & refuse & """").WaitForExit()
+                WriteUserElsewhere("ProblemFiles\Backup", "/data/late.bin", "2026/12/15 11:00|-20")
                 Within(10, Function() message(f) <> messages(1))
                 messages.Add(message(f))
                 tag = WindowDriver.Find(f, "Label_W").Tag

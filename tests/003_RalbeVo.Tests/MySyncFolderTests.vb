@@ -113,14 +113,11 @@ Public Class MySyncFolderTests
         WriteUser("ProblemFiles\Sync", MySyncFolder(Seeded) & "gone.txt", "2026/12/15 10:01|-10")
         WriteUser("ProblemFiles\Sync", MySyncFolder(Seeded) & "a:b.txt", "2026/12/15 10:02|213")
         Dim linkText As String = "", laterText As String = "", rows As String() = Nothing, others As String = "", reload As String = ""
-        ' The engine records a file it refuses from its own process.
-        Dim refuse As String = IO.Path.Combine(Service.Data, "refuse.csx")
-        IO.File.WriteAllText(refuse, "using (var k = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@""" & YoStore & "\" & Seeded & "\ProblemFiles\Sync"")) k.SetValue(@""" & MySyncFolder(Seeded) & "late.bin"", ""2026/12/15 11:00|221"");")
         RunMySyncFolder(
             Sub(f)
                 Dim link As LinkLabel = WindowDriver.Find(f, "LinkLabel_ProblemFiles")
                 linkText = link.Text
-                Process.Start("csharp", """" & refuse & """").WaitForExit()
+                WriteUserElsewhere("ProblemFiles\Sync", MySyncFolder(Seeded) & "late.bin", "2026/12/15 11:00|221")
                 Within(10, Function() link.Text <> linkText)
                 laterText = link.Text
                 WindowDriver.Raise(link, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(link.Links(0)))

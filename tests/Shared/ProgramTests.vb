@@ -45,6 +45,13 @@ Public MustInherit Class ProgramTests
         End Using
     End Sub
 
+    ''' <summary>Writes a value under the signed-in user's key from another process, as the engine records a file it refuses.</summary>
+    Protected Sub WriteUserElsewhere(ByVal subKey As String, ByVal name As String, ByVal value As String)
+        Dim script As String = IO.Path.Combine(Service.Data, "write.csx")
+        IO.File.WriteAllText(script, "using (var k = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(@""" & YoStore & "\" & Seeded & "\" & subKey & """)) k.SetValue(@""" & name & """, @""" & value & """);")
+        Process.Start("csharp", """" & script & """").WaitForExit()
+    End Sub
+
     ''' <summary>Whether done becomes true within the seconds given, the window's messages handled meanwhile.</summary>
     Protected Shared Function Within(ByVal seconds As Integer, ByVal done As Func(Of Boolean)) As Boolean
         Dim until As Date = Now.AddSeconds(seconds)
