@@ -11,7 +11,9 @@ status=0
 rm -f bin/test-results-*.xml
 # An assembly that fails runs up to twice more: under Mono the engine now and then loses a registry write
 # of its own threads or a file event, which fails a test of it by chance (README, 005).
-run() { xvfb-run -a mono --debug "$runner" "$1" -parallel none -noshadow -xml "bin/test-results-$(basename "$1" .dll).xml"; }
+# Xvfb keeps running as it is when its last client ends (-noreset): a reset takes a while on a busy
+# machine, and a program a test starts in that while cannot open the display and ends at once.
+run() { xvfb-run -a -s "-screen 0 1280x1024x24 -noreset" mono --debug "$runner" "$1" -parallel none -noshadow -xml "bin/test-results-$(basename "$1" .dll).xml"; }
 for tests in tests/*/bin/*.Tests.dll; do
     run "$tests" || run "$tests" || run "$tests" || status=$?
 done
