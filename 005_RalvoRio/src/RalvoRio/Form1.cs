@@ -595,7 +595,7 @@ namespace RalvoRio {
 						dirName=Directory.GetDirectories (mainSyncFolderPath, "*");
 						fileName = Directory.GetFiles(mainSyncFolderPath, "*.*");
 					}
-					if(fileName.Length==0 || dirName.Length==0)
+					if(fileName.Length==0 && dirName.Length==0)
 					{
 						debugLog("INFO", "new is brand new");
 						Form1.CopyAll(source, target);
@@ -3832,7 +3832,7 @@ namespace RalvoRio {
 			languageString=(string)Registry.CurrentUser.OpenSubKey("Software\\OBSAZA\\OmniStore\\YoStore").GetValue("UserLanguage", "");
 			if(languageString==""||languageString==null) {
 				// change to default language form registry for webstorage
-				languageString=(string)Registry.CurrentUser.OpenSubKey(@"Software\Microsoft\Internet Explorer\International").GetValue("AcceptLanguage", "");
+				languageString=(string)Registry.GetValue(@"HKEY_CURRENT_USER\Software\Microsoft\Internet Explorer\International", "AcceptLanguage", "") ?? "";
 
 
 				//return en-US only
