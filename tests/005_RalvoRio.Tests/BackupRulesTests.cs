@@ -30,9 +30,11 @@ public partial class EngineTests
         Assert.False(drops("0", "1,2,3,4,5,6,7", "00:00", "00:01"));
         Assert.True(drops("1", "1,2,3,4,5,6,7", "00:00", "00:01"));
         Assert.False(drops("1", "1,2,3,4,5,6,7", "00:00", "23:59"));
-        // From 00:01 to 00:00 the next day: past its stop, it is over only if it began yesterday.
-        Assert.True(drops("1", yesterday, "00:01", "00:00"));
-        Assert.False(drops("1", Today, "00:01", "00:00"));
+        // From 23:59 to 00:00 the next day: past its stop, it is over only if it began yesterday.
+        Assert.True(drops("1", yesterday, "23:59", "00:00"));
+        Assert.False(drops("1", Today, "23:59", "00:00"));
+        // From 00:01 to 00:00 the next day: before midnight, its stop time is still ahead.
+        Assert.False(drops("1", "1,2,3,4,5,6,7", "00:01", "00:00"));
     }
 
     [Fact]

@@ -115,7 +115,7 @@ namespace RalvoRio.Yostore
                 // A stop time at or before the start time means the window crosses midnight. Past
                 // the stop time, the window began yesterday, so yesterday's day must be in the
                 // schedule. Example: 22:00–02:00, now Tuesday 03:00, so Monday (1) is checked.
-                if (string.Compare(stoptime, starttime) <= 0 && string.Compare(now, stoptime) > 0) {
+                if (string.Compare(stoptime, starttime) <= 0 && string.Compare(now, stoptime) > 0 && string.Compare(now, starttime) < 0) {
                     // Yesterday in 1–7 numbering: Sunday gives -1, mapped to 6 (Saturday); Monday
                     // gives 0, mapped to 7 (Sunday).
                     int d = (int)DateTime.Now.DayOfWeek - 1;
@@ -127,7 +127,7 @@ namespace RalvoRio.Yostore
                     } else {
                         return false;
                     }
-                } else if (string.Compare(now, stoptime) > 0) {
+                } else if (string.Compare(stoptime, starttime) > 0 && string.Compare(now, stoptime) > 0) {
                     b = true;
                 }
             }
