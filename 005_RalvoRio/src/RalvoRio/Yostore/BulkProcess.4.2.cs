@@ -126,7 +126,7 @@ namespace RalvoRio.Yostore
                 // Times are compared as strings, so this only orders correctly for zero-padded
                 // "HH:mm" values, e.g. "09:05" < "23:59". A stop time at or before the start time,
                 // e.g. 22:00 to 02:00, marks a window crossing midnight.
-                if ((String.Compare(backupstoptime, backupstarttime) <= 0) && (String.Compare(t, backupstoptime) > 0)) {
+                if ((String.Compare(backupstoptime, backupstarttime) <= 0) && (String.Compare(t, backupstoptime) > 0) && (String.Compare(t, backupstarttime) < 0)) {
                     //stop time lies on the following day, so check the previous day
                     int dayOfWeek = (int)DateTime.Now.DayOfWeek - 1;
                     if (dayOfWeek == -1)
@@ -142,7 +142,7 @@ namespace RalvoRio.Yostore
                     else
                         return false;
                 }
-                else if (String.Compare(t, backupstoptime) > 0) {
+                else if ((String.Compare(backupstoptime, backupstarttime) > 0) && (String.Compare(t, backupstoptime) > 0)) {
                     //it is expired
                     needdrop = true;
                 }
