@@ -81,7 +81,7 @@ namespace RalvoRio.Yostore
             byte[] data;
             string transID = "";
             string trunkString = "";
-            int count;
+            long count;
             string creationTime;
             string lastAccessTime;
             string lastWriteTime;
@@ -97,7 +97,7 @@ namespace RalvoRio.Yostore
                 return false;
             }
             System.IO.FileInfo fileObj = new System.IO.FileInfo(fileFullPath);
-            count = (int)fileObj.Length;
+            count = fileObj.Length;
             // Each call uses a fresh GUID-named .buffer file under uploadTempPath, so copies from
             // different calls do not share a name.
             tempFileName = uploadTempPath + "\\" + Guid.NewGuid().ToString() + ".buffer";
@@ -205,7 +205,7 @@ namespace RalvoRio.Yostore
             // This counts realTrunkSize-KiB trunks, rounded up, with at least one for an empty
             // file. Example: realTrunkSize 512 gives 524,288-byte trunks, and a 1,200,000-byte
             // file needs 3.
-            int trunkFileCount = count / (realTrunkSize * 1024);
+            int trunkFileCount = (int)(count / (realTrunkSize * 1024));
             if (count % (realTrunkSize * 1024) != 0)
             {
                 trunkFileCount++;
@@ -290,6 +290,10 @@ namespace RalvoRio.Yostore
                                     ModifiedTimeFromServer = "0";
                                     FileSizeFromServer = "";
                                 }
+                            }
+                            else
+                            {
+                                ModifiedTimeFromServer = "0";
                             }
 
                             debugLog("INFO", "get file info from server ok!");
@@ -552,7 +556,7 @@ namespace RalvoRio.Yostore
                                     transID = someNodes.Item(0).SelectNodes("transid").Item(0).InnerText;
                                     // Blocks on this path are 16,384 bytes. A 40,000-byte file
                                     // gives 2 full blocks plus a remainder, so 3.
-                                    trunkFileCount = count / 16384;
+                                    trunkFileCount = (int)(count / 16384);
                                     if (count % 16384 != 0)
                                     {
                                         trunkFileCount++;
@@ -796,7 +800,7 @@ namespace RalvoRio.Yostore
                                         return false;
                                     }
                                     fileObj = new FileInfo(fileFullPath);
-                                    setMirrorValue("FILE_MODIFIEDTIME", fileFullPath, Convert.ToString(Convert.ToUInt64((fileObj.LastWriteTimeUtc - unix_start_time).TotalSeconds)));
+                                    setMirrorValue("FILE_MODIFIEDTIME", fileFullPath, Convert.ToString(Convert.ToUInt64((tempFileWriteTime.ToUniversalTime() - unix_start_time).TotalSeconds)));
                                     setMirrorValue("FILE_ID", fileFullPath, fileID);
                                     setMirrorValue("FILE_LASTPROCESSINGTIME", fileFullPath, Convert.ToString(DateTime.Now));
                                     setMirrorValue("FILE_DEVICE", fileFullPath, SimpleBase64.Encode(getMachineName()));
@@ -1189,9 +1193,9 @@ namespace RalvoRio.Yostore
                 }
 
                 fileObj = new FileInfo(fileFullPath);
-                // The mirror time is read from the source file, while the check below uses the
-                // copy's time, so a write after the snapshot is still detected.
-                setMirrorValue("FILE_MODIFIEDTIME", fileFullPath, Convert.ToString(Convert.ToUInt64((fileObj.LastWriteTimeUtc - unix_start_time).TotalSeconds)));
+                // The mirror time is read from the copy's time, the version sent, so a write after
+                // the snapshot is still detected.
+                setMirrorValue("FILE_MODIFIEDTIME", fileFullPath, Convert.ToString(Convert.ToUInt64((tempFileWriteTime.ToUniversalTime() - unix_start_time).TotalSeconds)));
                 setMirrorValue("FILE_ID", fileFullPath, fileID);
                 setMirrorValue("FOLDER_ID", System.IO.Path.GetDirectoryName(fileFullPath), parentFolderID);
                 setMirrorValue("FILE_LASTPROCESSINGTIME", fileFullPath, Convert.ToString(DateTime.Now));
