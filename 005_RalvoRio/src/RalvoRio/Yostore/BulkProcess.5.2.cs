@@ -57,7 +57,7 @@ namespace RalvoRio.Yostore
             string postResult = "";
             string tString;
             string displayName;
-            int fileSize;
+            long fileSize;
             string transID = "";
             int count;
             FileStream fs = null;
@@ -104,7 +104,7 @@ namespace RalvoRio.Yostore
             // --------------------------------------------------------------
 
             var fileInfo = new FileInfo(fileFullPath);
-            fileSize = (int)(fileInfo.Length);
+            fileSize = fileInfo.Length;
             // A new GUID per call keeps concurrent uploads from sharing a buffer file.
             tempUploadFilePath = uploadTempPath + "\\" + Guid.NewGuid().ToString() + ".buffer";
             displayName = System.IO.Path.GetFileName(fileFullPath);
@@ -216,7 +216,7 @@ namespace RalvoRio.Yostore
             // This is the number of realTrunkSize-KB chunks, rounded up, and realTrunkSize must be
             // above zero. Example: with realTrunkSize 64 (65536 bytes), a 150,000-byte file gives
             // 3. An empty file counts as one chunk.
-            count = fileSize/(realTrunkSize*1024);
+            count = (int)(fileSize/(realTrunkSize*1024));
             if (fileSize%(realTrunkSize*1024) != 0)
                 count++;
             if (fileSize == 0)
@@ -297,6 +297,8 @@ namespace RalvoRio.Yostore
                                     serverFileSize = "";
                                 }
                             }
+                            else
+                                serverFileTime = "0";
 
                             debugLog("INFO", "get file info from server ok!");
 
@@ -612,7 +614,7 @@ namespace RalvoRio.Yostore
                             // Example: a 40,000-byte file has 3 blocks, and block 3 starts at
                             // 32768 and reads the last 7,232 bytes. An empty file still counts as
                             // one block.
-                            count = fileSize/16384;
+                            count = (int)(fileSize/16384);
                             if (fileSize%16384 != 0)
                                 count++;
                             if (fileSize == 0)
@@ -644,6 +646,7 @@ namespace RalvoRio.Yostore
                             // Entries have the form "sequence|crc". Any difference marks the
                             // file's presentation "0" while its blocks are sent.
                             List<string> differenceList = findBackupCRC32Difference(tempUploadFilePath, fileIDfromMirror);
+                            fileID = fileIDfromMirror;
                             if (differenceList.Count > 0)
                                 setMirrorValue("PRESENTATION", fileFullPath, "0");
 
@@ -684,7 +687,7 @@ namespace RalvoRio.Yostore
 
                                 var sequence = Convert.ToInt32(differenceList[i].Split('|')[0]);
                                 var crc = differenceList[i].Split('|')[1];
-                                fs.Position = (sequence - 1)*16384;
+                                fs.Position = (long)(sequence - 1)*16384;
                                 chars = br.ReadBytes(16384);
                                 // Progress counts only the bytes of blocks actually sent, not the
                                 // whole file size.
