@@ -829,6 +829,8 @@ namespace RalvoRio.Yostore
                 _locker = locker3;
 
             //check is directory
+            lock (_locker)
+            {
             // if it is a folder
             if (getMirrorValue("FOLDER_ID", path) != "")
             {
@@ -894,6 +896,7 @@ namespace RalvoRio.Yostore
                     debugLog("INFO", "delete fail");
                     this.addHistory("delete:" + path, "Fail", isBackup);
                 }
+            }
             }
         }
 
