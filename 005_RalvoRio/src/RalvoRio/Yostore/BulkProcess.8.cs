@@ -426,16 +426,16 @@ namespace RalvoRio.Yostore
                 System.IO.BinaryReader reader;
                 byte[] binFile;
                 int count = 0;
-                int fileLen = 0;
+                long fileLen = 0;
                 int corrent16KUseLen = 0;
                 System.IO.FileInfo fileInfo = new System.IO.FileInfo(filePath);
-                fileLen = (int)fileInfo.Length;
+                fileLen = fileInfo.Length;
                 fileInfo = null;
                 // Chunks are 16384 bytes and numbered from 1, so the count is the length divided
                 // by 16384, rounded up. For example, 40000 bytes gives 2 full chunks plus a
                 // 7232-byte tail, which makes 3, and ReadBytes returns only the 7232 bytes left
                 // for the last one. An empty file still gets one empty chunk.
-                count = fileLen / 16384;
+                count = (int)(fileLen / 16384);
                 corrent16KUseLen = 16384;
                 if (fileLen % 16384 != 0) { count = count + 1; }
 
@@ -450,7 +450,7 @@ namespace RalvoRio.Yostore
                 // chunks compared so far.
                 for (int i = 1; i <= count; i++)
                 {
-                    fileStream.Position = (i - 1) * 16384;
+                    fileStream.Position = (long)(i - 1) * 16384;
                     binFile = reader.ReadBytes(corrent16KUseLen);
                     string crcBase64String = System.Convert.ToBase64String(binFile);
                     string s = Convert.ToString(CRC32.CalcCRC32Byte(binFile));
@@ -495,12 +495,12 @@ namespace RalvoRio.Yostore
                 System.IO.BinaryReader reader;
                 byte[] binFile;
                 int count = 0;
-                int fileLen = 0;
+                long fileLen = 0;
                 int corrent16KUseLen = 0;
                 System.IO.FileInfo fileInfo = new System.IO.FileInfo(filePath);
-                fileLen = (int)fileInfo.Length;
+                fileLen = fileInfo.Length;
                 fileInfo = null;
-                count = fileLen / 16384;
+                count = (int)(fileLen / 16384);
 
                 // The cap comes before the remainder check, so up to 601 chunks are written. A
                 // 20,971,520-byte file has 1280 full chunks, capped to 600. A file of 600 * 16384
