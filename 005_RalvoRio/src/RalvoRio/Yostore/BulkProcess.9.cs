@@ -238,6 +238,7 @@ namespace RalvoRio.Yostore
                                     // whole trigger at once.
                                     if (getBackupEnable() == "0" || ((getRealBackEnable() == false && triggerBackupStatus == true)) || (getDisableSync() == "1" && triggerBackupStatus == false) || (checkIfNeedDropBackupBecauseofScheduleStopTime() == true && triggerBackupStatus == true))
                                     {
+                                        if (triggerBackupStatus) setStatus("BackupEventStatus", "0"); else setStatus("SyncEventStatus", "0");
                                         return;
                                     }
                                     if (success_flag)
@@ -369,12 +370,12 @@ namespace RalvoRio.Yostore
                 string textTrunkBuffer;
 
                 FileInfo fileinfo = new FileInfo(filePath);
-                int file_size = (int)fileinfo.Length;
+                long file_size = fileinfo.Length;
                 fileinfo = null;
 
                 // Rounds up to whole chunks: 40,000 bytes is 2 full chunks plus 1 partial, so 3.
                 // An empty file still gets one empty chunk, so it has a CRC to compare.
-                int trunk_count = file_size / 16384;
+                int trunk_count = (int)(file_size / 16384);
                 if ((file_size % 16384) != 0)
                     trunk_count++;
 
@@ -391,7 +392,7 @@ namespace RalvoRio.Yostore
 
                 for (int i = 1; i <= trunk_count; i++)
                 {
-                    fs.Position = (i - 1) * 16384;
+                    fs.Position = (long)(i - 1) * 16384;
                     fileTrunkBuffer = br.ReadBytes(16384);
                     textTrunkBuffer = Convert.ToBase64String(fileTrunkBuffer);
 
