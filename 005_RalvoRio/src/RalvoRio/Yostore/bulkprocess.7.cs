@@ -43,7 +43,7 @@ namespace RalvoRio.Yostore
                     loadChangeSeq();
                     changeSeqList = getAllChangeSeq();
                     // A null list ends the run before anything is compared or saved.
-                    if (changeSeqList == null) { return; }
+                    if (changeSeqList == null) { syncFromServerinProcess = false; setStatus("SyncScanStatus", "0"); return; }
 
                     //my sync folder
                     if (mainSyncFolder != "DO_NOT_APPLY")
@@ -156,6 +156,8 @@ namespace RalvoRio.Yostore
                 catch (Exception e)
                 {
                     debugLog("ERROR", "program error, message = " + e.Message + ", stack trace = " + e.StackTrace);
+                    syncFromServerinProcess = false;
+                    setStatus("SyncScanStatus", "0");
                 }
             }
         }
@@ -360,11 +362,12 @@ namespace RalvoRio.Yostore
                                     tempFolderID = getCurrentFolderID(folderArr[j].Replace(":", ""), tempFolderID, true);
                                 }
                             }
-                            backupFolderIDList[i] = tempFolderID;
+
                             // "", "system.notfund" and "NETWORK_ERROR" are lookup failures. The
                             // folder is then not scanned this pass.
                             if (tempFolderID != "" && tempFolderID != "system.notfund" && tempFolderID != "NETWORK_ERROR")
                             {
+                                backupFolderIDList[i] = tempFolderID;
                                 scanAFolder(backupFolderLocalPathList[i], tempFolderID, true, false);
                             }
                         }
