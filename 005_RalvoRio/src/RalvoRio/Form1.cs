@@ -1396,7 +1396,7 @@ namespace RalvoRio {
 										dirName=Directory.GetDirectories (mainSyncFolderPath, "*");
 										fileName = Directory.GetFiles(mainSyncFolderPath, "*.*");
 									}
-									if(fileName.Length==0 || dirName.Length==0)
+									if(fileName.Length==0 && dirName.Length==0)
 									{
 										debugLog("INFO", "new is brand new");
 										if(Directory.Exists(this.mirrorFolderPath+"\\"+oldMySyncFolderPath.Replace(":","")))Directory.Delete( mirrorFolderPath+"\\"+oldMySyncFolderPath.Replace(":",""),true);
