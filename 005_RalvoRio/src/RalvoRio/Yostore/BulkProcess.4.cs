@@ -590,6 +590,7 @@ namespace RalvoRio.Yostore
                                     }
                                     // Each entry is "sequence|crc" with a 1-based block sequence.
                                     List<string> changedTrunks = findBackupCRC32Difference(tempFileName, fileIDInMirror);
+                                    fileID = fileIDInMirror;
                                     // Presentation "0" marks the file as in progress while changed
                                     // blocks are sent.
                                     if (changedTrunks.Count > 0)
@@ -646,7 +647,7 @@ namespace RalvoRio.Yostore
                                         // and processedFileLen adds the real count. Progress
                                         // therefore ends below the file size when only some blocks
                                         // changed.
-                                        stream.Position = (sequence - 1) * 16384;
+                                        stream.Position = (long)(sequence - 1) * 16384;
                                         data = binaryReader.ReadBytes(16384);
                                         processedFileLen += data.Length;
                                         updateOnProcessingFileValue("OnProcessingUploadFile", "FilePath", fileFullPath);
