@@ -300,15 +300,15 @@ namespace RalvoRio.Yostore
                                     }
                                     flag = uploadFile(triggerfullPath, triggerParentFolderID, triggerBackupStatus, false, true, true);
                                     // Backup disabled, real-time backup off, sync disabled, or the
-                                    // schedule's stop time reached: leave at once. Returning here
-                                    // skips the status reset, the last-time updates and the pop-up
-                                    // below, so BackupEventStatus or SyncEventStatus keeps the "1"
-                                    // set above.
+                                    // schedule's stop time reached: leave at once, with the status
+                                    // set above put back to "0", but without the last-time updates
+                                    // and the pop-up below.
                                     if (getBackupEnable() == "0" ||
                                         ((!getRealBackEnable()) && triggerBackupStatus) ||
                                         ((getDisableSync() == "1") && (!triggerBackupStatus)) ||
                                         (checkIfNeedDropBackupBecauseofScheduleStopTime() && triggerBackupStatus))
                                     {
+                                        if (triggerBackupStatus) { setStatus("BackupEventStatus", "0"); } else { setStatus("SyncEventStatus", "0"); }
                                         return;
                                     }
                                     if (flag)
