@@ -1521,7 +1521,7 @@ namespace Obsaza.Utility
 
                 requestStream.Write(postHeaderBytes, 0, postHeaderBytes.Length);
 
-                byte[] buffer = new Byte[checked((uint)Math.Min(4096, (int)fs.Length))];
+                byte[] buffer = new Byte[checked((uint)Math.Min(4096, fs.Length))];
                 int bytesRead = 0;
                 int percentComplete = 0;
                 int totalBytes = 0;

@@ -1243,9 +1243,7 @@ namespace Obsaza.Utility {
                 requestStream.Write(postData, 0, postData.Length);
 
 
-                // The cast to int requires that the file length, when it is below 4096, fit an
-                // int, which it always does at that size.
-                byte[] buffer = new byte[Math.Min(4096, (int)fs.Length)];
+                byte[] buffer = new byte[Math.Min(4096, fs.Length)];
                 int readCount = 0;
                 int percent = 0;
                 long uploadSize = 0;
