@@ -857,7 +857,7 @@ namespace RalvoRio.Yostore
 
                             fileInfo = new FileInfo(fileFullPath);
                             setMirrorValue("FILE_MODIFIEDTIME", fileFullPath,
-                                Convert.ToString(Convert.ToUInt64((fileInfo.LastWriteTimeUtc - unix_start_time).TotalSeconds)));
+                                Convert.ToString(Convert.ToUInt64((lastModifyTimeDateTimeBeforeUpload.ToUniversalTime() - unix_start_time).TotalSeconds)));
                             setMirrorValue("FILE_ID", fileFullPath, fileID);
                             setMirrorValue("FILE_LASTPROCESSINGTIME", fileFullPath, Convert.ToString(DateTime.Now));
                             setMirrorValue("FILE_DEVICE", fileFullPath, SimpleBase64.Encode(getMachineName()));
@@ -1211,7 +1211,7 @@ namespace RalvoRio.Yostore
 
                 fileInfo = new FileInfo(fileFullPath);
                 setMirrorValue("FILE_MODIFIEDTIME", fileFullPath,
-                    Convert.ToString(Convert.ToUInt64((fileInfo.LastWriteTimeUtc - unix_start_time).TotalSeconds)));
+                    Convert.ToString(Convert.ToUInt64((lastModifyTimeDateTimeBeforeUpload.ToUniversalTime() - unix_start_time).TotalSeconds)));
                 setMirrorValue("FILE_ID", fileFullPath, fileID);
                 setMirrorValue("FOLDER_ID", System.IO.Path.GetDirectoryName(fileFullPath), parentFolderID);
                 setMirrorValue("FILE_LASTPROCESSINGTIME", fileFullPath, Convert.ToString(DateTime.Now));
