@@ -35,7 +35,10 @@ namespace RalvoRio.Yostore
                     //取得所有的变更值
                     Hashtable ht = getAllChangeSeq();
                     if (ht == null)
+                    {
+                        this.setStatus("SyncScanStatus", "0");
                         return;
+                    }
                     bool any_change;
                     string currentFolderID;
                     any_change = false;
@@ -156,6 +159,7 @@ namespace RalvoRio.Yostore
             catch (Exception e)
             {
                 debugLog("ERROR", "program error, message = " + e.Message + ", stack trace = " + e.StackTrace);
+                this.setStatus("SyncScanStatus", "0");
             }
         }
 
@@ -374,11 +378,10 @@ namespace RalvoRio.Yostore
                                     currentFolderID = this.getCurrentFolderID(array[count2].Replace(":", ""), currentFolderID, true);
                                 }
                             }
-                            // The ID is stored as returned, including the failure values. Only a
-                            // usable ID leads to a scan here.
-                            backupFolderIDList[count] = currentFolderID;
+                            // Only a usable ID is kept and leads to a scan here.
                             if (currentFolderID != "" && currentFolderID != "system.notfund" && currentFolderID != "NETWORK_ERROR")
                             {
+                                backupFolderIDList[count] = currentFolderID;
                                 this.scanAFolder(backupFolderLocalPathList[count], currentFolderID, true, false);
                             }
                         }
