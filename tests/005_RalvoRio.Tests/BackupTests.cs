@@ -106,6 +106,16 @@ public partial class EngineTests
         string unchanged = HeadVersion(Remote(Path.Combine(docs, "a.txt")));
         AskUntil(() => LastBackupScan() != scan, "NeedBackup", "1");
         Assert.Equal(unchanged, HeadVersion(Remote(Path.Combine(docs, "a.txt"))));
+
+        // A newer time on the same blocks sends none and keeps the file's ID, so the next change
+        // still sends only its block.
+        File.SetLastWriteTimeUtc(single, DateTime.UtcNow.AddMinutes(5));
+        scan = LastBackupScan();
+        AskUntil(() => LastBackupScan() != scan, "NeedBackup", "1");
+        bytes[200] ^= 0xFF;
+        File.WriteAllBytes(single, bytes);
+        WaitUntil(() => File.ReadAllBytes(Remote(single)) is var b && b.Length > 200 && b[200] == bytes[200]);
+        Assert.Equal(held[40000], File.ReadAllBytes(Remote(single))[40000]);
     }
 
     [Fact]

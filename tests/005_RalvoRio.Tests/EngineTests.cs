@@ -132,11 +132,13 @@ public partial class EngineTests : IDisposable
         Assert.Contains("bonus=1", File.ReadAllLines(AccountFile(".txt")));
         Assert.False(Engine.HasExited);
 
-        // The next start signs in again but asks for the bonus no more.
+        // The next start, with no browser language recorded, signs in again but asks for the bonus
+        // no more.
         string token = Setting(@"\" + User + @"\BackupSetting", "Token");
         Engine.Kill();
         Engine.WaitForExit();
         SetAccount("bonus", "");
+        Registry.CurrentUser.DeleteSubKeyTree(@"Software\Microsoft\Internet Explorer\International", false);
         StartEngine();
         WaitUntil(() => Setting(@"\" + User + @"\BackupSetting", "Token") != token);
         Assert.Contains("bonus=", File.ReadAllLines(AccountFile(".txt")));

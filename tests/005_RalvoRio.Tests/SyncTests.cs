@@ -98,6 +98,15 @@ public partial class EngineTests
     }
 
     [Fact]
+    public void AMySyncFolderHoldingTheUsersFilesGetsNoSampleFiles()
+    {
+        Write(Path.Combine(LocalSync, "Getting started.txt"), "the user's own");
+        StartSyncing();
+        WaitUntil(() => Read(Path.Combine(RemoteSync, "Getting started.txt")) == "the user's own");
+        Assert.False(Directory.Exists(Path.Combine(LocalSync, "Documents")));
+    }
+
+    [Fact]
     public void MirrorsLocalRenamesAndDeletesAndRemovesWhatTheServiceDeleted()
     {
         Write(Path.Combine(RemoteSync, "old name.txt"), "renamed here");
