@@ -951,7 +951,7 @@ namespace Obsaza.Utility
 
                 // The buffer holds at most 4096 bytes. For an empty file its length is 0, Read
                 // returns 0 and the loop body never runs.
-                byte[] buffer = new Byte[checked((uint)Math.Min(4096L, fs.Length))];
+                byte[] buffer = new Byte[Math.Min(4096L, fs.Length)];
                 int readCount = 0;
                 int percentComplete = 0;
                 // Counted from offset, so progress and percentages cover the whole file, not just
@@ -1521,7 +1521,7 @@ namespace Obsaza.Utility
 
                 requestStream.Write(postHeaderBytes, 0, postHeaderBytes.Length);
 
-                byte[] buffer = new Byte[checked((uint)Math.Min(4096, fs.Length))];
+                byte[] buffer = new Byte[Math.Min(4096, fs.Length)];
                 int bytesRead = 0;
                 int percentComplete = 0;
                 int totalBytes = 0;

@@ -632,9 +632,8 @@ namespace RalvoRio.Yostore
                             }
                             catch (Exception ex)
                             {
-                                var exfd = ex;
                                 debugLog("ERROR",
-                                    "program error, message = " + exfd.Message + ", stack trace = " + exfd.StackTrace);
+                                    "program error, message = " + ex.Message + ", stack trace = " + ex.StackTrace);
                                 updateProblemFileList(fileFullPath, "-10", isBackup);
                                 xmlRequest = null;
                                 setLockedFile("", isBackup);
@@ -847,9 +846,8 @@ namespace RalvoRio.Yostore
                             }
                             catch (Exception ex)
                             {
-                                var exfd = ex;
                                 debugLog("ERROR",
-                                    "program error, message = " + exfd.Message + ", stack trace = " + exfd.StackTrace);
+                                    "program error, message = " + ex.Message + ", stack trace = " + ex.StackTrace);
                                 xmlRequest = null;
                                 setLockedFile("", isBackup);
                                 return false;
@@ -938,9 +936,8 @@ namespace RalvoRio.Yostore
                 }
                 catch (Exception ex)
                 {
-                    var exfd = ex;
                     debugLog("ERROR",
-                        "copy temp file error, message = " + exfd.Message + ", stack trace = " + exfd.StackTrace);
+                        "copy temp file error, message = " + ex.Message + ", stack trace = " + ex.StackTrace);
                     updateProblemFileList(fileFullPath, "-10", isBackup);
                     xmlRequest = null;
                     setLockedFile("", isBackup);
@@ -1200,9 +1197,8 @@ namespace RalvoRio.Yostore
                 }
                 catch (Exception ex)
                 {
-                    var exfd = ex;
                     debugLog("ERROR",
-                        "program error, message = " + exfd.Message + ", stack trace = " + exfd.StackTrace);
+                        "program error, message = " + ex.Message + ", stack trace = " + ex.StackTrace);
                     xmlRequest = null;
                     setLockedFile("", isBackup);
                     return false;
