@@ -18,11 +18,11 @@ namespace RalvoRio.Yostore
     {
         public long downloadFileFromWeb(string remoteFilename, string localFilename, string originalFilename, long offset)
         {
-            DateTime now;
-            DateTime now2;
-            long num = offset;
+            DateTime started;
+            DateTime finished;
+            long received = offset;
             Stream responseStream = null;
-            FileStream stream2 = null;
+            FileStream fileStream = null;
             WebResponse response = null;
 
 
@@ -43,77 +43,77 @@ namespace RalvoRio.Yostore
                     ";OS_VER=" + Convert.ToString(Environment.OSVersion.Version.Major) + " " + Convert.ToString(Environment.OSVersion.Version.Minor) + ";sid=" + this.sequenceID);
                 }
                 request.Timeout = -1;
-                int num2 = 0;
-                string str2 = "";
-                string str3 = "";
-                string str4 = "";
-                string str5 = "";
-                string str6 = "";
-                string str7 = "";
+                int uploadSpeedInKbps = 0;
+                string useProxy = "";
+                string proxyUID = "";
+                string proxyPWD = "";
+                string proxyURL = "";
+                string proxyPort = "";
+                string proxyDomain = "";
                 RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\OBSAZA\OmniStore\YoStore");
                 try
                 {
-                    num2 = Convert.ToInt32((string) key.GetValue("UploadSpeedInKbps"));
-                    str2 = (string) key.GetValue("UseProxy");
-                    str3 = (string) key.GetValue("ProxyUID");
-                    str4 = (string) key.GetValue("ProxyPassword");
-                    str5 = (string) key.GetValue("ProxyUrl");
-                    str6 = (string) key.GetValue("ProxyPort");
+                    uploadSpeedInKbps = Convert.ToInt32((string) key.GetValue("UploadSpeedInKbps"));
+                    useProxy = (string) key.GetValue("UseProxy");
+                    proxyUID = (string) key.GetValue("ProxyUID");
+                    proxyPWD = (string) key.GetValue("ProxyPassword");
+                    proxyURL = (string) key.GetValue("ProxyUrl");
+                    proxyPort = (string) key.GetValue("ProxyPort");
                 }
                 catch (Exception)
                 {
-                    num2 = 0;
-                    str2 = "N";
-                    str3 = "";
-                    str4 = "";
-                    str5 = "";
-                    str6 = "";
+                    uploadSpeedInKbps = 0;
+                    useProxy = "N";
+                    proxyUID = "";
+                    proxyPWD = "";
+                    proxyURL = "";
+                    proxyPort = "";
                 }
-                if (str2 == "Y")
+                if (useProxy == "Y")
                 {
                     ServicePointManager.Expect100Continue = false;
-                    string uriString = "http://" + str5 + ":" + str6 + "/";
+                    string uriString = "http://" + proxyURL + ":" + proxyPort + "/";
                     WebProxy webProxy = new WebProxy(uriString);
-                    if (str3.Length > 0)
+                    if (proxyUID.Length > 0)
                     {
-                        NetworkCredential credential = new NetworkCredential(str3, str4);
-                        if (str7.Length > 0)
+                        NetworkCredential credential = new NetworkCredential(proxyUID, proxyPWD);
+                        if (proxyDomain.Length > 0)
                         {
-                            credential.Domain = str7;
+                            credential.Domain = proxyDomain;
                         }
                         webProxy.Credentials = credential;
                     }
                     request.Proxy = webProxy;
                 }
-                else if (str2 == "A")
+                else if (useProxy == "A")
                 {
-                    int num3 = 0;
-                    string str9 = "";
-                    RegistryKey key2 = Registry.CurrentUser.CreateSubKey(@"Software\Microsoft\Windows\CurrentVersion\Internet Settings\");
+                    int proxyMode = 0;
+                    string proxyString = "";
+                    RegistryKey internetSettings = Registry.CurrentUser.CreateSubKey(@"Software\Microsoft\Windows\CurrentVersion\Internet Settings\");
                     try
                     {
-                        num3 = (int) key2.GetValue("ProxyEnable");
-                        str9 = (string) key2.GetValue("ProxyServer");
-                        string[] strArray = str9.Split(new char[] { ';' });
+                        proxyMode = (int) internetSettings.GetValue("ProxyEnable");
+                        proxyString = (string) internetSettings.GetValue("ProxyServer");
+                        string[] strArray = proxyString.Split(new char[] { ';' });
                         for (int i = 0; i < strArray.Length; i++)
                         {
                             if (strArray[i].IndexOf("http=") >= 0)
                             {
-                                str9 = strArray[i].Substring(strArray[i].IndexOf("http=") + 5);
+                                proxyString = strArray[i].Substring(strArray[i].IndexOf("http=") + 5);
                             }
                         }
                     }
                     catch (Exception)
                     {
-                        num3 = 0;
-                        str9 = "";
+                        proxyMode = 0;
+                        proxyString = "";
                     }
-                    if (num3 == 1)
+                    if (proxyMode == 1)
                     {
                         ServicePointManager.Expect100Continue = false;
-                        WebProxy proxy2 = new WebProxy(str9);
-                        proxy2.Credentials = CredentialCache.DefaultNetworkCredentials;
-                        request.Proxy = proxy2;
+                        WebProxy webProxy = new WebProxy(proxyString);
+                        webProxy.Credentials = CredentialCache.DefaultNetworkCredentials;
+                        request.Proxy = webProxy;
                     }
                     else
                     {
@@ -125,7 +125,7 @@ namespace RalvoRio.Yostore
                     request.Proxy = null;
                 }
                 request.UserAgent = @"Mozilla 5.0";
-                now = DateTime.Now;
+                started = DateTime.Now;
                 if (request != null)
                 {
                     response = request.GetResponse();
@@ -135,14 +135,14 @@ namespace RalvoRio.Yostore
                         responseStream = response.GetResponseStream();
                         if (offset == 0L)
                         {
-                            stream2 = File.Create(localFilename);
+                            fileStream = File.Create(localFilename);
                         }
                         else
                         {
-                            stream2 = new FileStream(localFilename, FileMode.Append);
+                            fileStream = new FileStream(localFilename, FileMode.Append);
                         }
                         byte[] buffer = new byte[0x400];
-                        int num7;
+                        int readCount;
                         do
                         {
                             if ((this.getBackupEnable() == "0") || (this.getDisableSync() == "1"))
@@ -155,40 +155,40 @@ namespace RalvoRio.Yostore
                                 {
                                     responseStream.Close();
                                 }
-                                if (stream2 != null)
+                                if (fileStream != null)
                                 {
-                                    stream2.Close();
+                                    fileStream.Close();
                                 }
                                 return -999L;
                             }
-                            num7 = responseStream.Read(buffer, 0, buffer.Length);
-                            stream2.Write(buffer, 0, num7);
-                            num += num7;
+                            readCount = responseStream.Read(buffer, 0, buffer.Length);
+                            fileStream.Write(buffer, 0, readCount);
+                            received += readCount;
                             Registry.SetValue(key.Name, "SystemTrayStatus", DateTime.Now.Year + "/" + DateTime.Now.Month + "/" + DateTime.Now.Day + " " + DateTime.Now.Hour + ":" + DateTime.Now.Minute + ":" + DateTime.Now.Second);
-                            int num8 = 0;
+                            int percent = 0;
                             if (contentLength > 0L)
                             {
-                                num8 = Convert.ToInt32((long) ((num * 100L) / contentLength));
+                                percent = Convert.ToInt32((received * 100L) / contentLength);
                             }
                             string path = Path.GetFileName(originalFilename);
                             if (path.Length > 30)
                             {
                                 path = path.Substring(0, 30) + "...";
                             }
-                            this.setToolTip(path + " " + Convert.ToString(num8) + "%");
+                            this.setToolTip(path + " " + Convert.ToString(percent) + "%");
                             if (originalFilename.ToLower().StartsWith(this.mainSyncFolderPath.ToLower()))
                             {
-                                this.updateOnProcessingFileValue("OnProcessingMySyncFolderFile", "ProcessedSize", num.ToString());
+                                this.updateOnProcessingFileValue("OnProcessingMySyncFolderFile", "ProcessedSize", received.ToString());
                             }
                         }
-                        while (num7 > 0);
+                        while (readCount > 0);
                     }
                     this.setToolTip("");
-                    now2 = DateTime.Now;
-                    this.lastActionTime = Convert.ToInt64((now2 - this.unix_start_time).TotalSeconds);
-                    this.lastActionDelta = (long) (now2 - now).TotalMilliseconds;
+                    finished = DateTime.Now;
+                    this.lastActionTime = Convert.ToInt64((finished - this.unix_start_time).TotalSeconds);
+                    this.lastActionDelta = (long) (finished - started).TotalMilliseconds;
                     this.lastActionCommand = remoteFilename;
-                    this.lastActionLength = num;
+                    this.lastActionLength = received;
                 }
                 if (response != null)
                 {
@@ -198,17 +198,17 @@ namespace RalvoRio.Yostore
                 {
                     responseStream.Close();
                 }
-                if (stream2 != null)
+                if (fileStream != null)
                 {
-                    stream2.Close();
+                    fileStream.Close();
                 }
                 key.Close();
                 key = null;
-                return num;
+                return received;
             }
-            catch (WebException exception4)
+            catch (WebException webException)
             {
-                this.debugLog("ERROR", "downloadFileFromWeb web error, message = " + exception4.Message + ", stack trace = " + exception4.StackTrace);
+                this.debugLog("ERROR", "downloadFileFromWeb web error, message = " + webException.Message + ", stack trace = " + webException.StackTrace);
                 if (response != null)
                 {
                     response.Close();
@@ -217,15 +217,15 @@ namespace RalvoRio.Yostore
                 {
                     responseStream.Close();
                 }
-                if (stream2 != null)
+                if (fileStream != null)
                 {
-                    stream2.Close();
+                    fileStream.Close();
                 }
                 return -888L;
             }
-            catch (Exception exception5)
+            catch (Exception exception)
             {
-                this.debugLog("ERROR", "downloadFileFromWeb error, message = " + exception5.Message + ", stack trace = " + exception5.StackTrace);
+                this.debugLog("ERROR", "downloadFileFromWeb error, message = " + exception.Message + ", stack trace = " + exception.StackTrace);
                 if (response != null)
                 {
                     response.Close();
@@ -234,9 +234,9 @@ namespace RalvoRio.Yostore
                 {
                     responseStream.Close();
                 }
-                if (stream2 != null)
+                if (fileStream != null)
                 {
-                    stream2.Close();
+                    fileStream.Close();
                 }
                 return -999L;
             }
@@ -333,26 +333,26 @@ namespace RalvoRio.Yostore
             }
 
             string hashValue = server_created_time + Convert.ToString(fileSize);
-            string str2 = this.getDownloadTransID(downloadPath, hashValue);
-            string str3 = "";
+            string transID = this.getDownloadTransID(downloadPath, hashValue);
+            string offsetParameter = "";
             long offset = 0L;
             FileInfo info;
-            if (str2 == "")
+            if (transID == "")
             {
-                str2 = Guid.NewGuid().ToString();
-                this.setDownloadTransID(downloadPath, hashValue, str2);
+                transID = Guid.NewGuid().ToString();
+                this.setDownloadTransID(downloadPath, hashValue, transID);
             }
-            else if (!File.Exists(this.downloadTempPath + @"\" + str2))
+            else if (!File.Exists(this.downloadTempPath + @"\" + transID))
             {
                 this.setDownloadTransID(downloadPath, hashValue, "");
-                str2 = Guid.NewGuid().ToString();
-                this.setDownloadTransID(downloadPath, hashValue, str2);
+                transID = Guid.NewGuid().ToString();
+                this.setDownloadTransID(downloadPath, hashValue, transID);
             }
             else
             {
-                info = new FileInfo(this.downloadTempPath + @"\" + str2);
+                info = new FileInfo(this.downloadTempPath + @"\" + transID);
                 offset = info.Length;
-                str3 = "&of=" + Convert.ToString(info.Length);
+                offsetParameter = "&of=" + Convert.ToString(info.Length);
                 info = null;
             }
             if (do_not_sync)
@@ -369,24 +369,24 @@ namespace RalvoRio.Yostore
             }
             try
             {
-                bool flag = false;
-                int num2 = 0;
-                while (!flag)
+                bool downloaded = false;
+                int failures = 0;
+                while (!downloaded)
                 {
-                    long num3 = 0L;
-                    num3 = this.downloadFileFromWeb(this.webRelayURL + "/webrelay/directdownload/" + this.tokenString + "/?fi=" + stringID + str3, this.downloadTempPath + @"\" + str2, downloadPath, offset);
-                    if (num3 != -999L)
+                    long result = 0L;
+                    result = this.downloadFileFromWeb(this.webRelayURL + "/webrelay/directdownload/" + this.tokenString + "/?fi=" + stringID + offsetParameter, this.downloadTempPath + @"\" + transID, downloadPath, offset);
+                    if (result != -999L)
                     {
-                        flag = true;
+                        downloaded = true;
                     }
                     else
                     {
-                        num2++;
+                        failures++;
                         if ((this.getBackupEnable() == "0") || (this.getDisableSync() == "1"))
                         {
                             return "";
                         }
-                        if (num2 > 20)
+                        if (failures > 20)
                         {
                             for (int i = 0; i < 100; i++)
                             {
@@ -404,7 +404,7 @@ namespace RalvoRio.Yostore
                         }
                     }
                 }
-                num2 = 0;
+                failures = 0;
                 this.updateOnProcessingFileValue("OnProcessingDownloadFile", "FilePath", "");
                 if (downloadPath.ToLower().StartsWith(this.mainSyncFolderPath.ToLower()))
                 {
@@ -413,21 +413,21 @@ namespace RalvoRio.Yostore
                     this.updateOnProcessingFileValue("OnProcessingMySyncFolderFile", "ProcessedSize", "");
                     this.updateOnProcessingFileValue("OnProcessingMySyncFolderFile", "FileSize", "");
                 }
-                if (!flag)
+                if (!downloaded)
                 {
                     this.resetMySyncFolderChangeSeq();
                     return "";
                 }
-                info = new FileInfo(this.downloadTempPath + @"\" + str2);
-                long num8 = 0L;
-                int num5 = (int)(DateTime.Now - DateTime.Now).TotalSeconds;
-                num8 = ((modified_time - num5) * 0x989680L) + this.unix_start_time.Ticks;
-                DateTime time2 = new DateTime(num8);
+                info = new FileInfo(this.downloadTempPath + @"\" + transID);
+                long ticks = 0L;
+                int offsetSeconds = (int)(DateTime.Now - DateTime.Now).TotalSeconds;
+                ticks = ((modified_time - offsetSeconds) * TimeSpan.TicksPerSecond) + this.unix_start_time.Ticks;
+                DateTime serverTime = new DateTime(ticks);
                 if (modified_time != 0)
                 {
-                    info.CreationTimeUtc = time2;
-                    info.LastAccessTimeUtc = time2;
-                    info.LastWriteTimeUtc = time2;
+                    info.CreationTimeUtc = serverTime;
+                    info.LastAccessTimeUtc = serverTime;
+                    info.LastWriteTimeUtc = serverTime;
                 }
                 info = null;
                 this.debugLog("INFO", "download file ok!:" + downloadPath);
@@ -449,8 +449,8 @@ namespace RalvoRio.Yostore
                     }
                 }
                 this.setLastDownloadFile(downloadPath + Convert.ToString(modified_time));
-                File.Copy(this.downloadTempPath + @"\" + str2, downloadPath, true);
-                File.Delete(this.downloadTempPath + @"\" + str2);
+                File.Copy(this.downloadTempPath + @"\" + transID, downloadPath, true);
+                File.Delete(this.downloadTempPath + @"\" + transID);
                 if (strAttr.IndexOf("hidden") != -1)
                 {
                     File.SetAttributes(downloadPath, FileAttributes.Hidden);
@@ -474,9 +474,9 @@ namespace RalvoRio.Yostore
                 }
                 else
                 {
-                    FileInfo info2 = new FileInfo(downloadPath);
-                    this.setMirrorValue("FILE_MODIFIEDTIME", downloadPath, Convert.ToString(Convert.ToUInt64((info2.LastWriteTimeUtc - this.unix_start_time).TotalSeconds)));
-                    info2 = null;
+                    FileInfo downloadedFile = new FileInfo(downloadPath);
+                    this.setMirrorValue("FILE_MODIFIEDTIME", downloadPath, Convert.ToString(Convert.ToUInt64((downloadedFile.LastWriteTimeUtc - this.unix_start_time).TotalSeconds)));
+                    downloadedFile = null;
                 }
                 this.debugLog("INFO", "change local mirror info ok!");
                 this.addHistory("download:" + downloadPath, "OK", false);
@@ -511,7 +511,7 @@ namespace RalvoRio.Yostore
                 this.debugLog("Error", "getCurrentFolderID: Unexcepted result.");
                 return true;
             }
-            string str2 = "";
+            string folderType = "";
             XmlDocument document = new XmlDocument();
             document.XmlResolver = null;
             XmlNodeList list;
@@ -520,14 +520,14 @@ namespace RalvoRio.Yostore
                 document.LoadXml(rawData);
                 list = document.SelectNodes("propfind");
                 this.etagString = list.Item(0).SelectNodes("scrip").Item(0).InnerText;
-                str2 = list.Item(0).SelectNodes("type").Item(0).InnerText;
+                folderType = list.Item(0).SelectNodes("type").Item(0).InnerText;
             }
             catch
             {
                 this.debugLog("Error", "getCurrentFolderID: Invalid XML.");
                 return true;
             }
-            if (str2 == "system.folder")
+            if (folderType == "system.folder")
             {
                 this.PCFolderID = list.Item(0).SelectNodes("id").Item(0).InnerText;
                 return true;
