@@ -859,9 +859,9 @@ namespace RalvoRio {
 				debugLog("INFO", "command mode = "+commandMode);
 
 
-				RegistryKey hKeyB17520=Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
+				RegistryKey regTmp=Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
 
-				servicePortalURL=(string)hKeyB17520.GetValue("servicePortalURL");
+				servicePortalURL=(string)regTmp.GetValue("servicePortalURL");
 				if(servicePortalURL==null)servicePortalURL="https://portal.example";
 
 				// force https login
@@ -870,20 +870,20 @@ namespace RalvoRio {
 				debugLog("INFO", "service portal url = "+servicePortalURL);
 
 
-				serviceGatewayURL=(string)hKeyB17520.GetValue("serviceGatewayURL");
+				serviceGatewayURL=(string)regTmp.GetValue("serviceGatewayURL");
 				debugLog("INFO",  "saved service gateway url = "+serviceGatewayURL );
 
 
-				programPath=(string)hKeyB17520.GetValue("PATH");
+				programPath=(string)regTmp.GetValue("PATH");
 				debugLog("INFO", "program path = "+programPath);
 
 
-				BrivetixStorageVersion=(string)hKeyB17520.GetValue("Version");
+				BrivetixStorageVersion=(string)regTmp.GetValue("Version");
 				debugLog("INFO", "eeestorageversion = "+BrivetixStorageVersion);
 
 				Assembly asm = System.Reflection.Assembly.GetExecutingAssembly();
 				System.Diagnostics.FileVersionInfo a= System.Diagnostics.FileVersionInfo.GetVersionInfo(asm.Location);
-				hKeyB17520.SetValue("ComponentVersion",a.ProductVersion);
+				regTmp.SetValue("ComponentVersion",a.ProductVersion);
 
 
 
@@ -903,8 +903,8 @@ namespace RalvoRio {
 					Application.Exit();
 				}
 
-				hKeyB17520.SetValue("CurrentUser" ,"" );
-				hKeyB17520.SetValue("CurrentUser" , userID  );
+				regTmp.SetValue("CurrentUser" ,"" );
+				regTmp.SetValue("CurrentUser" , userID  );
 
 
 				// clear firefox bookmark mirror
@@ -912,31 +912,31 @@ namespace RalvoRio {
 
 
 
-				hKeyB17520=Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
+				regTmp=Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\BackupSetting");
 				// if invalid backup setting then reinit
-				if((string)hKeyB17520.GetValue("AWSEnable")==null) {
+				if((string)regTmp.GetValue("AWSEnable")==null) {
 					debugLog("INFO",  "Can't find AWSEnable" );
-					hKeyB17520.SetValue("AWSEnable" ,"1" );
-					hKeyB17520.SetValue("BackupEnable" ,"1" );
-					hKeyB17520.SetValue("HideBackupOverlayIcon" ,"0" );
-					hKeyB17520.SetValue("HideSyncOverlayIcon" ,"0" );
-					hKeyB17520.SetValue("DisableSystemTrayIcon" ,"1" );
-					hKeyB17520.SetValue("PCFolderID" ,"-10000" );
+					regTmp.SetValue("AWSEnable" ,"1" );
+					regTmp.SetValue("BackupEnable" ,"1" );
+					regTmp.SetValue("HideBackupOverlayIcon" ,"0" );
+					regTmp.SetValue("HideSyncOverlayIcon" ,"0" );
+					regTmp.SetValue("DisableSystemTrayIcon" ,"1" );
+					regTmp.SetValue("PCFolderID" ,"-10000" );
 
 					debugLog("INFO",  "reset Registry ok!" );
 				}
 
-				mySyncFolderPath=(string)hKeyB17520.GetValue("MySyncFolderPath"                  );
+				mySyncFolderPath=(string)regTmp.GetValue("MySyncFolderPath"                  );
 				if(mySyncFolderPath!=null) if(mySyncFolderPath.EndsWith("\\")) mySyncFolderPath=mySyncFolderPath.Substring(0,mySyncFolderPath.Length-1);  
-				hKeyB17520.SetValue("MainSyncFolder",mainSyncFolderPath);
-				hKeyB17520.SetValue("PCOverLimit" ,"");
+				regTmp.SetValue("MainSyncFolder",mainSyncFolderPath);
+				regTmp.SetValue("PCOverLimit" ,"");
 
 
 
 
 				syncScanInterval=30;
 
-				hKeyB17520=null;
+				regTmp=null;
 				try
 				{
 					Directory.CreateDirectory(downloadTempPath);
@@ -2474,11 +2474,11 @@ namespace RalvoRio {
 
 		private string getOnProcessingFileValue(string key,string name)
 		{
-			RegistryKey hKeyB17520;
+			RegistryKey regTmp;
 			string value="";
-			hKeyB17520=Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\Stat\\"+key );
-			value=(string)hKeyB17520.GetValue(name);
-			hKeyB17520=null;
+			regTmp=Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\Stat\\"+key );
+			value=(string)regTmp.GetValue(name);
+			regTmp=null;
 			return value;
 		}
 
@@ -2536,10 +2536,10 @@ namespace RalvoRio {
 
 
 				try {
-					FileStream h17520  = File.Create(infoPath2);
-					h17520.WriteByte(255);
-					h17520.WriteByte(254);
-					h17520.Close();
+					FileStream infoFile  = File.Create(infoPath2);
+					infoFile.WriteByte(255);
+					infoFile.WriteByte(254);
+					infoFile.Close();
 
 				}
 				catch {
@@ -3274,10 +3274,10 @@ namespace RalvoRio {
 
 		private string getProductName() {
 			try {
-				RegistryKey s17520;
+				RegistryKey regTmp;
 				string value="";
-				s17520      		= Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
-				value=(string)s17520.GetValue("PRODUCT_NAME");
+				regTmp      		= Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
+				value=(string)regTmp.GetValue("PRODUCT_NAME");
 				return value;
 			}
 			catch {
@@ -3287,13 +3287,13 @@ namespace RalvoRio {
 
 		private string getCurrentUser() {
 			try {
-				RegistryKey s17520;
+				RegistryKey regTmp;
 				string value="";
-				s17520      		= Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
-				value=(string)s17520.GetValue("CurrentUser");
+				regTmp      		= Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
+				value=(string)regTmp.GetValue("CurrentUser");
 				if(value==null)value="";
-				s17520.Close();
-				s17520=null;
+				regTmp.Close();
+				regTmp=null;
 				return value;
 			}
 			catch {
@@ -3331,11 +3331,11 @@ namespace RalvoRio {
 
 		private string setBonusKey(string status) {
 			try {
-				RegistryKey s17520;
+				RegistryKey regTmp;
 				string value="";
-				s17520      		= Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA");
+				regTmp      		= Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA");
 
-				s17520.SetValue("Rb",status);
+				regTmp.SetValue("Rb",status);
 				return value;
 			}
 			catch {
@@ -3345,11 +3345,11 @@ namespace RalvoRio {
 
 		private string getBonusKey() {
 			try {
-				RegistryKey s17520;
+				RegistryKey regTmp;
 				string value="";
-				s17520      		= Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA");
+				regTmp      		= Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA");
 
-				value=(string)s17520.GetValue("Rb");
+				value=(string)regTmp.GetValue("Rb");
 				return value;
 			}
 			catch {
