@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 ''' <summary>
 ''' Works a program's windows as its user would, from a timer on the test's thread: each tick hands
 ''' the newest visible window to the next step, so steps also answer the message boxes and dialogs
-''' a step opens.
+''' a step opens. A minimized window (a program's loader, between one window and the next) gets none.
 ''' </summary>
 Public Class WindowDriver
     Implements IDisposable
@@ -30,7 +30,7 @@ Public Class WindowDriver
         If Failure IsNot Nothing OrElse Now > Deadline Then
             If Failure Is Nothing Then Failure = New TimeoutException(top.Text & " still open")
             top.Close()
-        ElseIf Steps.Count > 0 AndAlso top.Visible AndAlso Not Busy.Contains(top) Then
+        ElseIf Steps.Count > 0 AndAlso top.Visible AndAlso top.WindowState <> FormWindowState.Minimized AndAlso Not Busy.Contains(top) Then
             ' The step runs after this tick, so the ticks go on while it waits for a window it opened.
             Dim s As Action(Of Form) = Steps.Dequeue()
             Busy.Add(top)
