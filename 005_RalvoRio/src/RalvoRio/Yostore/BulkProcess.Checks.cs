@@ -113,8 +113,9 @@ namespace RalvoRio.Yostore
                 // Zero-padded "HH:mm" lets ordinal string comparison order times correctly.
                 string now = string.Format("{0:00}", DateTime.Now.Hour) + ":" + string.Format("{0:00}", DateTime.Now.Minute);
                 // A stop time at or before the start time means the window crosses midnight. Past
-                // the stop time, the window began yesterday, so yesterday's day must be in the
-                // schedule. Example: 22:00–02:00, now Tuesday 03:00, so Monday (1) is checked.
+                // the stop time and before the start time, the window began yesterday, so
+                // yesterday's day must be in the schedule; from the start time to midnight it still
+                // runs. Example: 22:00–02:00, now Tuesday 03:00, so Monday (1) is checked.
                 if (string.Compare(stoptime, starttime) <= 0 && string.Compare(now, stoptime) > 0 && string.Compare(now, starttime) < 0) {
                     // Yesterday in 1–7 numbering: Sunday gives -1, mapped to 6 (Saturday); Monday
                     // gives 0, mapped to 7 (Sunday).
