@@ -779,6 +779,11 @@ Exit1:
         Try
             ' The form is disposed on close, so it cannot be shown again; a new instance is
             ' needed.
+            If Not LoginCheckTimer Is Nothing Then
+                LoginCheckTimer.Stop()
+                LoginCheckTimer.Dispose()
+                LoginCheckTimer = Nothing
+            End If
             Me.Dispose()
         Catch ex As Exception
 
