@@ -43,6 +43,12 @@ Public Class BackupLoader
             PF = obsaZaDLL.PublicFunction.GetPF(200809170900, False)
             PF.NowWorkingAP_ForResx = AP_Name
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
+            Try
+                Application.ExitThread()
+            Catch ex2 As Exception
+            End Try
+            Exit Sub
         End Try
 
         Try
@@ -97,6 +103,8 @@ Public Class BackupLoader
                         If WizardForm.ShowDialog = DialogResult.OK Then
                             RunAP()
                         End If
+                        WizardForm.Dispose()
+                        WizardForm = Nothing
                     Else
                         RunAP()
                     End If
@@ -115,6 +123,7 @@ Public Class BackupLoader
                 WizardForm = Nothing
             End If
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
             Try
                 Application.ExitThread()
             Catch ex2 As Exception
