@@ -150,7 +150,8 @@ Partial Public Class BackupSetting
 
 
     ''' <summary>
-    ''' The timer is stopped before the refresh, and LoadTabState starts it again as its last step,
+    ''' The timer is stopped before the refresh, and LoadTabState starts it again as its last step
+    ''' while the status tab is selected,
     ''' so ticks come one second after each refresh ends. Application.DoEvents inside LoadTabState
     ''' therefore cannot run a second tick refresh. If LoadTabState throws before its end, the timer
     ''' stays stopped.
@@ -387,7 +388,7 @@ Partial Public Class BackupSetting
 
             End Try
         Else
-            Dim rkeyBackup As Microsoft.Win32.RegistryKey
+            Dim rkeyBackup As Microsoft.Win32.RegistryKey = Nothing
             Dim ProblemFileCountOK As Long
             Dim ProblemFileCountNotOK As Long
             Try
@@ -496,6 +497,8 @@ Partial Public Class BackupSetting
                 End If
             Catch ex As Exception
 
+            Finally
+                If rkeyBackup IsNot Nothing Then rkeyBackup.Close()
             End Try
 
         End If
@@ -513,7 +516,9 @@ Partial Public Class BackupSetting
             ProgressBar_NowBackup.Visible = True
             Label_NB_BackedUp.Visible = True
         End If
-        ReloadSataeTimer.Start()
+        If TabControl_Backup.SelectedPage Is Nothing OrElse TabControl_Backup.SelectedPage.Index = 0 Then
+            ReloadSataeTimer.Start()
+        End If
     End Sub
 
 
