@@ -137,7 +137,7 @@ Partial Public Class BackupSetting
     End Sub
 
     Private Sub ListBox_SelectDays_DoubleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListBox_SelectDays.DoubleClick
-        ListBox_SelectDays.SelectedItem.Checked = Not ListBox_SelectDays.SelectedItem.Checked
+        If ListBox_SelectDays.SelectedItem IsNot Nothing Then ListBox_SelectDays.SelectedItem.Checked = Not ListBox_SelectDays.SelectedItem.Checked
     End Sub
 
 
@@ -416,7 +416,8 @@ Partial Public Class BackupSetting
     Private Sub AccountInfoTimer_Tick(sender As System.Object, e As System.EventArgs) Handles AccountInfoTimer.Tick
 
         ' The timer is stopped while the server calls run, so ticks do not overlap. It is
-        ' restarted only when a call fails, which retries later. After a success it stays stopped.
+        ' restarted only when a call fails or there is no connection, which retries later. After a
+        ' success it stays stopped.
         AccountInfoTimer.Stop()
 
         If IsNothing(SAPI) Then
@@ -438,6 +439,8 @@ Partial Public Class BackupSetting
                 Else
                     AccountInfoTimer.Start()
                 End If
+            Else
+                AccountInfoTimer.Start()
             End If
 
         End If
@@ -552,7 +555,7 @@ Partial Public Class BackupSetting
         End Try
 
         Try
-            If ListView_Rules.Width > ListView_Rules.Columns(0).Width - ListView_Rules.Columns(2).Width - ListView_Rules.Columns(1).Width - ListView_Rules.Columns(4).Width - 10 Then
+            If ListView_Rules.Width > ListView_Rules.Columns(0).Width + ListView_Rules.Columns(2).Width + ListView_Rules.Columns(1).Width + ListView_Rules.Columns(4).Width + 10 Then
                 ListView_Rules.Columns(3).Width = ListView_Rules.Width - ListView_Rules.Columns(0).Width - ListView_Rules.Columns(2).Width - ListView_Rules.Columns(1).Width - ListView_Rules.Columns(4).Width - 10
             Else
                 Try
