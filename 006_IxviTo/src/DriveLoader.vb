@@ -14,6 +14,11 @@ Public Class DriveLoader
             PrevInstance = UBound(allProcs) > 0
         Catch ex As Exception
             Return False
+        Finally
+            thisProc.Dispose()
+            For Each p As Process In allProcs
+                p.Dispose()
+            Next
         End Try
     End Function
     Private Sub Loader_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -105,6 +110,7 @@ Public Class DriveLoader
                     If WizardForm.ShowDialog = Windows.Forms.DialogResult.OK Then
                         RunAP()
                     End If
+                    WizardForm.Dispose()
                 Else
                     RunAP()
                 End If
@@ -116,6 +122,7 @@ Public Class DriveLoader
                 If WizardForm.ShowDialog = Windows.Forms.DialogResult.OK Then
                     RunAP()
                 End If
+                WizardForm.Dispose()
             End If
 
 
