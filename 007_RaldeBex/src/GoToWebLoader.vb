@@ -40,7 +40,15 @@ Public Class GoToWebLoader
             PF = obsaZaDLL.PublicFunction.GetPF(200809170900)
             PF.NowWorkingAP_ForResx = RaldeBex.PublicModule.AP_Name
         Catch ex As Exception
+            If PF Is Nothing Then
+                Windows.Forms.MessageBox.Show(ex.Message)
+                Try
+                    Application.ExitThread()
+                Catch ex1 As Exception
 
+                End Try
+                Return
+            End If
         End Try
 
         Try
