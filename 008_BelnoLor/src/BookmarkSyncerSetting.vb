@@ -180,8 +180,7 @@ Public Class BookmarkSyncerSetting
     ''' </summary>
     Private m_o As Point
     ''' <summary>
-    ''' Uses the offset last recorded by a press on the title picture, because the form's own
-    ''' MouseDown records nothing.
+    ''' Uses the offset last recorded by a press on the form or the title picture.
     ''' </summary>
     Private Sub Form2_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseMove
         Try
@@ -194,6 +193,11 @@ Public Class BookmarkSyncerSetting
         End Try
     End Sub
     Private Sub Form2_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseDown
+        Try
+            Me.m_o.X = Me.Location.X - Control.MousePosition.X
+            Me.m_o.Y = Location.Y - Control.MousePosition.Y
+        Catch ex As Exception
+        End Try
     End Sub
     Private Sub PictureBox_Title_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureBox_Title.MouseMove
         Try
@@ -215,6 +219,10 @@ Public Class BookmarkSyncerSetting
 
     Private Sub _FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
         Try
+            If Not Me.ReloadSataeTimer Is Nothing Then
+                Me.ReloadSataeTimer.Stop()
+                Me.ReloadSataeTimer.Dispose()
+            End If
             Me.Dispose()
         Catch ex As Exception
         End Try
@@ -254,6 +262,8 @@ Public Class BookmarkSyncerSetting
             Else
                 AccountInfoTimer.Start()
             End If
+        Else
+            AccountInfoTimer.Start()
         End If
         Dim AccountFreeCapacity_MB As Long = -1
         Dim _MySyncFolderSize As Long = -1
