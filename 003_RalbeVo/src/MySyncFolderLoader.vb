@@ -44,11 +44,16 @@ Public Class MySyncFolderLoader
             PF = PublicFunction.GetPF(200809170900, False)
             PF.NowWorkingAP_ForResx = PublicModule.AP_Name
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
+            Try
+                Application.ExitThread()
+            Catch ex1 As Exception
 
+            End Try
+            Return
         End Try
         Try
-            ' A stored user ID without a password ends the launcher before any dialog. If PF is
-            ' Nothing, the exception is swallowed and loading continues.
+            ' A stored user ID without a password ends the launcher before any dialog.
             If PF.USERID_Is_Null = False And PF.userPassword_Is_Null = True Then
                 Try
                     Application.Exit()
@@ -72,7 +77,6 @@ Public Class MySyncFolderLoader
         End Try
 
         Try
-            ' If PF is Nothing here, the Catch below ends the application.
             If PF.CheckFunctionWizardHadRun(PublicModule.RegKey_Name, PublicModule.AP_Name, "") = True Then
                 SettingForm = New MySyncFolderSetting
                 SettingForm.PF = PF
@@ -130,6 +134,7 @@ Public Class MySyncFolderLoader
                 WizardForm = Nothing
             End If
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
             Try
                 Application.ExitThread()
             Catch ex1 As Exception

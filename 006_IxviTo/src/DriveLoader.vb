@@ -36,11 +36,15 @@ Public Class DriveLoader
             PF = obsaZaDLL.PublicFunction.GetPF(CStr(200809170900L), False)
             PF.NowWorkingAP_ForResx = AP_Name
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
+            Try
+                Application.ExitThread()
+            Catch ex1 As Exception
+            End Try
+            Exit Sub
         End Try
 
         Try
-            ' Or evaluates both sides; if GetPF failed, PF is Nothing and the exception is
-            ' swallowed here.
             If PF.USERID_Is_Null = True Or PF.userPassword_Is_Null = True Then
                 If System.IO.File.Exists(PF.WorkFolder + "ASUSWSSCBackup.exe") Then
                     Try
@@ -86,8 +90,8 @@ Public Class DriveLoader
                 Dim PCId As String = PF.GetPC_ID
 
                 ' A value tagged "Encrypt:" holds two layers; the outer one is keyed by this PC's
-                ' ID and must be removed first. A tag with nothing after the colon throws and ends
-                ' the thread below.
+                ' ID and must be removed first. A tag with nothing after the colon throws, and the
+                ' catch below shows why and ends the thread.
                 If UID.Split(CChar(":")).GetValue(0) = "Encrypt" Then
                     UID = C.StringDecrypt(C.StringDecrypt(UID.Split(CChar(":")).GetValue(1), PCId), "")
                 End If
@@ -127,6 +131,7 @@ Public Class DriveLoader
 
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
             Try
                 Application.ExitThread()
             Catch ex1 As Exception

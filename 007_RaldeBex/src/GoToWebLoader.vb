@@ -116,6 +116,7 @@ Public Class GoToWebLoader
                 End If
             End If
         Catch ex As Exception
+            Windows.Forms.MessageBox.Show(ex.Message)
             Try
                 Application.ExitThread()
             Catch ex1 As Exception

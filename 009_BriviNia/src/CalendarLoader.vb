@@ -46,7 +46,13 @@ Public Class CalendarLoader
             PF = PublicFunction.GetPF("200809170900", False)
             PF.NowWorkingAP_ForResx = AP_Name
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
+            Try
+                Application.ExitThread()
+            Catch ex2 As Exception
 
+            End Try
+            Exit Sub
         End Try
 
         Try
@@ -74,8 +80,6 @@ Public Class CalendarLoader
 
         End Try
 
-        ' If GetPF failed, PF is Nothing and this block throws; the Catch then ends the thread
-        ' without launching.
         Try
             If PF.CheckFunctionWizardHadRun(RegKey_Name, AP_Name, "") = True Then
                 Call RunAP()
@@ -89,6 +93,7 @@ Public Class CalendarLoader
                 End If
             End If
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
             Try
                 Application.ExitThread()
 
