@@ -114,6 +114,7 @@ Public Class GoToWebLoader
 
                     End Try
                 End If
+                WizardForm.Dispose()
             End If
         Catch ex As Exception
             Windows.Forms.MessageBox.Show(ex.Message)

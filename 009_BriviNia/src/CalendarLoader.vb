@@ -91,6 +91,7 @@ Public Class CalendarLoader
                 If Me.WizardForm.ShowDialog() = DialogResult.OK Then
                     Call RunAP()
                 End If
+                Me.WizardForm.Dispose()
             End If
         Catch ex As Exception
             MessageBox.Show(ex.Message)
