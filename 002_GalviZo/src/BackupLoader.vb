@@ -16,10 +16,14 @@ Public Class BackupLoader
     Private WizardForm As BackupWizard
 
     Public Function PrevInstance() As Boolean
+        Dim allProcs As Process() = {}
         Try
             ' GetProcessesByName includes this process, so an upper bound above 0 means at least
             ' one other copy is running.
-            If UBound(Process.GetProcessesByName(Process.GetCurrentProcess.ProcessName)) > 0 Then
+            Using thisProc As Process = Process.GetCurrentProcess
+                allProcs = Process.GetProcessesByName(thisProc.ProcessName)
+            End Using
+            If UBound(allProcs) > 0 Then
                 PrevInstance = True
             Else
                 PrevInstance = False
@@ -27,6 +31,10 @@ Public Class BackupLoader
         Catch ex As Exception
             ' If the process list can't be read, the launcher runs as if it were the only copy.
             PrevInstance = False
+        Finally
+            For Each p As Process In allProcs
+                p.Dispose()
+            Next
         End Try
     End Function
 

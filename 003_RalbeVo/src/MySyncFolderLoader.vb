@@ -11,13 +11,18 @@ Public Class MySyncFolderLoader
     Private WizardForm As MySyncFolderWizard
 
     Public Function PrevInstance() As Boolean
+        Dim allProcs As Diagnostics.Process() = {}
         Try
             Dim appCount As Integer
-            Dim C As String = Diagnostics.Process.GetCurrentProcess.ProcessName
+            Dim C As String
+            Using thisProc As Diagnostics.Process = Diagnostics.Process.GetCurrentProcess
+                C = thisProc.ProcessName
+            End Using
             ' UBound is the process count minus one, so a value above 0 means at least one other
             ' process with this name is running besides this one. For example, a lone instance
             ' gives an array of length 1, UBound 0 and False.
-            appCount = UBound(System.Diagnostics.Process.GetProcessesByName(C))
+            allProcs = System.Diagnostics.Process.GetProcessesByName(C)
+            appCount = UBound(allProcs)
             If appCount > 0 Then
                 Return True
             Else
@@ -27,6 +32,10 @@ Public Class MySyncFolderLoader
             ' If the process list cannot be read, this counts as no other instance and the
             ' launcher goes on.
             Return False
+        Finally
+            For Each p As Diagnostics.Process In allProcs
+                p.Dispose()
+            Next
         End Try
     End Function
 

@@ -12,16 +12,24 @@ Public Class GoToWebLoader
 
 
     Public Function PrevInstance() As Boolean
+        Dim allProcs As System.Diagnostics.Process() = {}
         Try
             ' UBound is the last index, so a value above 0 means at least two processes share this
             ' name, counting this one; for example, two running copies give UBound 1.
-            If UBound(System.Diagnostics.Process.GetProcessesByName(System.Diagnostics.Process.GetCurrentProcess.ProcessName)) > 0 Then
+            Using thisProc As System.Diagnostics.Process = System.Diagnostics.Process.GetCurrentProcess
+                allProcs = System.Diagnostics.Process.GetProcessesByName(thisProc.ProcessName)
+            End Using
+            If UBound(allProcs) > 0 Then
                 Return True
             Else
                 Return False
             End If
         Catch ex As Exception
             Return False
+        Finally
+            For Each p As System.Diagnostics.Process In allProcs
+                p.Dispose()
+            Next
         End Try
     End Function
 

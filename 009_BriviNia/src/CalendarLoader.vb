@@ -13,16 +13,24 @@ Public Class CalendarLoader
     ''' with the same name. If the lookup fails, it returns False and the launch goes on.
     ''' </summary>
     Function PrevInstance() As Boolean
+        Dim allProcs As Process() = {}
         Try
             ' Compare the number of procceses that match this code.
 
-            If UBound(Process.GetProcessesByName(Process.GetCurrentProcess.ProcessName)) > 0 Then
+            Using thisProc As Process = Process.GetCurrentProcess
+                allProcs = Process.GetProcessesByName(thisProc.ProcessName)
+            End Using
+            If UBound(allProcs) > 0 Then
                 PrevInstance = True
             Else
                 PrevInstance = False
             End If
         Catch ex As Exception
             PrevInstance = False
+        Finally
+            For Each p As Process In allProcs
+                p.Dispose()
+            Next
         End Try
     End Function
 
