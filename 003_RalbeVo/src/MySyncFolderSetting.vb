@@ -631,8 +631,8 @@ _Nextone:
 
 
     Private Sub AccountInfoTimer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AccountInfoTimer.Tick
-        ' The timer is stopped on entry, so a new tick only happens when a failed call restarts it
-        ' below.
+        ' The timer is stopped on entry, so a new tick only happens when a failed call or a missing
+        ' connection restarts it below.
         AccountInfoTimer.Stop()
         If SAPI Is Nothing Then SAPI = ServerAPI.GetServerAPI(PF, "")
         If SAPI.IsConnected = True Then
@@ -652,6 +652,8 @@ _Nextone:
                 AccountInfoTimer.Start()
 
             End If
+        Else
+            AccountInfoTimer.Start()
         End If
         Dim tFreeSpaceSize As Long = -1, tTotalUesSize As Long = -1
         If SAPI.IsConnected Then
