@@ -331,8 +331,10 @@ _Nextone:
 
 
         ' The timer was stopped by its tick handler, so restarting it here makes the state refresh
-        ' about once per second.
-        ReloadSataeTimer.Start()
+        ' about once per second while the status tab is selected.
+        If TabControl_MySyncFolder.SelectedPage Is Nothing OrElse TabControl_MySyncFolder.SelectedPage.Index = 0 Then
+            ReloadSataeTimer.Start()
+        End If
     End Sub
 
 
