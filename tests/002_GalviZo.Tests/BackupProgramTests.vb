@@ -385,6 +385,7 @@ Public Class BackupProgramTests
         RunBackup(
             Sub(f)
                 ShowTab(f, "TabPage_Schedule")
+                WindowDriver.Raise(daysBox(f), "OnDoubleClick", EventArgs.Empty)
                 shown.Add(state(f) & " " & CType(WindowDriver.Find(f, "RadioButton_ScheduleBackup"), RadioButton).Checked)
                 daysBox(f).Items(6).Checked = True
                 store(f)

@@ -113,9 +113,9 @@ Public Class BookmarkSyncerTests
     End Sub
 
     <Fact>
-    Public Sub TheWindowDragsByItsTitle()
+    Public Sub TheWindowDragsByItsTitleOrItsBackground()
         Dim moved As List(Of Point) = Nothing
         RunBookmarkSyncer(Sub(f) moved = DragByTitleAndBackground(f))
-        Assert.Equal(New Point(200, 160), moved(0))
+        Assert.Equal({New Point(200, 160), New Point(200, 160)}, moved)
     End Sub
 End Class

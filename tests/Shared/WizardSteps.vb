@@ -25,12 +25,13 @@ Public Module WizardSteps
     End Sub
 
     ''' <summary>
-    ''' Drags the wizard at (100, 100) by its title, then by its background, 100 to the right and 60
-    ''' down, closes it and returns where each drag left it.
+    ''' Drags the wizard at (100, 100) by its background, then by its title, 100 to the right and 60
+    ''' down, closes it and returns where each drag left it. The background goes first, so no
+    ''' offset that a press on the title recorded can serve it.
     ''' </summary>
     Public Function DragByTitleAndBackground(ByVal f As Form) As List(Of Point)
         DragByTitleAndBackground = New List(Of Point)
-        For Each grip As Control In {WindowDriver.Find(f, "PictureBox_Title"), f}
+        For Each grip As Control In {f, WindowDriver.Find(f, "PictureBox_Title")}
             f.Location = New Point(100, 100)
             Cursor.Position = New Point(150, 110)
             WindowDriver.Raise(grip, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 50, 10, 0))
