@@ -14,14 +14,14 @@ Public Class MySyncFolderLoader
         Dim allProcs As Diagnostics.Process() = {}
         Try
             Dim appCount As Integer
-            Dim C As String
+            Dim processName As String
             Using thisProc As Diagnostics.Process = Diagnostics.Process.GetCurrentProcess
-                C = thisProc.ProcessName
+                processName = thisProc.ProcessName
             End Using
             ' UBound is the process count minus one, so a value above 0 means at least one other
             ' process with this name is running besides this one. For example, a lone instance
             ' gives an array of length 1, UBound 0 and False.
-            allProcs = System.Diagnostics.Process.GetProcessesByName(C)
+            allProcs = System.Diagnostics.Process.GetProcessesByName(processName)
             appCount = UBound(allProcs)
             If appCount > 0 Then
                 Return True
@@ -115,13 +115,13 @@ Public Class MySyncFolderLoader
                             ' A user ID stored as "Encrypt:..." is decrypted twice, first with the
                             ' PC ID. If that fails, the encrypted text stays in the path.
                             If UserID_Temp.Split(":").GetValue(0) = "Encrypt" Then
-                                Dim CR1 As New CRijndael
+                                Dim cipher As New CRijndael
                                 Try
-                                    UserID_Temp = CR1.StringDecrypt(CR1.StringDecrypt(UserID_Temp.Split(":").GetValue(1), PF.GetPC_ID()), "")
+                                    UserID_Temp = cipher.StringDecrypt(cipher.StringDecrypt(UserID_Temp.Split(":").GetValue(1), PF.GetPC_ID()), "")
                                 Catch ex As Exception
 
                                 End Try
-                                CR1 = Nothing
+                                cipher = Nothing
                             End If
                             StrAPData = IO.Path.GetFullPath(PF.GetSystemDefaultDisk() & "BRIVERIA WebStorage\" & UserID_Temp & "\MySyncFolder\")
                             LaunchStringArg = StrAPData

@@ -84,7 +84,7 @@ Public Class DriveLoader
 
         Try
             If PF.CheckFunctionWizardHadRun(RegKey_Name, AP_Name, "") = True Then
-                Dim C As New obsaZaDLL.CRijndael
+                Dim cipher As New obsaZaDLL.CRijndael
                 Dim UID As String = PF.USERID
                 Dim PWD As String = PF.userPassword
                 Dim PCId As String = PF.GetPC_ID
@@ -93,11 +93,11 @@ Public Class DriveLoader
                 ' ID and must be removed first. A tag with nothing after the colon throws, and the
                 ' catch below shows why and ends the thread.
                 If UID.Split(CChar(":")).GetValue(0) = "Encrypt" Then
-                    UID = C.StringDecrypt(C.StringDecrypt(UID.Split(CChar(":")).GetValue(1), PCId), "")
+                    UID = cipher.StringDecrypt(cipher.StringDecrypt(UID.Split(CChar(":")).GetValue(1), PCId), "")
                 End If
 
                 If PWD.Split(CChar(":")).GetValue(0) = "Encrypt" Then
-                    PWD = C.StringDecrypt(C.StringDecrypt(PWD.Split(CChar(":")).GetValue(1), PCId), "")
+                    PWD = cipher.StringDecrypt(cipher.StringDecrypt(PWD.Split(CChar(":")).GetValue(1), PCId), "")
                 End If
 
                 ' An empty or "@@" user ID is treated as an automatic account and goes back
