@@ -243,13 +243,13 @@ Public Class MySyncFolderSetting
             ' Problem files are only examined once both the scan status and the event status are
             ' Complete. Otherwise the link keeps its current state.
             If PF.Sync_SyncScanStatus = PublicFunction.OnSyncScanStatus.ENUM_Sync_Statue.Complete And PF.Sync_SyncEventStatus = PublicFunction.OnSyncScanStatus.ENUM_Sync_Statue.Complete Then
-                Dim tOpenCurrentUserReg As Microsoft.Win32.RegistryKey = PF.OpenCurrentUserReg("SOFTWARE\OBSAZA\OmniStore\YoStore\" & PF.GetUID & "\ProblemFiles\Sync", False)
-                If tOpenCurrentUserReg IsNot Nothing Then
-                    If tOpenCurrentUserReg.ValueCount > 0 Then
+                Dim tProblemFilesKey As Microsoft.Win32.RegistryKey = PF.OpenCurrentUserReg("SOFTWARE\OBSAZA\OmniStore\YoStore\" & PF.GetUID & "\ProblemFiles\Sync", False)
+                If tProblemFilesKey IsNot Nothing Then
+                    If tProblemFilesKey.ValueCount > 0 Then
                         Dim tSysErrorRecord As Long = 0
                         Dim tNonSysErrorRecord As Long = 0
                         Try
-                            Dim tvs As String() = tOpenCurrentUserReg.GetValueNames
+                            Dim tvs As String() = tProblemFilesKey.GetValueNames
                             Dim tValue1 As String = ""
                             If tvs IsNot Nothing Then
                                 For Each tValue1 In tvs
@@ -259,13 +259,13 @@ Public Class MySyncFolderSetting
                                         Try
                                             ' Each value name is a file path. Its data is
                                             ' "text|code", and the code is the second field.
-                                            tErrorCode = CStr(tOpenCurrentUserReg.GetValue(tValue1)).Split("|").GetValue(1)
+                                            tErrorCode = CStr(tProblemFilesKey.GetValue(tValue1)).Split("|").GetValue(1)
                                             tErrorCode = tErrorCode.Trim
 
                                         Catch ex As Exception
 
                                         End Try
-                                        tLVi.Text = CStr(tOpenCurrentUserReg.GetValue(tValue1)).Split("|").GetValue(0)
+                                        tLVi.Text = CStr(tProblemFilesKey.GetValue(tValue1)).Split("|").GetValue(0)
                                         tLVi.SubItems.Add(PF.GetNameFromPath(tValue1))
                                         If PF.GetParentPathFromPath(tValue1) = "" Then tLVi.SubItems.Add(tValue1) Else tLVi.SubItems.Add(PF.GetParentPathFromPath(tValue1))
                                         ' Codes -20, -10 and 221 are counted as system errors. Any
@@ -292,18 +292,18 @@ _Nextone:
                         End Try
                         LinkLabel_ProblemFiles.Links.Clear()
                         Dim tLinkText As String = ""
-                        Dim tx As Integer = 0
+                        Dim tLinkStart As Integer = 0
                         If tSysErrorRecord > 0 Then
                             ' When any system error is present, the message reports the total
                             ' number of registry values, not just the system errors.
-                            tLinkText = PF.GetWording("File_log_general_sync", True).Replace("%value%", tOpenCurrentUserReg.ValueCount)
-                            tx = tLinkText.Length
+                            tLinkText = PF.GetWording("File_log_general_sync", True).Replace("%value%", tProblemFilesKey.ValueCount)
+                            tLinkStart = tLinkText.Length
                             tLinkText += PF.GetWording("Form_status_syncfinish_viewdetail", True)
                             LinkLabel_ProblemFiles.Text = tLinkText
                             ' Only the appended "view detail" wording is clickable. For example, a
                             ' 30-character message followed by 10 characters of detail gives a
                             ' link starting at 30 with length 10.
-                            LinkLabel_ProblemFiles.Links.Add(tx, tLinkText.Length - tx)
+                            LinkLabel_ProblemFiles.Links.Add(tLinkStart, tLinkText.Length - tLinkStart)
                             LinkLabel_ProblemFiles.Visible = True
                         ElseIf tNonSysErrorRecord > 0 Then
                             LinkLabel_ProblemFiles.Text = PF.GetWording("File_log_general_sync", True).Replace("%value%", tNonSysErrorRecord)
@@ -318,7 +318,7 @@ _Nextone:
                     Else
                         LinkLabel_ProblemFiles.Visible = False
                     End If
-                    tOpenCurrentUserReg.Close()
+                    tProblemFilesKey.Close()
                 Else
                     LinkLabel_ProblemFiles.Visible = False
                 End If
