@@ -151,10 +151,9 @@ Partial Public Class BackupSetting
 
     ''' <summary>
     ''' The timer is stopped before the refresh, and LoadTabState starts it again as its last step
-    ''' while the status tab is selected,
-    ''' so ticks come one second after each refresh ends. Application.DoEvents inside LoadTabState
-    ''' therefore cannot run a second tick refresh. If LoadTabState throws before its end, the timer
-    ''' stays stopped.
+    ''' while the status tab is selected, so ticks come one second after each refresh ends.
+    ''' Application.DoEvents inside LoadTabState therefore cannot run a second tick refresh. If
+    ''' LoadTabState throws before its end, the timer stays stopped.
     ''' </summary>
     Private Sub ReloadSataeTimer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ReloadSataeTimer.Tick
         ReloadSataeTimer.Stop()
