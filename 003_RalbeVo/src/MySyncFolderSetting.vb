@@ -151,7 +151,6 @@ Public Class MySyncFolderSetting
         End If
 
         Try
-            Dim tV As String = PF.GetWording("FilesAndSize", True)
             Dim tV2 As Long = 0
 
             Label_SyncNowFileName.Text = PF.GetNameFromPath(PF.MySyncFolderState_OnProcessingMySyncFolderFile)
