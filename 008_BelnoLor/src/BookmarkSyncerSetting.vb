@@ -193,11 +193,7 @@ Public Class BookmarkSyncerSetting
         End Try
     End Sub
     Private Sub Form2_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseDown
-        Try
-            Me.m_o.X = Me.Location.X - Control.MousePosition.X
-            Me.m_o.Y = Location.Y - Control.MousePosition.Y
-        Catch ex As Exception
-        End Try
+        PictureBox_Title_MouseDown(sender, e)
     End Sub
     Private Sub PictureBox_Title_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureBox_Title.MouseMove
         Try
