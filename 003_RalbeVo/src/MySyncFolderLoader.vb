@@ -14,14 +14,12 @@ Public Class MySyncFolderLoader
         Dim allProcs As Diagnostics.Process() = {}
         Try
             Dim appCount As Integer
-            Dim processName As String
             Using thisProc As Diagnostics.Process = Diagnostics.Process.GetCurrentProcess
-                processName = thisProc.ProcessName
+                allProcs = System.Diagnostics.Process.GetProcessesByName(thisProc.ProcessName)
             End Using
             ' UBound is the process count minus one, so a value above 0 means at least one other
             ' process with this name is running besides this one. For example, a lone instance
             ' gives an array of length 1, UBound 0 and False.
-            allProcs = System.Diagnostics.Process.GetProcessesByName(processName)
             appCount = UBound(allProcs)
             If appCount > 0 Then
                 Return True
