@@ -154,6 +154,27 @@ public partial class EngineTests
     }
 
     [Fact]
+    public void UploadsStoppedByTheDeletionOfTheirFilesLeaveTheServiceReachable()
+    {
+        Write(Path.Combine(RemoteSync, "keep.txt"), "not an empty folder, so no sample");
+        StartSyncing();
+        WaitUntil(() => File.Exists(Path.Combine(LocalSync, "keep.txt")) && SyncSetting("Stat", "LastSyncScanTime") != null);
+        // As many stopped uploads as the engine keeps connections to the service.
+        foreach (string name in new[] { "first.bin", "second.bin" })
+        {
+            string file = Path.Combine(LocalSync, name);
+            File.WriteAllBytes(Path.Combine(Data, name), new byte[16 * 1024 * 1024]);
+            File.Move(Path.Combine(Data, name), file);
+            WaitUntil(() => SyncSetting(@"File\OnProcessingMySyncFolderFile", "FilePath") == file
+                && (SyncSetting(@"File\OnProcessingMySyncFolderFile", "ProcessedSize") ?? "0").Trim('0') != "");
+            File.Delete(file);
+            WaitUntil(() => SyncSetting(@"File\OnProcessingMySyncFolderFile", "FilePath") == "");
+        }
+        Write(Path.Combine(LocalSync, "after.txt"), "still sent");
+        WaitUntil(() => Read(Path.Combine(RemoteSync, "after.txt")) == "still sent");
+    }
+
+    [Fact]
     public void WritesTheSyncStatusProblemFilesAndPlanRefusalsForThePrograms()
     {
         Write(Path.Combine(RemoteSync, "keep.txt"), "not an empty folder, so no sample");

@@ -835,11 +835,12 @@ namespace Obsaza.Utility
         {
 
             System.IO.FileStream fs = null;
+            System.Net.HttpWebRequest webrequest = null;
             DateTime before;
             try
             {
                 System.Uri target = new System.Uri(url);
-                System.Net.HttpWebRequest webrequest = (System.Net.HttpWebRequest)
+                webrequest = (System.Net.HttpWebRequest)
                 System.Net.WebRequest.Create(target);
 
                 #region LastActionInfo
@@ -1160,6 +1161,14 @@ namespace Obsaza.Utility
                 return "";
 
 
+            }
+            finally
+            {
+                // A body left unfinished keeps its connection to the service busy, and once every
+                // connection is busy no later request of the engine gets one. After a whole reply
+                // Abort does nothing.
+                if (webrequest != null)
+                    webrequest.Abort();
             }
         }
 

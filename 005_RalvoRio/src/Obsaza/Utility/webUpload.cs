@@ -700,11 +700,12 @@ namespace Obsaza.Utility {
         /// </summary>
         public string UploadBinaryFile(string uploadfile, string url, long offset, long fileSize) {
             FileStream fs = null;
+            HttpWebRequest httpRequest = null;
             DateTime t1;
             DateTime t2;
             try {
                 Uri httpUri = new Uri(url);
-                HttpWebRequest httpRequest = (HttpWebRequest)WebRequest.Create(httpUri);
+                httpRequest = (HttpWebRequest)WebRequest.Create(httpUri);
                 httpRequest.Headers.Add("Cookie", "Cookie=OMNISTORE_VER=1_0;a=" + lastActionCommand + ";t=" + lastActionTime.ToString() + ";d=" + lastActionDelta.ToString() + ";l=" + lastActionLength.ToString() + ";c=0;v=" + versionString + ";BRIVETIX_MANU=" + stringManufacturer + ";BRIVETIX_PROD=" + stringProductName + ";OS_VER=" + Convert.ToString(Environment.OSVersion.Version.Major) + " " + Convert.ToString(Environment.OSVersion.Version.Minor) + ";sid=" + sid);
 
                 httpRequest.Method = "POST";
@@ -946,6 +947,13 @@ namespace Obsaza.Utility {
                 // unchanged.
                 progressValue = 100;
                 return "";
+            } finally {
+                // A body left unfinished keeps its connection to the service busy, and once every
+                // connection is busy no later request of the engine gets one. After a whole reply
+                // Abort does nothing.
+                if (httpRequest != null) {
+                    httpRequest.Abort();
+                }
             }
         }
 
