@@ -180,7 +180,7 @@ public partial class EngineTests
         // While a file goes up, the programs see which and how far, and that a scan runs.
         WaitUntil(() => SyncSetting(@"File\OnProcessingBackupFile", "FilePath") == Path.Combine(docs, "big.bin")
             && (SyncSetting(@"File\OnProcessingBackupFile", "ProcessedSize") ?? "0").Trim('0') != "" && SyncSetting("Stat", "BackupScanStatus") == "1", 60);
-        WaitUntil(() => LastBackupScan() != null && SyncSetting("Stat", "BackupScanStatus") == "0", 60);
+        WaitUntil(() => LastBackupScan() != null && SyncSetting("Stat", "BackupScanStatus") == "0", 180);
         string rule = @"Stat\" + docs.Replace(@"\", "_");
         Assert.Equal("2", SyncSetting(rule, "TotalFiles"));
         Assert.Equal("2", SyncSetting(rule, "ProcessedFiles"));

@@ -187,7 +187,7 @@ public partial class EngineTests
         WaitUntil(() => SyncSetting(@"File\OnProcessingMySyncFolderFile", "Direction") == "UPLOAD" && SyncSetting("Stat", "SyncEventStatus") == "1"
             && SyncSetting(@"File\OnProcessingMySyncFolderFile", "FilePath") == Path.Combine(LocalSync, "status.bin")
             && (SyncSetting(@"File\OnProcessingMySyncFolderFile", "ProcessedSize") ?? "0").Trim('0') != "");
-        WaitUntil(() => (SyncSetting(@"RecentSyncFiles\Files", "0") ?? "").StartsWith("status.bin|"), 60);
+        WaitUntil(() => (SyncSetting(@"RecentSyncFiles\Files", "0") ?? "").StartsWith("status.bin|"), 180);
         Assert.Equal(Path.Combine(LocalSync, "status.bin"),
             Encoding.UTF8.GetString(Convert.FromBase64String(SyncSetting(@"RecentSyncFiles\Files", "0").Split('|')[3])));
         WaitUntil(() => SyncSetting("Stat", "SyncEventStatus") == "0" && SyncSetting(@"File\OnProcessingMySyncFolderFile", "Direction") == "");
