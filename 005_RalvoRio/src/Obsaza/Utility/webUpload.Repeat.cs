@@ -1129,6 +1129,8 @@ namespace Obsaza.Utility
                 }
 
                 System.Net.WebResponse response = webrequest.GetResponse();
+                // Its response ends the request; only a request left before it is aborted below.
+                webrequest = null;
                 System.IO.Stream s = response.GetResponseStream();
                 System.IO.StreamReader sr = new System.IO.StreamReader(s);
 
@@ -1165,8 +1167,7 @@ namespace Obsaza.Utility
             finally
             {
                 // A body left unfinished keeps its connection to the service busy, and once every
-                // connection is busy no later request of the engine gets one. After a whole reply
-                // Abort does nothing.
+                // connection is busy no later request of the engine gets one.
                 if (webrequest != null)
                     webrequest.Abort();
             }

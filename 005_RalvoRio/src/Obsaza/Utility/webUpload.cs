@@ -915,6 +915,8 @@ namespace Obsaza.Utility {
 
                 // The response is requested only after the entire body has been written.
                 var response = httpRequest.GetResponse();
+                // Its response ends the request; only a request left before it is aborted below.
+                httpRequest = null;
                 var sr = response.GetResponseStream();
                 var sr2 = new System.IO.StreamReader(sr);
 
@@ -949,8 +951,7 @@ namespace Obsaza.Utility {
                 return "";
             } finally {
                 // A body left unfinished keeps its connection to the service busy, and once every
-                // connection is busy no later request of the engine gets one. After a whole reply
-                // Abort does nothing.
+                // connection is busy no later request of the engine gets one.
                 if (httpRequest != null) {
                     httpRequest.Abort();
                 }
