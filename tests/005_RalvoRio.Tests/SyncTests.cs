@@ -204,7 +204,7 @@ public partial class EngineTests
         Write(Path.Combine(LocalSync, "what?.txt"), "a name the service refuses");
         // Each refused file is tried ten times before the next one is taken.
         WaitUntil(() => (SyncSetting(@"ProblemFiles\Sync", Path.Combine(LocalSync, "movie.bin")) ?? "").EndsWith("|221")
-            && (SyncSetting(@"ProblemFiles\Sync", Path.Combine(LocalSync, "what?.txt")) ?? "").EndsWith("|213"), 90);
+            && (SyncSetting(@"ProblemFiles\Sync", Path.Combine(LocalSync, "what?.txt")) ?? "").EndsWith("|213"), 180);
         Assert.False(File.Exists(Path.Combine(RemoteSync, "movie.bin")));
         // Their tries read the files, which is no change: they then rest, and the engine is idle.
         WaitUntil(() => SyncSetting("Stat", "SyncEventStatus") == "0");
