@@ -158,7 +158,7 @@ namespace RalvoRio.Yostore
                                 break;
                         }
 
-                        if (isfound == false && isidfound == true)
+                        if (isfound == false && isidfound == true && !ifContainInvalidChar(newNamdForLocalfile))
                         {
                             //將目前已經使用的名稱做改名，以便有空間可以下載server端已經刪除的檔案
                             try
@@ -276,7 +276,7 @@ namespace RalvoRio.Yostore
                                 break;
                         }
 
-                        if (isfound == false && isidfound == true)
+                        if (isfound == false && isidfound == true && !ifContainInvalidChar(newNamdForLocalfile))
                         {
                             //將目前已經使用的名稱做改名，以便有空間可以下載server端已經刪除的檔案
                             try
@@ -361,6 +361,12 @@ namespace RalvoRio.Yostore
 
                             String dpath2 = downloadPath + "\\" +
                                 SimpleBase64.Decode(folderNodes.Item(j1).SelectNodes("display").Item(0).InnerText);
+
+                            if (ifContainInvalidChar(SimpleBase64.Decode(folderNodes.Item(j1).SelectNodes("display").Item(0).InnerText)))
+                            {
+                                debugLog("INFO", "Contain invalid char, skip this download:" + SimpleBase64.Decode(folderNodes.Item(j1).SelectNodes("display").Item(0).InnerText));
+                                continue;
+                            }
 
                             if (dpath2.Length > 247)
                                 dpath2 = dpath2.Substring(0, 247);
@@ -778,6 +784,9 @@ namespace RalvoRio.Yostore
 
         private bool ifContainInvalidChar(String path)
         {
+            if (path == "..")
+                return true;
+
             if (path.Contains("\\"))
                 return true;
 

@@ -164,7 +164,7 @@ namespace RalvoRio.Yostore
                         // 1. 本機的檔名不存在於伺服器，但 fileID 存在，則根據伺服器檔名更新本機檔名
                         if ((foundDisplayName == false))
                         {
-                            if (foundFileID == true)
+                            if ((foundFileID == true) && (ifContainInvalidChar(fileRenameTo) == false))
                             {
                                 try
                                 {
@@ -295,7 +295,7 @@ namespace RalvoRio.Yostore
                         // 1. 本機的資料夾名稱不存在於伺服器，但 folderID 存在，則根據伺服器名稱更新本機資料夾名稱
                         if ((foundDisplayName == false))
                         {
-                            if (foundFolderID == true)
+                            if ((foundFolderID == true) && (ifContainInvalidChar(folderRenameTo) == false))
                             {
                                 try
                                 {
@@ -387,6 +387,11 @@ namespace RalvoRio.Yostore
                             if ((getBackupEnable() == "0") || (getDisableSync() == "1"))
                             {
                                 return "";
+                            }
+                            if (ifContainInvalidChar(Obsaza.Utility.SimpleBase64.Decode(folderInfo.Item(foldersIdx).SelectNodes("display").Item(0).InnerText)) == true)
+                            {
+                                debugLog("INFO", "Contain invalid char, skip this download:" + Obsaza.Utility.SimpleBase64.Decode(folderInfo.Item(foldersIdx).SelectNodes("display").Item(0).InnerText));
+                                continue;
                             }
                             string downloadFolderName = downloadPath + "\\" + Obsaza.Utility.SimpleBase64.Decode(folderInfo.Item(foldersIdx).SelectNodes("display").Item(0).InnerText);
                             if (downloadFolderName.Length > 247)
@@ -797,6 +802,7 @@ namespace RalvoRio.Yostore
 
         private bool ifContainInvalidChar(string path)
         {
+            if (path == "..") return true;
             if (path.Contains("\\") == true) return true;
             if (path.Contains("/") == true) return true;
             if (path.Contains(":") == true) return true;
