@@ -475,6 +475,9 @@ namespace RalvoRio.Yostore
 
                     retVal2 = this.downloadFileFromWeb(this.webRelayURL + "/webrelay/directdownload/" + this.tokenString + "/" + "?fi=" + stringID + offset, downloadTempPath + "\\" + transactionID, downloadPath, current_file_offset);
 
+                    if (retVal2 == -888)
+                        break;
+
                     if (retVal2 != -999)
                     {
                         bContinue = true;
@@ -482,6 +485,11 @@ namespace RalvoRio.Yostore
                     else
                     {
                         retry_count++;
+                        if (current_file_offset > 0)
+                        {
+                            current_file_offset = new FileInfo(downloadTempPath + "\\" + transactionID).Length;
+                            offset = "&of=" + Convert.ToString(current_file_offset);
+                        }
                         if (this.getBackupEnable() == "0" || this.getDisableSync() == "1")
                         {
                             return "";

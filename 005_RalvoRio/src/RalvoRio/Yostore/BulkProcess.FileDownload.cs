@@ -375,6 +375,10 @@ namespace RalvoRio.Yostore
                 {
                     long result = 0L;
                     result = this.downloadFileFromWeb(this.webRelayURL + "/webrelay/directdownload/" + this.tokenString + "/?fi=" + stringID + offsetParameter, this.downloadTempPath + @"\" + transID, downloadPath, offset);
+                    if (result == -888L)
+                    {
+                        break;
+                    }
                     if (result != -999L)
                     {
                         downloaded = true;
@@ -382,6 +386,11 @@ namespace RalvoRio.Yostore
                     else
                     {
                         failures++;
+                        if (offset > 0L)
+                        {
+                            offset = new FileInfo(this.downloadTempPath + @"\" + transID).Length;
+                            offsetParameter = "&of=" + Convert.ToString(offset);
+                        }
                         if ((this.getBackupEnable() == "0") || (this.getDisableSync() == "1"))
                         {
                             return "";
