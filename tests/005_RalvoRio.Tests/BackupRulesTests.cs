@@ -18,6 +18,7 @@ public partial class EngineTests
     public void OnlyScheduledBackupStopsAtItsStopTimeAndAWindowPastMidnightBelongsToItsFirstDay()
     {
         object process = BackupProcess();
+        object upload = New("Obsaza.Utility.webUpload", new Dictionary<string, object> { { "userID", User } });
         string yesterday = DayNumber(DateTime.Now.AddDays(-1));
         Func<string, string, string, string, bool> drops = (scheduled, days, start, stop) =>
         {
@@ -25,7 +26,10 @@ public partial class EngineTests
             SetBackupSetting("BackupDay", days);
             SetBackupSetting("BackupStartTime", start);
             SetBackupSetting("BackupStopTime", stop);
-            return (bool)Call(process, "checkIfNeedDropBackupBecauseofScheduleStopTime");
+            bool dropped = (bool)Call(process, "checkIfNeedDropBackupBecauseofScheduleStopTime");
+            // The check that ends an upload already under way answers the same.
+            Assert.Equal(dropped, (bool)Call(upload, "checkIfNeedDropBackupBecauseofScheduleStopTime"));
+            return dropped;
         };
         Assert.False(drops("0", "1,2,3,4,5,6,7", "00:00", "00:01"));
         Assert.True(drops("1", "1,2,3,4,5,6,7", "00:00", "00:01"));

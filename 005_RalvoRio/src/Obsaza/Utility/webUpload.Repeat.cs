@@ -121,7 +121,7 @@ namespace Obsaza.Utility
                 // The whole file is hashed before any request. The digest is sent as sg and is
                 // part of the key for resumable transactions.
                 System.Security.Cryptography.SHA512Managed SHA512C = new System.Security.Cryptography.SHA512Managed();
-                System.IO.FileStream fs = new System.IO.FileStream(filePath, System.IO.FileMode.Open);
+                System.IO.FileStream fs = new System.IO.FileStream(filePath, System.IO.FileMode.Open, System.IO.FileAccess.Read);
                 byte[] Result = null;
                 Result = SHA512C.ComputeHash(fs);
                 updateIndexingStatus("0");
@@ -1296,8 +1296,8 @@ namespace Obsaza.Utility
                 string currentTime = String.Format("{0:00}", DateTime.Now.Hour) + ":" + String.Format("{0:00}", DateTime.Now.Minute);
 
                 // Covers a window whose stop is not after its start, such as 22:00 to 06:00. A
-                // time strictly between stop and start, such as 12:00, returns false when
-                // backupDay contains DayOfWeek minus 1 (Sunday mapped to 6).
+                // time strictly between stop and start, such as 12:00, returns true when
+                // backupDay contains yesterday (1 to 7), whose window has ended.
                 if (String.Compare(backupStopTime, backupStartTime) <= 0)
                 {
                     if ( (String.Compare(currentTime, backupStopTime) > 0 && String.Compare(currentTime, backupStartTime) < 0) )
@@ -1305,16 +1305,23 @@ namespace Obsaza.Utility
                         int dayToInt = (int)DateTime.Now.DayOfWeek - 1;
                         if (dayToInt == -1)
                             dayToInt = 6;
+                        if (dayToInt == 0)
+                            dayToInt = 7;
                         if (backupDay.Contains(Convert.ToString(dayToInt)))
                         {
-                            return false;
+                            return true;
                         }
                     }
                 }
 
-                // Otherwise the time of day plays no part: the result is true only when today's
-                // number is absent from backupDay. Contains is a substring test, which works
-                // because day numbers are single digits.
+                // A window within one day has ended once the current time is past its stop time.
+                if (String.Compare(backupStopTime, backupStartTime) > 0 && String.Compare(currentTime, backupStopTime) > 0)
+                {
+                    retVal = true;
+                }
+
+                // The result is also true when today's number is absent from backupDay. Contains
+                // is a substring test, which works because day numbers are single digits.
                 if (!backupDay.Contains(currentDay))
                 {
                     retVal = true;

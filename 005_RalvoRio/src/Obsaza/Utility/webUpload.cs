@@ -98,7 +98,7 @@ namespace Obsaza.Utility {
 
                 updateIndexingStatus("1");
                 SHA512 sha = new SHA512Managed();
-                FileStream hashStream = new FileStream(filePath, FileMode.Open);
+                FileStream hashStream = new FileStream(filePath, FileMode.Open, FileAccess.Read);
                 byte[] hashBytes = sha.ComputeHash(hashStream);
                 updateIndexingStatus("0");
                 // 64 SHA-512 bytes become 128 lowercase hex characters. This value is sent as sg
@@ -1046,18 +1046,25 @@ namespace Obsaza.Utility {
                 // Zero-padded "HH:mm", so ordinal string comparison orders times correctly.
                 currentTime = string.Format("{0:00}", DateTime.Now.Hour) + ":" + string.Format("{0:00}", DateTime.Now.Minute);
                 // Handles a window whose stop time is not after its start time, when the current
-                // time falls in the gap between them. In that case currentDOW (Monday 0 … Sunday
-                // 6) is checked against the day list.
+                // time falls in the gap between them. In that case yesterday (1 to 7) is checked
+                // against the day list: yesterday's window has ended, so the backup is dropped.
                 if (String.Compare(backupStopTime, backupStartTime) <= 0 && (String.Compare(currentTime, backupStopTime) > 0 && String.Compare(currentTime, backupStartTime) < 0)) {
                     int currentDOW = (int)DateTime.Now.DayOfWeek - 1;
                     if (currentDOW == -1) {
                         currentDOW = 6;
                     }
+                    if (currentDOW == 0) {
+                        currentDOW = 7;
+                    }
                     // Contains is a substring test on the comma-separated list, not a parsed set
                     // of numbers.
                     if (backupDay.Contains(Convert.ToString(currentDOW))) {
-                        return false;
+                        return true;
                     }
+                }
+                // A window within one day has ended once the current time is past its stop time.
+                if (String.Compare(backupStopTime, backupStartTime) > 0 && String.Compare(currentTime, backupStopTime) > 0) {
+                    retVal = true;
                 }
                 if (!backupDay.Contains(currentDayOfWeek)) {
                     retVal = true;
