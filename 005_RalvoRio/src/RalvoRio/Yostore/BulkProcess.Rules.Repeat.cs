@@ -358,6 +358,7 @@ namespace RalvoRio.Yostore
                                     // reported before leaving.
                                     if (lasterror == "218")//218-檔案已經存在的While無窮迴圈問題
                                     {
+                                        this.lasterror = "";
                                         exactlyi = 9;
                                         if (isBackup)
                                         {
@@ -486,6 +487,7 @@ namespace RalvoRio.Yostore
 
                                 if (lasterror == "218")//218-檔案已經存在的While無窮迴圈問題
                                 {
+                                    this.lasterror = "";
                                     exactlyi = 9;
                                     if (isBackup)
                                     {
@@ -631,10 +633,10 @@ namespace RalvoRio.Yostore
             try
             {
                 // The newest path is written as value "0", and older values move up one slot in
-                // GetValueNames order, keeping at most four of them. A missing NumberOfFiles
+                // GetValueNames order, keeping at most maximun - 1 of them. A missing NumberOfFiles
                 // converts to 0 and falls back to 5; a non-numeric one throws, and the whole
                 // update is skipped.
-                int maximun = 5; //At least save 5 file paths
+                int maximun = 5; //Save 5 file paths unless NumberOfFiles gives another count
                 string[] files = new string[maximun];
                 files[0] = input;
 
@@ -642,6 +644,7 @@ namespace RalvoRio.Yostore
                 maximun = Convert.ToInt32((string)setting.GetValue("NumberOfFiles"));
                 if (maximun <= 0)
                     maximun = 5; //Use default value 5 while read zero or negtive value from registry
+                Array.Resize(ref files, maximun);
                 setting = Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\RecentSyncFiles\\Files");
                 string[] filepath = setting.GetValueNames();
                 for (int i = 0; i < filepath.Length; i++)
@@ -690,7 +693,7 @@ namespace RalvoRio.Yostore
             try
             {
                 // Same rotation as updateRecentSyncFileList, applied to the bookmark keys.
-                int maximun = 5; //At least save 5 file paths
+                int maximun = 5; //Save 5 file paths unless NumberOfFiles gives another count
                 string[] files = new string[maximun];
                 files[0] = input;
 
@@ -698,6 +701,7 @@ namespace RalvoRio.Yostore
                 maximun = Convert.ToInt32((string)setting.GetValue("NumberOfFiles"));
                 if (maximun <= 0)
                     maximun = 5; //Use default value 5 while read zero or negtive value from registry
+                Array.Resize(ref files, maximun);
                 setting = Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\RecentSyncBookmark\\Files");
                 string[] filepath = setting.GetValueNames();
                 for (int i = 0; i < filepath.Length; i++)
@@ -934,6 +938,14 @@ namespace RalvoRio.Yostore
             }
             else
             {
+                try
+                {
+                    xmlDoc.LoadXml(str);
+                    etagString = xmlDoc.SelectNodes("setchangeseq").Item(0).SelectNodes("scrip").Item(0).InnerText;
+                }
+                catch
+                {
+                }
                 return "";
             }
         }

@@ -328,9 +328,9 @@ namespace RalvoRio.Yostore
 								for (keepSelectActiveOn = 0; keepSelectActiveOn < 10 && multi_retry == true; keepSelectActiveOn++)
 								{
 									// lasterror is shared state set outside this loop. "224" and
-									// "NOT_EXIST" end the retries, and only "224" is cleared, so
+									// "NOT_EXIST" end the retries, and "224" is cleared, so
 									// "NOT_EXIST" also stops every later file and subfolder at
-									// once. "218" ends the loop too, after calling
+									// once. "218" ends the loop too and is cleared, after calling
 									// PCFolderNotExist for a backup whose PC folder check fails.
 									// If any of these hits on the first pass, the file counts as a
 									// success because miniFileSuccess is still true.
@@ -347,6 +347,7 @@ namespace RalvoRio.Yostore
 									}
 									if (lasterror == "218")
 									{
+										lasterror = "";
 										keepSelectActiveOn = 9;
 										if (isBackup == false || CheckPCFolder() == true)
 										{
@@ -465,6 +466,7 @@ namespace RalvoRio.Yostore
 								}
 								if (lasterror == "218")
 								{
+									lasterror = "";
 									ii = 9;
 									if (isBackup == false)
 									{
@@ -616,6 +618,7 @@ namespace RalvoRio.Yostore
 				{
 					SIZE = 5;
 				}
+				Array.Resize(ref recentArray, SIZE);
 				regCU = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\RecentSyncFiles\\Files");
 				string[] valueNameList = regCU.GetValueNames();
 				for (int i = 0; i < valueNameList.Length; i++)
@@ -694,6 +697,7 @@ namespace RalvoRio.Yostore
 				{
 					SIZE = 5;
 				}
+				Array.Resize(ref recentArray, SIZE);
 				regCU = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\\OBSAZA\\OmniStore\\YoStore\\" + userID + "\\RecentSyncBookmark\\Files");
 				string[] valueNameList = regCU.GetValueNames();
 				for (int i = 0; i < valueNameList.Length; i++)
@@ -887,7 +891,7 @@ namespace RalvoRio.Yostore
 
 		/// <summary>
 		/// Sends setchangeseq only when nothing is stored under currentFolderName. It returns "" in
-		/// every case, and the reply matters only for status 2, which clears the token.
+		/// every case; status 2 clears the token, and status 0 keeps the reply's scrip.
 		/// </summary>
 		public string setChangeSeq(string currentFolderID, string currentFolderName) {
 			RegistryKey regCU;
@@ -932,6 +936,14 @@ namespace RalvoRio.Yostore
 			{
 				return "";
 			}
+			try
+			{
+				XmlDocument doc = new XmlDocument();
+				doc.LoadXml(messageReceived);
+				etagString = doc.SelectNodes("setchangeseq").Item(0).SelectNodes("scrip").Item(0).InnerText;
+			}
+			catch
+			{}
 			
 			return "";
 		}

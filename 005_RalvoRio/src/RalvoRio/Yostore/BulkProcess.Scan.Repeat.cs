@@ -185,7 +185,7 @@ namespace RalvoRio.Yostore
                                 // read before each attempt, so a value left by an earlier upload
                                 // can end the loop before this file is tried. "224" is cleared on
                                 // the way out, "NOT_EXIST" is left set, and "218" also ends the
-                                // loop, with a PC folder check for backups.
+                                // loop and is cleared, with a PC folder check for backups.
                                 for (int i = 0; i < 10 && multi_retry; i++)
                                 {
                                     if (lasterror == "224")
@@ -201,6 +201,7 @@ namespace RalvoRio.Yostore
                                     }
                                     if (lasterror == "218")
                                     {
+                                        lasterror = "";
                                         i = 9;
                                         if (triggerBackupStatus)
                                         {
@@ -384,10 +385,10 @@ namespace RalvoRio.Yostore
 
                 debugLog("INFO", "trunk count:" + Convert.ToString(trunk_count));
 
-                // File.Open with only a mode asks for read/write access and no sharing, so it
-                // throws while another process has the file open. An exception at any point is
-                // logged, and the entries found before it are returned.
-                fs = System.IO.File.Open(filePath, FileMode.Open);
+                // File.Open asks for read access and lets others read, so it throws while another
+                // process writes the file. An exception at any point is logged, and the entries
+                // found before it are returned.
+                fs = System.IO.File.Open(filePath, FileMode.Open, FileAccess.Read, FileShare.Read);
                 br = new BinaryReader(fs);
 
                 for (int i = 1; i <= trunk_count; i++)
@@ -463,7 +464,7 @@ namespace RalvoRio.Yostore
 
                 debugLog("INFO", "trunk count:" + Convert.ToString(trunk_count));
 
-                fs = System.IO.File.Open(filePath, FileMode.Open);
+                fs = System.IO.File.Open(filePath, FileMode.Open, FileAccess.Read, FileShare.Read);
                 br = new BinaryReader(fs);
 
                 string temp_file_path = this.trunkFolderPath + @"\" + fileID + ".unique";
@@ -574,6 +575,7 @@ namespace RalvoRio.Yostore
                                     }
                                     if (lasterror == "218")
                                     {
+                                        lasterror = "";
                                         i = 9;
                                         if (isBackup)
                                         {
@@ -735,6 +737,7 @@ namespace RalvoRio.Yostore
                                         }
                                         if (lasterror == "218")
                                         {
+                                            lasterror = "";
                                             j = 9;
                                             if (isBackup)
                                             {

@@ -249,10 +249,10 @@ namespace RalvoRio.Yostore
 
                                 // The checks at the top of each pass react to the error the
                                 // previous uploadFile left in lasterror. "224" is cleared and ends
-                                // the retries; "NOT_EXIST" ends them but stays set. For a sync
-                                // trigger, "218" ends them at once. For a backup it ends them
-                                // after checking the PC folder, and PCFolderNotExist is called if
-                                // that folder is gone.
+                                // the retries; "NOT_EXIST" ends them but stays set. "218" is
+                                // cleared too; for a sync trigger it ends them at once, for a
+                                // backup it ends them after checking the PC folder, and
+                                // PCFolderNotExist is called if that folder is gone.
                                 for (int i = 0; i < 10 && multi_retry; i++)
                                 {
                                     if (lasterror == "224")
@@ -268,6 +268,7 @@ namespace RalvoRio.Yostore
                                     }
                                     if (lasterror == "218")
                                     {
+                                        lasterror = "";
                                         i = 9;
                                         if (triggerBackupStatus)
                                         {
@@ -442,7 +443,7 @@ namespace RalvoRio.Yostore
                 if (fileLen == 0) { count = 1; }
                 debugLog("INFO", "trunk count:" + Convert.ToString(count));
 
-                fileStream = System.IO.File.Open(filePath, System.IO.FileMode.Open);
+                fileStream = System.IO.File.Open(filePath, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read);
                 reader = new BinaryReader(fileStream);
 
                 // Each changed chunk is returned as "index|crc". Unlike generateBackupCRC32Value,
@@ -510,7 +511,7 @@ namespace RalvoRio.Yostore
                 if (fileLen % 16384 != 0) { count = count + 1; }
                 if (fileLen == 0) { count = 1; }
                 debugLog("INFO", "trunk count:" + Convert.ToString(count));
-                fileStream = System.IO.File.Open(filePath, System.IO.FileMode.Open);
+                fileStream = System.IO.File.Open(filePath, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read);
                 reader = new BinaryReader(fileStream);
                 // Chunk checksums go in an INI file named after the file ID, in section
                 // TRUNKVALUE, with keys "1" to the chunk count.
@@ -604,6 +605,7 @@ namespace RalvoRio.Yostore
                                 }
                                 if (lasterror == "218")
                                 {
+                                    lasterror = "";
                                     i = 9;
                                     if (isBackup)
                                     {
@@ -746,6 +748,7 @@ namespace RalvoRio.Yostore
                                         }
                                         if (lasterror == "218")
                                         {
+                                            lasterror = "";
                                             j = 9;
                                             if (isBackup)
                                             {
