@@ -307,6 +307,8 @@ Partial Public Class BackupSetting
 
             For Each itemlist In ListView_Rules.Items
                 CurItem_Path = CType(itemlist.SubItems.Item(1), LidorSystems.IntegralUI.Lists.ListViewSubItem).Text.Trim
+                ' A loaded row keeps its stored path in the tooltip; a missing path's text has a notice before it.
+                If itemlist.ToolTip <> "" Then CurItem_Path = itemlist.ToolTip.Trim
                 Try
                     PF.Backup_AddRule(CurItem_Path)
                 Catch ex As Exception

@@ -257,10 +257,11 @@ Public Class BackupProgramTests
         Installed()
         WindowDriver.LinkExplorer()
         Dim data As String = Folder("data"), docs As String = Folder("data/docs"), synced As String = Folder("synced")
-        Dim notes As String = IO.Path.Combine(Folder("other"), "notes.txt"), missing As String = IO.Path.Combine(Items, "missing")
+        Dim notes As String = IO.Path.Combine(Folder("other"), "notes.txt"), missing As String = IO.Path.Combine(Items, "missing"), lost As String = IO.Path.Combine(Items, "lost")
         IO.File.WriteAllText(notes, "notes")
         PF.Backup_AddRule(docs)
         PF.Backup_AddRule(missing)
+        PF.Backup_AddRule(lost)
         WriteUser("Stat\" & docs, "ProcessedSize", "2048")
         WriteUser("Stat\" & docs, "TotalSize", "2048")
         PF.MySyncFolderState_MySyncFolderPath = synced
@@ -311,16 +312,18 @@ Public Class BackupProgramTests
             End Sub)
         Dim row As Func(Of String, String) = Function(path) path & "|" & PF.SizeStrFromLength(PF.BackupState_RuleProcessedSize(path)) & "|" & PF.SizeStrFromLength(PF.BackupState_RuleTotalSize(path))
         Dim gone As String = "( " & PF.GetWording("Msg_Path_does_not_exist", True) & " ) " & missing
-        Assert.Equal({gone & "|0 KB|0 KB", row(docs)}, listed(0))
+        ' A missing path that stays in the list is stored again by its path, without the notice.
+        Dim kept As String = "( " & PF.GetWording("Msg_Path_does_not_exist", True) & " ) " & lost & "|0 KB|0 KB"
+        Assert.Equal({kept, gone & "|0 KB|0 KB", row(docs)}, listed(0))
         Assert.Equal(Color.Green, backedUpColor)
-        Assert.Equal({gone & "|0 KB|0 KB", row(data)}, listed(1))
+        Assert.Equal({kept, gone & "|0 KB|0 KB", row(data)}, listed(1))
         Assert.Equal(listed(1), listed(2))
         Assert.Equal(listed(1), listed(3))
-        Assert.Equal({gone & "|0 KB|0 KB", row(data), row(notes)}, listed(4))
-        Assert.Equal({row(data), row(notes)}, listed(5))
+        Assert.Equal({kept, gone & "|0 KB|0 KB", row(data), row(notes)}, listed(4))
+        Assert.Equal({kept, row(data), row(notes)}, listed(5))
         Assert.Equal({PF.GetWording("Msg_SyncItemCanNotBackup", True), PF.GetWording("Msg_DeleteItem", True).Replace("%value%", gone)}, seen)
         Assert.Contains("explorer " & data, IO.File.ReadAllText(StartedLog))
-        Assert.Equal({data, notes}, StoredRules())
+        Assert.Equal({data, notes, lost}.OrderBy(Function(r) r), StoredRules())
         Assert.False(applyAfter)
         Assert.True(Within(10, Function() Engines().Count > 0 AndAlso Not Engines().Intersect(engine).Any()))
     End Sub
