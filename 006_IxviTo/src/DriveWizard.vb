@@ -637,9 +637,12 @@ Public Class DriveWizard
             Me.Label_EmailConfirm.ForeColor = Color.Black
             Me.TextBox_Username.ForeColor = Color.Black
             Me.TextBox_Password.ForeColor = Color.Black
-            Me.Label_OTP.Visible = False
-            Me.TextBox_OTP.Visible = False
-            Call ChangeLoginView()
+            ' While the code box is asked for, it keeps its place and the code typed in it.
+            If LoginFailState <> "504" Then
+                Me.Label_OTP.Visible = False
+                Me.TextBox_OTP.Visible = False
+                Call ChangeLoginView()
+            End If
         Else
             If TextBox_Username.Text.Length < 3 Then
                 Me.Label_Username.ForeColor = Color.Red
@@ -1155,5 +1158,16 @@ Public Class DriveWizard
 
     Private Sub TextBox_OTP_TextChanged(sender As System.Object, e As System.EventArgs) Handles TextBox_OTP.TextChanged
         CheckLoginForm()
+    End Sub
+
+    ''' <summary>
+    ''' The login poll ends with the wizard, so no later tick can leave a closed wizard.
+    ''' </summary>
+    Private Sub GalviZoWizard_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        If LoginCheckTimer IsNot Nothing Then
+            LoginCheckTimer.Stop()
+            LoginCheckTimer.Dispose()
+            LoginCheckTimer = Nothing
+        End If
     End Sub
 End Class

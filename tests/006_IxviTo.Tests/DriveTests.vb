@@ -42,6 +42,19 @@ Public Class DriveTests
     End Sub
 
     <Fact>
+    Public Sub SignInTakesTheLoginCodeTypedInItsBox()
+        Dim seen As New List(Of String), codeAsked As New List(Of Boolean)
+        Try
+            Assert.True(RunDrive(New Action(Of Form)() {Sub(f) WindowDriver.Click(f, "PictureBox_Next")}.Concat(NoServiceThenCodeSteps(Service, seen, codeAsked)).ToArray()))
+        Finally
+            Service.SetCode("")
+        End Try
+        Assert.Equal({True}, codeAsked)
+        Assert.Equal({PF.GetWording("Msg_NotConnection", True), PF.GetWording("otp.authfail", True)}, seen)
+        Assert.Equal(Seeded, PF.GetUID)
+    End Sub
+
+    <Fact>
     Public Sub RegisteringChecksTheFieldsThenTheVerificationMail()
         Dim id As String = "new." & Guid.NewGuid().ToString("N").Substring(0, 8) & "@example.com"
         Dim seen As New List(Of String)
