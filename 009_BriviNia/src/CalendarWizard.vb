@@ -928,4 +928,15 @@ Public Class CalendarWizard
 
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The login poll ends with the wizard, so no later tick can leave a closed wizard.
+    ''' </summary>
+    Private Sub CalendarWizard_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        If LoginCheckTimer IsNot Nothing Then
+            LoginCheckTimer.Stop()
+            LoginCheckTimer.Dispose()
+            LoginCheckTimer = Nothing
+        End If
+    End Sub
 End Class
