@@ -26,7 +26,7 @@ Public Class GaldaNia
     Private iLanguageSetForServer As String = ""
 
     Public Declare Function GetSystemDefaultLangID Lib "kernel32" () As Short
-    Public Declare Function IsWow64Process Lib "kernel32.dll" (ByVal hProcess As Long, ByRef Wow64Process As Boolean) As Long
+    Public Declare Function IsWow64Process Lib "kernel32.dll" (ByVal hProcess As IntPtr, ByRef Wow64Process As Boolean) As Integer
     Friend Shared HadGetOP6432 As Boolean = False
     Friend Shared OPIs64 As Boolean = False
 

@@ -31,8 +31,8 @@ Public Class UpdateClass
     Public Shared Function GetSystemDefaultLangID() As Int16
     End Function
 
-    <DllImport("kernel32.dll", SetLastError:=True, CallingConvention:=CallingConvention.ThisCall)> _
-    Private Shared Function IsWow64Process(ByVal hProcess As Long, ByRef Wow64Process As Boolean) As Long
+    <DllImport("kernel32.dll", SetLastError:=True)> _
+    Private Shared Function IsWow64Process(ByVal hProcess As IntPtr, ByRef Wow64Process As Boolean) As Integer
     End Function
 
 #End Region
