@@ -62,6 +62,10 @@ public partial class EngineTests
         Write(Path.Combine(RemoteSync, "Folder", "nested.txt"), "in a folder");
         Write(Path.Combine(RemoteSync, "bad:name.txt"), "a name Windows cannot hold");
         Write(Path.Combine(RemoteSync, "report(virus infected).txt"), "flagged by the service");
+        // A recent-file list longer than five, already full.
+        using (RegistryKey k = Registry.CurrentUser.CreateSubKey(YoStore + @"\" + User + @"\RecentSyncFiles")) k.SetValue("NumberOfFiles", "6");
+        using (RegistryKey k = Registry.CurrentUser.CreateSubKey(YoStore + @"\" + User + @"\RecentSyncFiles\Files"))
+            for (int i = 0; i < 5; i++) k.SetValue(i.ToString(), "older" + i + ".txt|");
         StartSyncing();
 
         WaitUntil(() => Read(Path.Combine(LocalSync, "Folder", "nested.txt")) == "in a folder" && Read(Path.Combine(LocalSync, "From the service.txt")) != null);
