@@ -3363,7 +3363,9 @@ namespace RalvoRio {
 			{
 				tickTimer.Enabled = false;
 
-				if(this.getCurrentUser()=="") { // logout
+				// Under Mono a read of a key finds no value when another thread of the engine closes the
+				// same key at that moment, so a user read as none is read once more before signing out.
+				if(this.getCurrentUser()=="" && this.getCurrentUser()=="") { // logout
 					debugLog("INFO","userid = null, set userID, userPassword is null and exit application!"); // leave
 					RegistryKey regTmp  =  Registry.CurrentUser.CreateSubKey( "Software\\OBSAZA\\OmniStore\\YoStore");
 					regTmp.SetValue("USERPASSWORD","" );
